@@ -1,0 +1,13 @@
+<%@ Control AutoEventWireup="false" Inherits="WUCCabeceraPrincipal3" %>
+<div id="ContenedorBarraCero" runat="server" class="PWBarraCero navbar navbar-default">
+    <span id="SpanAplicacion" runat="server" class="navbar-brand"></span>
+    <ul id="UlMenu" runat="server" class="nav navbar-nav"></ul>
+    <span id="SpanUsuario" runat="server" class="navbar-text navbar-right"></span>
+</div>
+<div id="ContenedorPrimeraBarra" runat="server" class="PWPrimeraBarra">
+    <ul id="UlTabs" runat="server" class="nav nav-tabs"></ul>
+</div>
+<div id="DivTitulo" runat="server" class="PWTituloContenido">
+    <span id="SpanTitulo" runat="server" class="h4"></span>
+    <span id="ContenedorParaBotonesAdicionales" runat="server" class="PWBotonesAdicionales"></span>
+</div>

@@ -1,0 +1,46 @@
+#!/bin/bash
+# Builds the site and serves it on loopback: nginx (basic auth) in front of fastcgi-mono-server4.
+# Env: PORT (8080), FASTCGI_PORT (9000), RUN_DIR (.run), SKIP_BUILD=1 skips the build,
+# APP_DATABASE overrides the database file of Web.config.
+set -e
+ROOT="$(cd "$(dirname "$0")" && pwd)"
+PORT="${PORT:-8080}"
+FASTCGI_PORT="${FASTCGI_PORT:-9000}"
+RUN_DIR="${RUN_DIR:-$ROOT/.run}"
+mkdir -p "$RUN_DIR/tmp"
+RUN_DIR="$(cd "$RUN_DIR" && pwd)"
+
+if [ "$SKIP_BUILD" != 1 ]; then
+    dotnet build "$ROOT/src/App.vbproj" -nologo -v q
+fi
+
+# Client libraries from the npm registry, copied under src/JsLibs (not committed).
+if [ ! -f "$ROOT/src/JsLibs/jquery/jquery.min.js" ] || [ ! -d "$ROOT/src/JsLibs/bootstrap/css" ]; then
+    (cd "$ROOT" && npm install --no-audit --no-fund)
+    mkdir -p "$ROOT/src/JsLibs/jquery" "$ROOT/src/JsLibs/bootstrap"
+    cp "$ROOT/node_modules/jquery/dist/jquery.min.js" "$ROOT/src/JsLibs/jquery/"
+    cp -r "$ROOT/node_modules/bootstrap/dist/css" "$ROOT/node_modules/bootstrap/dist/js" \
+        "$ROOT/node_modules/bootstrap/dist/fonts" "$ROOT/src/JsLibs/bootstrap/"
+fi
+
+sed -e "s|@RUN@|$RUN_DIR|g" -e "s|@SRC@|$ROOT/src|g" -e "s|@REPO@|$ROOT|g" \
+    -e "s|@PORT@|$PORT|g" -e "s|@FASTCGI_PORT@|$FASTCGI_PORT|g" \
+    "$ROOT/conf/nginx.conf" > "$RUN_DIR/nginx.conf"
+
+MONO_IOMAP=all fastcgi-mono-server4 "/applications=/:$ROOT/src" "/socket=tcp:127.0.0.1:$FASTCGI_PORT" \
+    > "$RUN_DIR/fastcgi.log" 2>&1 &
+FASTCGI_PID=$!
+nginx -p "$RUN_DIR" -e "$RUN_DIR/error.log" -c "$RUN_DIR/nginx.conf" -g 'daemon off;' &
+NGINX_PID=$!
+
+stop() {
+    trap - EXIT INT TERM
+    kill "$NGINX_PID" "$FASTCGI_PID" 2>/dev/null || true
+    wait 2>/dev/null || true
+}
+trap stop EXIT
+trap 'stop; exit 0' INT TERM
+
+echo "http://127.0.0.1:$PORT/WFInicioform.aspx  (logs in $RUN_DIR)"
+# Stop both as soon as one of them ends.
+wait -n
