@@ -385,9 +385,9 @@ Partial Class WFListaActividades
             If IsNull(NodeTag) Then
                 pModofuncionamiento = cAuxListaActividades.eModoFuncionamiento.OrigenPorDefecto
                 Dim aArbol = DirectCast(Session("paux.ArbolCollection" & pIdRep), Collection)
-                ' The status is set to 404 but processing continues. The Id lookup below still
-                ' uses aArbol.
-                If aArbol Is Nothing Then
+                ' A node Id without the tree in session is not found: the status is set to 404
+                ' but processing continues. The Id lookup below still uses aArbol.
+                If aArbol Is Nothing And IsNotNull(Id) Then
                     Response.StatusCode = 404
                 End If
                 If IsNull(Id) Then
@@ -1343,7 +1343,7 @@ Partial Class WFListaActividades
             ' Recordar que pNodeElement solo es utilizado en el "PostBack"
 
 
-            Dim aSqlCond As String = " WHERE Vw_Tarea_Trabajo_Corta.ID in ( " & aStrListadoDeActividades & ")"
+            Dim aSqlCond As String = pAux.m_TablaListaActividades.SqlWhere & " AND Vw_Tarea_Trabajo_Corta.ID in ( " & aStrListadoDeActividades & ")"
             Dim NodeTagDeListaDeActividades As _Apunte.cPrimerVistazoAtributo
             ' Copies the current node and then overrides only its condition and title.
             NodeTagDeListaDeActividades = New _Apunte.cPrimerVistazoAtributo(pAux.pNodeElement)

@@ -36,6 +36,9 @@ Public Class WUCCabeceraPrincipal3
         AddMenu("¬Actividades", "~/WFListaActividades.aspx?DT=" & Date.Today.ToString("yyyyMMdd") & "&MD=FECH")
         AddMenu("¬Reglas de negocio", "~/WFReglasForm.aspx")
         AddMenu("¬Organigrama", "~/WFOrganigramaForm.aspx")
+        For Each Rep As cRepositorio In Com.RepositoriosVisibles()
+            If Rep.Tipo = cRepositorio.eTipo.InterfazEstructurasNet Then AddMenu(Rep.Nombre, "~/WFInicioform.aspx?id=" & HttpUtility.UrlEncode(Rep.Id))
+        Next
         If Com.DesarrolloActivo Then AddMenu("¬Diseño de formularios", "~/WFDisForm.aspx")
     End Sub
 

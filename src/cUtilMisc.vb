@@ -27,7 +27,6 @@ Public Module cUtilMisc
             Sesion(cComunArea.SESION) = Com
         End If
         Com.BaseDatos.ReAbrir()
-        If Not Pagina.IsPostBack AndAlso cUtilCadena.IsNotNull(Pagina.Request.QueryString("traducir")) Then Com.Traducir = cUtilCadena.Str2Bool(Pagina.Request.QueryString("traducir"))
         If ConUsuarioObligatorio AndAlso Not Com.ConUsuario Then
             Sesion.Remove(cComunArea.SESION)
             Pagina.Response.StatusCode = 403

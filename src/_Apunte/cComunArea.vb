@@ -12,7 +12,7 @@ Namespace _Apunte
         Private pToken As String = String.Empty
         Private pCatalogAgenda As cCatalogAgenda
         Private pCredenciales As New List(Of String)
-        Public Traducir As Boolean = True
+        Private pTraducir As Boolean = True
         Public Idioma As String = "es"
 
         ''' <summary>Opens the context for a login; an unknown or inactive login leaves no user.</summary>
@@ -102,6 +102,16 @@ Namespace _Apunte
         End Property
 
 #Region "Configuración, opciones y traducción"
+        ''' <summary>Whether GetWord translates: pages set it from their "traducir" parameter; an empty value leaves it.</summary>
+        Public Property Traducir As Object
+            Get
+                Return pTraducir
+            End Get
+            Set(ByVal Valor As Object)
+                If cUtilCadena.IsNotNull(Valor) Then pTraducir = cUtilCadena.Str2Bool(Valor)
+            End Set
+        End Property
+
         Private Function Opcion(ByVal Clave As String, ByVal Columna As String) As Object
             Return pBaseDatos.Escalar("SELECT " & Columna & " FROM Opcion WHERE Clave = @p0", Clave)
         End Function
@@ -158,7 +168,7 @@ Namespace _Apunte
         Public Function GetWord(ByVal Texto As String, Optional ByVal Parametros As Object = Nothing) As String
             If Texto Is Nothing Then Return String.Empty
             If Not Texto.Contains("¬") Then Return Texto
-            If Traducir Then
+            If pTraducir Then
                 Dim v As Object = pBaseDatos.Escalar("SELECT Texto FROM Traduccion WHERE Clave = @p0 AND Idioma = @p1", Texto.Replace("¬", String.Empty).Trim, Idioma)
                 If Not v Is Nothing AndAlso Not IsDBNull(v) Then Return CStr(v)
             End If

@@ -94,10 +94,23 @@ Namespace _Comunes
             Return CLng(Escalar("SELECT last_insert_rowid()"))
         End Function
 
+        ''' <summary>
+        ''' The rows of a query, all of them: no key or NOT NULL rule of the source tables is kept, so
+        ''' joins that repeat a key or leave a column empty load as they come.
+        ''' </summary>
         Public Function Tabla(ByVal Sql As String, ByVal ParamArray Valores() As Object) As DataTable
             Dim T As New DataTable
             Using Cmd As Mono.Data.Sqlite.SqliteCommand = Comando(Sql, Valores), Lector As Mono.Data.Sqlite.SqliteDataReader = Cmd.ExecuteReader()
-                T.Load(Lector)
+                For i As Integer = 0 To Lector.FieldCount - 1
+                    Dim Nombre As String = Lector.GetName(i)
+                    If T.Columns.Contains(Nombre) Then Nombre &= i.ToString
+                    T.Columns.Add(Nombre, Lector.GetFieldType(i))
+                Next
+                Dim Fila(Lector.FieldCount - 1) As Object
+                While Lector.Read()
+                    Lector.GetValues(Fila)
+                    T.Rows.Add(Fila)
+                End While
             End Using
             Return T
         End Function

@@ -1,0 +1,1 @@
+/* Start page (WFInicioform.aspx). Its buttons' scripts are written by the server inline. */

@@ -1,0 +1,31 @@
+Namespace _Apunte
+
+    ''' <summary>The audit log: who did what to which object, and when (table Auditoria).</summary>
+    Public Module cAuditoria
+        Public Enum eAuditoriaAccion
+            Consulta = 1
+            Visualizar = 2
+            Acceso = 3
+            Visita = 4
+            OK_AL_GUARDAR_FORMULARIO = 5
+            ERROR_AL_GUARDAR_FORMULARIO = 6
+            ProcesoEliminado = 7
+            Selaacionaunaopcion = 8
+        End Enum
+
+        Private Sub Escribir(ByVal Com As cComunArea, ByVal Accion As eAuditoriaAccion, ByVal Objeto As String, ByVal IdObjeto As String, ByVal Descripcion As String, ByVal Nivel As Object)
+            Com.BaseDatos.Ejecutar("INSERT INTO Auditoria (Fecha, IdContrato, Accion, Objeto, IdObjeto, Descripcion, Nivel) VALUES (datetime('now','localtime'), @p0, @p1, @p2, @p3, @p4, @p5)",
+                                   Com.MiContratoId, CInt(Accion), Objeto, IdObjeto, Descripcion, Nivel)
+        End Sub
+
+        ''' <summary>The user opened the start page.</summary>
+        Public Sub LogAudit_Inicio_(ByVal Com As cComunArea, ByVal Accion As eAuditoriaAccion, ByVal Nivel As Integer)
+            Escribir(Com, Accion, "Inicio", Nothing, Nothing, Nivel)
+        End Sub
+
+        ''' <summary>The user opened a repository; the level is its edit level when known.</summary>
+        Public Sub LogAudit_Repositorio_(ByVal Rep As cRepositorio, ByVal Accion As eAuditoriaAccion, ByVal InfoEd As cRepositorioInfoEdicion)
+            Escribir(Rep.MiCom, Accion, "Repositorio", Rep.Id, Rep.Nombre, If(InfoEd Is Nothing, Nothing, CObj(CInt(InfoEd.Edicion))))
+        End Sub
+    End Module
+End Namespace

@@ -1,0 +1,19 @@
+''' <summary>Draws a catalogue form on a page.</summary>
+Public Module cUtilForm
+
+    ''' <summary>
+    ''' Adds the form to the container as a control with the given id, read-only or editable;
+    ''' Tocado is the hidden field marked when a value is edited (Nothing: no marking).
+    ''' MostrarTitulo heads it with the form's title.
+    ''' </summary>
+    Public Function CrearControlFormulario_(ByVal Formulario As cCatalogFormulario, ByVal Contenedor As Control, ByVal Pagina As Page, ByVal SoloLectura As Boolean,
+                                            ByVal Id As String, ByVal Tocado As HiddenField, Optional ByVal MostrarTitulo As Boolean = False,
+                                            Optional ByVal Reservado As Boolean = False, Optional ByVal Reservado2 As Boolean = False, Optional ByVal Reservado3 As Boolean = False,
+                                            Optional ByVal Reservado4 As Object = Nothing, Optional ByVal Reservado5 As Object = Nothing) As cControlFormulario
+        Dim C As New cControlFormulario(Formulario, SoloLectura, Tocado, MostrarTitulo)
+        C.ID = Id
+        Contenedor.Controls.Add(C)
+        C.ConstruirCampos()
+        Return C
+    End Function
+End Module
