@@ -4,12 +4,12 @@ Namespace _Apunte
 
         ''' <summary>Sets the follow-up mark (0 or 1) of the user's own row in an agenda item.</summary>
         Public Sub CambiarMarcaEnPGS(ByVal IdAgenda As Long, ByVal Marca As Integer)
-            pBaseDatos.Ejecutar("UPDATE AgendaTrabajo SET Marca = @p0 WHERE IdAgenda = @p1 AND ContratoId = @p2", Marca, IdAgenda, MiContratoId)
+            cAgendaTrabajo.MarcarSeguimientoMasivo(Me, Marca <> 0, IdAgenda.ToString)
         End Sub
 
         ''' <summary>Sets the read flag (0 or 1) of the user's own row in an agenda item.</summary>
         Public Sub CambiarVistoEnPGS(ByVal IdAgenda As Long, ByVal Visto As Integer)
-            pBaseDatos.Ejecutar("UPDATE AgendaTrabajo SET Visto = @p0 WHERE IdAgenda = @p1 AND ContratoId = @p2", Visto, IdAgenda, MiContratoId)
+            cAgendaTrabajo.MarcarComoVistos(Me, Visto <> 0, IdAgenda.ToString)
         End Sub
     End Class
 End Namespace
