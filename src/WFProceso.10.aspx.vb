@@ -469,7 +469,7 @@ Partial Public Class WFProceso
                 Dim FechaDate As Date
                 ' The date must match the user's format and culture exactly. Any extra or missing
                 ' part is rejected rather than guessed.
-                If Date.TryParseExact(TFecha.Value, cCom.FormatoFecha, cCom.Cultura, Globalization.DateTimeStyles.None, FechaDate) = False Then
+                If Date.TryParseExact(TFecha.Value, cCom.FormatoFecha, cCom.Cultura, System.Globalization.DateTimeStyles.None, FechaDate) = False Then
                     cUtilMisc.LogErrorYAlert(Me, cCom.GetWord("¬Error: La fecha no es válida"), cCom, "Web2Agenda", Me, "MyBody")
 
                     Return False

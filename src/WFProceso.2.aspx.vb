@@ -33,8 +33,8 @@ Partial Public Class WFProceso
     ''' Both stay Nothing until assigned during the request, so any use must check for Nothing
     ''' first.
     ''' </summary>
-    Private pControlFormulario As Control = Nothing
-    Private pMacro As HtmlInputHidden = Nothing
+    Private pControlFormulario As cControlFormulario = Nothing
+    Private pMacro As cMacroAgenda = Nothing
 
 #End Region
 
@@ -68,16 +68,13 @@ Partial Public Class WFProceso
     ''' </summary>
     Protected pBifurcacionesSinValidacion As String = String.Empty
 
-    ''' <summary>
-    ''' Declared without an As clause, so this is an Object used late-bound and needs Option Strict
-    ''' Off. It holds a Microsoft.VisualBasic.Collection, whose indexes start at 1.
-    ''' </summary>
-    Protected pDynamicTabButtons = New Collection
+
 
     'Esta declaracion solo se ha puesto para evitar problemas de compilacion, ya que asi funciona cuando 
     'se carga el objeto en tiempo de ejecucion mediante el Control de Usuario. inicialmente estaba comentada por
     'problemas de compilacion en VS 2010
-    Protected WithEvents WUCResponderajx As WUCResponder = Nothing
+    Protected WithEvents WUCResponderajx As HtmlInputHidden = Nothing
+
 
 
 #Region "Modificaciones para crear la botonera del panel lateral"

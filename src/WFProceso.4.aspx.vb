@@ -11,7 +11,6 @@ Partial Public Class WFProceso
     Implements System.Web.SessionState.IRequiresSessionState
 
 
-    Protected pDynamicTabButtons As Collection
 
     '12/07/2013
     '   Cargaremos nuevo juego de botones tras la carga de los botones dinamicos (los dinamicos personalizados)

@@ -44,7 +44,8 @@ Partial Public Class WFProceso
     ''' without regard to case, so adding a second item whose key differs from an existing one only
     ''' in case raises an error.
     ''' </summary>
-    Protected pDynamicTabButtons As Microsoft.VisualBasic.Collection
+    Protected pDynamicTabButtons As New Microsoft.VisualBasic.Collection
+
 
 #End Region
 

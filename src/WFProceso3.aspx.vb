@@ -8,7 +8,6 @@ Imports System.Web.UI.HtmlControls
 Partial Public Class WFProceso
     Inherits System.Web.UI.Page
 
-    Protected pDynamicTabButtons As Collection 'Lista de controles botones de acción  dinámicos del proceso
 
 #Region "Construtir Boton"
     ''' <summary>

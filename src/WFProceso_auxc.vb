@@ -29,7 +29,8 @@ Partial Class WFProceso
 
         ' Inside a separate window, the unsaved-changes confirmation is skipped. Otherwise the
         ' outer span asks for confirmation before it triggers the inner button by its ID.
-        If Not Me.pAbiertoEnNuevaVentana() Then
+        If Not Me.pAbiertoEnNuevaVentana Then
+
             Dim msg As String = cCom.GetWord("¬Si cierra sin grabar los cambios se perderán")
 
             DIVNuevaActividad.Attributes("onclick") = cUtilMisc.ConfirmarCambiosAntesDeEjecutarXId(cCom, "INFO_Tocado", msg, , B.MsjconfirmType, ImageButtonAniadirSiguiente.ID)

@@ -45,11 +45,16 @@ Public Module cUtilMisc
         If Not Estilo Is Nothing Then Estilo.Href = Pagina.ResolveUrl("~/Estilos/Estilos.css") : Estilo.Attributes("rel") = "stylesheet"
         Dim Cs As ClientScriptManager = Pagina.ClientScript
         Cs.RegisterClientScriptInclude(GetType(cComunArea), "jquery", Pagina.ResolveUrl("~/JsLibs/jquery/jquery.min.js"))
+        ' Before Bootstrap, so that Bootstrap's tooltip and button stay in place (autocomplete, date picker).
+        Cs.RegisterClientScriptInclude(GetType(cComunArea), "jqueryui", Pagina.ResolveUrl("~/JsLibs/jquery-ui/jquery-ui.min.js"))
         Cs.RegisterClientScriptInclude(GetType(cComunArea), "bootstrap", Pagina.ResolveUrl("~/JsLibs/bootstrap/js/bootstrap.min.js"))
         If Not Pagina.Header Is Nothing Then
             Dim Bootstrap As New HtmlLink With {.Href = Pagina.ResolveUrl("~/JsLibs/bootstrap/css/bootstrap.min.css")}
             Bootstrap.Attributes("rel") = "stylesheet"
             Pagina.Header.Controls.AddAt(0, Bootstrap)
+            Dim JqueryUi As New HtmlLink With {.Href = Pagina.ResolveUrl("~/JsLibs/jquery-ui/jquery-ui.min.css")}
+            JqueryUi.Attributes("rel") = "stylesheet"
+            Pagina.Header.Controls.AddAt(0, JqueryUi)
         End If
         If cUtilCadena.IsNotNull(FicheroJS) AndAlso FicheroJS.EndsWith(".js") Then Cs.RegisterClientScriptInclude(GetType(cComunArea), "pagina", Pagina.ResolveUrl(FicheroJS))
         Return Com
@@ -100,7 +105,8 @@ Public Module cUtilMisc
     End Sub
 
     ''' <summary>Logs an exception and shows it to the user; the end of a redirected response is no error.</summary>
-    Public Sub LogExcepcionYAlert(ByVal Control As Control, ByVal ex As Exception, ByVal Com As cComunArea, ByVal Origen As String, ByVal Pagina As Page, ByVal IdBody As String)
+    Public Sub LogExcepcionYAlert(ByVal Control As Control, ByVal ex As Exception, ByVal Com As cComunArea, ByVal Origen As String, ByVal Pagina As Page, Optional ByVal IdBody As String = "MyBody")
+
         If TypeOf ex Is Threading.ThreadAbortException Then Exit Sub
         LogErrorYAlert(Control, ex.Message, Com, Origen, Pagina, IdBody)
     End Sub
@@ -146,12 +152,12 @@ Public Module cUtilMisc
     End Function
 
     ''' <summary>As ConfirmAnGoXId, asking only when the hidden field IdTocado holds unsaved changes.</summary>
-    Public Function ConfirmarCambiosAntesDeEjecutarXId(ByVal Com As cComunArea, ByVal IdTocado As String, ByVal Pregunta As String, ByVal Titulo As String, ByVal Tipo As cApunteGen.eTiposDeAlert,
-                                                       ByVal IdControl As String, Optional ByVal Reservado As Object = Nothing, Optional ByVal ConReturn As Boolean = True) As String
+    Public Function ConfirmarCambiosAntesDeEjecutarXId(ByVal Com As cComunArea, ByVal IdTocado As String, ByVal Pregunta As String, Optional ByVal Titulo As String = Nothing, Optional ByVal Tipo As cApunteGen.eTiposDeAlert = cApunteGen.eTiposDeAlert.Question,
+                                                       Optional ByVal IdControl As String = "", Optional ByVal Reservado As Object = Nothing, Optional ByVal ConReturn As Boolean = True) As String
         Return "if($('#" & IdTocado & "').val()=='' || confirm('" & Cadena2Alert(Com.GetWord(Pregunta, Nothing)) & "')){$('#" & IdControl & "').click();}" & If(ConReturn, "return false;", String.Empty)
     End Function
 
-    Public Sub faux_set_tooltip(ByVal Pagina As Page, ByVal Control As Control, ByVal Texto As String, ByVal Posicion As TooltipPosition, ByVal IdContenedor As String)
+    Public Sub faux_set_tooltip(ByVal Pagina As Page, ByVal Control As Control, ByVal Texto As String, Optional ByVal Posicion As TooltipPosition = TooltipPosition.Bottom, Optional ByVal IdContenedor As String = "")
         Dim Wc As WebControl = TryCast(Control, WebControl)
         If Not Wc Is Nothing Then Wc.ToolTip = Texto
         Dim Hc As HtmlControl = TryCast(Control, HtmlControl)

@@ -20,4 +20,19 @@ Public Module cUtilcomportamientoAlCerrarAgenda
         Dim Lista As List(Of String) = Historico(Sesion)
         Return If(Lista.Count = 0, String.Empty, Lista(Lista.Count - 1))
     End Function
+
+    ''' <summary>Where an item's page goes when it closes in single-window mode: the last other page visited, else the start page.</summary>
+    Public Function SalirDeLaPagina_EnModoVentanaUnica_GetNewURL(ByVal Com As cComunArea, ByVal IdAgenda As String, ByVal Sesion As HttpSessionState) As String
+        Dim Lista As List(Of String) = Historico(Sesion)
+        For i As Integer = Lista.Count - 1 To 0 Step -1
+            If Not Lista(i).StartsWith("./WFProceso.aspx", StringComparison.OrdinalIgnoreCase) Then Return Lista(i)
+        Next
+        Return Com.Get_ConfigValue2String("CONFIG_PAGINA_DE_INICIO", "./WFInicioform.aspx")
+    End Function
+
+    ''' <summary>Drops what the session keeps of an item's page.</summary>
+    Public Sub LimpiarSesion(ByVal IdAgenda As String, ByVal Sesion As HttpSessionState)
+        Sesion.Remove("WFProceso" & IdAgenda)
+    End Sub
+
 End Module

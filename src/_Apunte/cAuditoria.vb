@@ -23,7 +23,15 @@ Namespace _Apunte
             Escribir(Com, Accion, "Inicio", Nothing, Nothing, Nivel)
         End Sub
 
+        ''' <summary>Something happened on a process item: its form (or button) and a description.</summary>
+        Public Sub LogAudit_Proceso_(ByVal Com As cComunArea, ByVal Proceso As cProceso, ByVal Accion As eAuditoriaAccion, ByVal Bifurcacion As cCatalogProcesoRespuesta,
+                                     ByVal Formulario As cCatalogFormulario, ByVal Tipo As Object, ByVal Mensaje As String)
+            Escribir(Com, Accion, "Proceso", If(Proceso Is Nothing, Nothing, CStr(Proceso.AgendaId)),
+                     If(Formulario Is Nothing, String.Empty, Formulario.Nombre) & If(Bifurcacion Is Nothing, String.Empty, " [" & Bifurcacion.Id & "]") & If(Tipo Is Nothing, String.Empty, " (" & CStr(Tipo) & ")") & If(cUtilCadena.IsNull(Mensaje), String.Empty, ": " & Mensaje), Nothing)
+        End Sub
+
         ''' <summary>The user opened a repository; the level is its edit level when known.</summary>
+
         Public Sub LogAudit_Repositorio_(ByVal Rep As cRepositorio, ByVal Accion As eAuditoriaAccion, ByVal InfoEd As cRepositorioInfoEdicion)
             Escribir(Rep.MiCom, Accion, "Repositorio", Rep.Id, Rep.Nombre, If(InfoEd Is Nothing, Nothing, CObj(CInt(InfoEd.Edicion))))
         End Sub

@@ -14,6 +14,24 @@ Namespace _Apunte
         Protected pCom As cComunArea
         Private pEsquema As cSys_EsquemaXMLBase
 
+        ''' <summary>How far a form is loaded: known by name, definition read, fields read.</summary>
+        Public Enum eEstadoDeCargaDelFormulario
+            SinCargar = 0
+            CabeceraCargada = 1
+            InformacionCargada = 2
+            CargadoSoloUnNodoXML = 3
+            EstructuraFormularioCargada = 4
+        End Enum
+
+        Public EstadoDecarga As eEstadoDeCargaDelFormulario = eEstadoDeCargaDelFormulario.SinCargar
+
+        ''' <summary>How a form is laid out: in a dialog, or responsive in the process page.</summary>
+        Public Enum eModoRenderizacion
+            Dialogo = 0
+            Responsive_WorkFlow = 1
+        End Enum
+
+
         Public ReadOnly Property MiCom As cComunArea
             Get
                 Return pCom
@@ -29,8 +47,9 @@ Namespace _Apunte
         ''' with CargarEstructura its fields, with CargarDatos the record IdRegistro. False when the
         ''' form does not exist.
         ''' </summary>
-        Public Function LoadXNombre(ByVal aNombre As String, ByVal Esquema As cSys_EsquemaXMLBase, ByVal CargarEstructura As Boolean, ByVal CargarDatos As Boolean,
-                                    ByVal IdRegistro As String, ByVal Reservado As String, ByVal Reservado2 As Boolean) As Boolean
+        Public Function LoadXNombre(ByVal aNombre As String, ByVal Esquema As cSys_EsquemaXMLBase, Optional ByVal CargarEstructura As Boolean = False, Optional ByVal CargarDatos As Boolean = False,
+                                    Optional ByVal IdRegistro As String = "", Optional ByVal Reservado As String = "", Optional ByVal Reservado2 As Boolean = False) As Boolean
+
             If cUtilCadena.IsNull(aNombre) Then Return False
             pEsquema = Esquema
             If Esquema Is Nothing Then
@@ -42,6 +61,7 @@ Namespace _Apunte
                 If Nodo Is Nothing Then Return False
                 Nombre = aNombre : Titulo = Nodo.GetAttribute("Titulo")
             End If
+            EstadoDecarga = eEstadoDeCargaDelFormulario.InformacionCargada
             If CargarEstructura Then CargarEstructuraFormulario(False, Nothing)
             If CargarDatos Then CargarDatosDelformularioXId(IdRegistro, False, False, False)
             Return True
@@ -63,6 +83,8 @@ Namespace _Apunte
                 If MantenerValores AndAlso Anteriores.Contains(Campo.Nombre) Then Campo.Valor = CType(Anteriores(Campo.Nombre), cCatalogProcesoCampo).Valor
                 CamposFormulario.Add(Campo, Campo.Nombre)
             Next
+            EstadoDecarga = eEstadoDeCargaDelFormulario.EstructuraFormularioCargada
+
         End Sub
 
         ''' <summary>

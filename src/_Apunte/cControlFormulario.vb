@@ -4,7 +4,7 @@ Namespace _Apunte
     ''' A form drawn on a page: a table of its fields' titles and values, read-only (text) or
     ''' editable (inputs). With a change marker (hidden field), editing a value fills it.
     ''' </summary>
-    Public Class cControlFormulario
+    Partial Public Class cControlFormulario
         Inherits HtmlGenericControl
         Implements INamingContainer
 

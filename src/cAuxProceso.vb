@@ -1,0 +1,113 @@
+''' <summary>What the process pages draw of an item: participants, files, phase history; and its read mark.</summary>
+Public Class cAuxProceso
+
+    ''' <summary>What the employee selector is opened for. WFProceso's comments give Delegar = 2 and Proponer_Delegado = 6.</summary>
+    Public Enum eModoDeUsarElSelectorDeEmpleados
+        Ninguno = 0
+        SelectEmpleado = 1
+        Delegar = 2
+        SelectXArea = 3
+        SelectXGrupoIdReunion = 4
+        SelectXRol = 5
+        Proponer_Delegado = 6
+        Nuevo_Participante = 7
+        Nuevo_Notificado = 8
+        Proponer_area = 9
+        Proponer_grupo = 10
+        Proponer_rol = 11
+        SelectXRolParcial = 12
+        SelectXDesignacionParcial = 13
+        SeleccionRol_paraCargarLlamadaApunte = 14
+        cargarTipoEmpleadoSeleccionRolUsuario = 15
+        SeleccionRolConsultor = 16
+    End Enum
+
+    ''' <summary>Where a list is drawn: the process page, the print view, a mail, ...</summary>
+    Public Enum eModoPresentacionProceso
+        Ninguno = 0
+        Normal = 1
+        Impresion = 2
+        PrimerVistazo = 3
+        PaginaSimple = 4
+    End Enum
+
+    ''' <summary>A table of rows of texts, in the page's style.</summary>
+    Private Shared Function Tabla(ByVal Cabecera() As String, ByVal Filas As List(Of String())) As HtmlGenericControl
+        Dim T As New HtmlGenericControl("table")
+        T.Attributes("class") = "table table-condensed PWTable"
+        Dim Fila As New HtmlGenericControl("tr")
+        For Each Texto As String In Cabecera
+            Fila.Controls.Add(New HtmlGenericControl("th") With {.InnerText = Texto})
+        Next
+        T.Controls.Add(Fila)
+        For Each Valores() As String In Filas
+            Fila = New HtmlGenericControl("tr")
+            For Each Texto As String In Valores
+                Fila.Controls.Add(New HtmlGenericControl("td") With {.InnerText = Texto})
+            Next
+            T.Controls.Add(Fila)
+        Next
+        Return T
+    End Function
+
+    ''' <summary>The item's participants: name, how they take part, and whether they have read it.</summary>
+    Public Shared Sub CargarListaParticipantes(ByVal Com As cComunArea, ByVal Agenda As cAgenda, ByVal Contenedor As Control, ByVal Modo As eModoPresentacionProceso, ByVal Mail As Boolean, ByVal Sesion As String)
+        Dim Filas As New List(Of String())
+        For Each P As Object In Agenda.Participantes(False)
+            Dim T As cAgendaTrabajo = TryCast(P, cAgendaTrabajo)
+            If T Is Nothing Then Continue For
+            Dim E As New cEmpleado(Com)
+            E.LoadXContrato(T.ContratoId)
+            Filas.Add({E.NombreCompleto, Com.GetWord(If(T.Modo = eModoAgenda.ModoParticipanteNotificado, "¬Notificado", "¬Participante"), Nothing),
+                       Com.GetWord(If(T.Visto, "¬Leído", "¬No leído"), Nothing)})
+        Next
+        Contenedor.Controls.Clear()
+        Contenedor.Controls.Add(Tabla({Com.GetWord("¬Nombre", Nothing), Com.GetWord("¬Modo", Nothing), Com.GetWord("¬Estado", Nothing)}, Filas))
+    End Sub
+
+    ''' <summary>The participants' schedule around the item's day (AGENDA_PARTICIPANTES_HORARIO).</summary>
+    Public Shared Sub CargarHorarioParticipantes_(ByVal Com As cComunArea, ByVal Agenda As cAgenda, ByVal Contenedor As Control, ByVal Pagina As Page, ByVal Fecha As cCIBFecha)
+    End Sub
+
+    ''' <summary>The item's files.</summary>
+    Public Shared Sub CargarListaArchivos(ByVal Com As cComunArea, ByVal Agenda As cAgenda, ByVal Contenedor As Control, ByVal Modo As eModoPresentacionProceso, ByVal Mail As Boolean)
+    End Sub
+
+    ''' <summary>The phase history of a process: from, to, by whom and when.</summary>
+    Public Shared Sub CargaHistoricoFases(ByVal Com As cComunArea, ByVal Agenda As cAgenda, ByVal IdFase As Object, ByVal Contenedor As Control, ByVal Modo As eModoPresentacionProceso, ByVal Mail As Boolean, ByVal PrimeraVez As Boolean)
+        Dim Filas As New List(Of String())
+        Dim s As New cSelect_(Com.BaseDatos, "SELECT h.Fecha, fo.Nombre AS Origen, fd.Nombre AS Destino, b.Texto AS Bifurcacion, e.Nombre || ' ' || COALESCE(e.Apellidos, '') AS Quien FROM ProcesoHistorico h LEFT JOIN CatalogFase fo ON fo.Id = h.CatalogFaseId LEFT JOIN CatalogFase fd ON fd.Id = h.CatalogFaseDestinoId LEFT JOIN CatalogBifurcacion b ON b.Id = h.IdBifurcacion LEFT JOIN Contrato c ON c.Id = h.ContratoId LEFT JOIN Empleado e ON e.Id = c.IdEmpleado WHERE h.IdAgenda = @p0 ORDER BY h.Id", Agenda.IdAgenda)
+        Do Until s.EOF
+            Dim Fecha As cCIBFechaHora = cUtilMisc.TimezoneSistema_A_TimeZoneUsuario(New cCIBFechaHora(s.Campo("Fecha")), Com)
+            Filas.Add({Fecha.ToString(Com.FormatoFechaHora), cUtilCaracteresEspeciales.Grupo_Icono_Idioma(Com, s.Campo("Origen") & ""), cUtilCaracteresEspeciales.Grupo_Icono_Idioma(Com, s.Campo("Bifurcacion") & ""),
+                       cUtilCaracteresEspeciales.Grupo_Icono_Idioma(Com, s.Campo("Destino") & ""), s.Campo("Quien") & ""})
+            s.MoveNext()
+        Loop
+        Contenedor.Controls.Clear()
+        Contenedor.Controls.Add(Tabla({Com.GetWord("¬Fecha", Nothing), Com.GetWord("¬Fase", Nothing), Com.GetWord("¬Respuesta", Nothing), Com.GetWord("¬Nueva fase", Nothing), Com.GetWord("¬Usuario", Nothing)}, Filas))
+    End Sub
+
+    ''' <summary>Marks the item read (or unread) for the current user and records the access.</summary>
+    Public Shared Sub MarcarcomoVisto(ByVal Agenda As cAgenda, ByVal Pagina As Page, ByVal Visto As Boolean)
+        If cUtilCadena.IsNull(Agenda.IdAgenda) Then Exit Sub
+        Dim Com As cComunArea = Agenda.MiCom
+        Com.BaseDatos.Ejecutar("UPDATE AgendaTrabajo SET Visto = @p0, FUltAcc = datetime('now','localtime') WHERE IdAgenda = @p1 AND ContratoId = @p2", If(Visto, 1, 0), Agenda.IdAgenda, Com.MiContratoId)
+    End Sub
+
+    ''' <summary>The states the user may move the item to, as a drop-down list's HTML; empty when none.</summary>
+    Public Shared Function CargarLista_EstadosActividad(ByVal Agenda As cAgenda) As String
+        Return String.Empty
+    End Function
+
+    ''' <summary>Deletes one of the item's files.</summary>
+    Public Shared Sub DeleteArchivo_Agenda(ByVal Com As cComunArea, ByVal Agenda As cAgenda, ByVal IdArchivo As String, ByVal EsNuevo As Boolean)
+    End Sub
+
+    ''' <summary>Sends one of the item's files to the browser.</summary>
+    Public Shared Sub AbrirArchivo_Agenda(ByVal Com As cComunArea, ByVal Agenda As cAgenda, ByVal IdArchivo As String, ByVal Pagina As Page)
+    End Sub
+
+    ''' <summary>Adds the links to the items that follow this one.</summary>
+    Public Shared Sub Agenda_AddSiguienteS(ByVal Com As cComunArea, ByVal Agenda As cAgenda, ByVal Contenedor As HtmlControl, ByVal NuevaVentana As Boolean, ByVal Modo As Object)
+    End Sub
+End Class

@@ -1,0 +1,47 @@
+''' <summary>
+''' The process page's calls without a postback: POST ?m=&lt;method&gt; with a JSON object; the answer
+''' is {"d": result}. The page's session state is found by its name (identif, the page's
+''' HiddenCurrentValueFormXPage).
+''' </summary>
+Public Class ajxproceso
+    Implements IHttpHandler, IRequiresSessionState
+
+    Public ReadOnly Property IsReusable As Boolean Implements IHttpHandler.IsReusable
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Sub ProcessRequest(ByVal Contexto As HttpContext) Implements IHttpHandler.ProcessRequest
+        Dim Json As New System.Web.Script.Serialization.JavaScriptSerializer
+        Dim Datos As Dictionary(Of String, Object) = Json.Deserialize(Of Dictionary(Of String, Object))(New IO.StreamReader(Contexto.Request.InputStream).ReadToEnd)
+        Dim Aux As cWFProcesoAux_ = TryCast(Contexto.Session(CStr(If(Datos.ContainsKey("identif"), Datos("identif"), String.Empty))), cWFProcesoAux_)
+        If Aux Is Nothing Then Contexto.Response.StatusCode = 404 : Exit Sub
+        Aux.ReabrirBD_()
+        Try
+            Dim Resultado As Object
+            Select Case Contexto.Request.QueryString("m")
+                Case "autocompleteUiProyectList"
+                    Resultado = Json.Serialize(ProyectosXTexto(Aux.pb_Com, CStr(Datos("query"))))
+                Case Else
+                    Contexto.Response.StatusCode = 404 : Exit Sub
+            End Select
+            Contexto.Response.ContentType = "application/json"
+            Contexto.Response.Write(Json.Serialize(New Dictionary(Of String, Object) From {{"d", Resultado}}))
+        Finally
+            Aux.pb_Com.BaseDatos.Cerrar()
+        End Try
+    End Sub
+
+    ''' <summary>The projects whose name or client's name contains the text, as the autocomplete lists them.</summary>
+    Private Shared Function ProyectosXTexto(ByVal Com As cComunArea, ByVal Texto As String) As List(Of Dictionary(Of String, Object))
+        Dim Lista As New List(Of Dictionary(Of String, Object))
+        Dim s As New cSelect_(Com.BaseDatos, "SELECT p.Id FROM Proyecto p LEFT JOIN Cliente c ON c.Id = p.IdCliente WHERE p.Nombre LIKE '%' || @p0 || '%' OR c.Nombre LIKE '%' || @p0 || '%' OR CAST(p.Id AS TEXT) = @p0 ORDER BY c.Nombre, p.Nombre", Texto)
+        Do Until s.EOF
+            Dim P As cProyecto = cProyecto.LoadXId(Com, CStr(s.Campo("Id")))
+            Lista.Add(New Dictionary(Of String, Object) From {{"value", P.Id}, {"label", P.NombreClienteYProyecto}, {"active", True}})
+            s.MoveNext()
+        Loop
+        Return Lista
+    End Function
+End Class
