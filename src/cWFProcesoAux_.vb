@@ -29,14 +29,62 @@
     Public Fecha_AnteriorAcceso As New cCIBFecha
     ''' <summary>The page's buttons by group (cCatalogProcesoBotones.Get_SeccionesDeBotones).</summary>
     Public SListBotones As SortedList
-    Public ContadorDeRespuestas As Integer
-    Public ContadorDeRespuestasSinLeer As Integer
-    Public ContadorDeParticipantes As Integer
-    Public ContadorDeParticipantesSinLeer As Integer
-    Public ContadorDeArchivos As Integer
-    Public ContadorDeArchivosSinLeer As Integer
-    Public ContadorDeFases As Integer
-    Public ContadorDeFasesSinLeer As Integer
+
+#Region "Contadores de las secciones: todos, y los llegados desde el anterior acceso del usuario"
+    Private Function Contar(ByVal Tabla As String, ByVal ColumnaFecha As String, ByVal SoloNuevos As Boolean) As Integer
+        If pAgenda Is Nothing OrElse cUtilCadena.IsNull(pAgenda.IdAgenda) Then Return 0
+        Dim Desde As Object = If(SoloNuevos, Fecha_AnteriorAcceso.ToSql, Nothing)
+        Return CInt(pb_Com.BaseDatos.Escalar("SELECT COUNT(*) FROM " & Tabla & " WHERE IdAgenda = @p0 AND (@p1 IS NULL OR " & ColumnaFecha & " > @p1)", pAgenda.IdAgenda, Desde))
+    End Function
+
+    Public ReadOnly Property ContadorDeRespuestas As Integer
+        Get
+            Return Contar("AgendaRespuesta", "Fecha", False)
+        End Get
+    End Property
+
+    Public ReadOnly Property ContadorDeRespuestasSinLeer As Integer
+        Get
+            Return Contar("AgendaRespuesta", "Fecha", True)
+        End Get
+    End Property
+
+    Public ReadOnly Property ContadorDeParticipantes As Integer
+        Get
+            Return Contar("AgendaTrabajo", "CuandoIncorpora", False)
+        End Get
+    End Property
+
+    Public ReadOnly Property ContadorDeParticipantesSinLeer As Integer
+        Get
+            Return Contar("AgendaTrabajo", "CuandoIncorpora", True)
+        End Get
+    End Property
+
+    Public ReadOnly Property ContadorDeArchivos As Integer
+        Get
+            Return Contar("AgendaArchivo", "Fecha", False)
+        End Get
+    End Property
+
+    Public ReadOnly Property ContadorDeArchivosSinLeer As Integer
+        Get
+            Return Contar("AgendaArchivo", "Fecha", True)
+        End Get
+    End Property
+
+    Public ReadOnly Property ContadorDeFases As Integer
+        Get
+            Return Contar("ProcesoHistorico", "Fecha", False)
+        End Get
+    End Property
+
+    Public ReadOnly Property ContadorDeFasesSinLeer As Integer
+        Get
+            Return Contar("ProcesoHistorico", "Fecha", True)
+        End Get
+    End Property
+#End Region
 
 
     ''' <summary>Ends the request's use of the object: its connection is closed (ReabrirBD_ opens it again).</summary>

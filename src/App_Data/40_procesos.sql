@@ -105,6 +105,7 @@ INSERT INTO MacroAgenda (Id, IdActividad, IdCliente, IdProyecto, Modo, Asunto) V
 
 -- The seed process (agenda 1005): ana's vacation request, in its first phase.
 UPDATE Proceso SET FechaFase = '2024-03-06 12:00:00', FechaCaducidad = '2099-12-31 00:00:00' WHERE IdAgenda = 1005;
+UPDATE Agenda SET IdProyecto = 2 WHERE Id = 1005;
 INSERT INTO ProcesoContrato (IdAgenda, ContratoId) VALUES (1005, 2);
 INSERT INTO ProcesoDatos (Id, Desde, Hasta, Motivo) VALUES (1005, '01/08/2024', '15/08/2024', 'Vacaciones de verano');
 UPDATE Agenda SET FechaActualizacion = FNew;

@@ -170,11 +170,14 @@ Namespace _Apunte
             Return pParticipantes
         End Function
 
-        ''' <summary>The current user's participant row; Nothing when the user takes no part.</summary>
+        ''' <summary>
+        ''' The current user's participant row; Nothing when the user takes no part. A
+        ''' super-administrator, who sees every item, gets a row of their own that is not stored.
+        ''' </summary>
         Public ReadOnly Property ParticipanteActual As cAgendaTrabajo
             Get
                 Dim Clave As String = CStr(pCom.MiContratoId)
-                If Not Participantes(False).Contains(Clave) Then Return Nothing
+                If Not Participantes(False).Contains(Clave) Then Return If(pCom.SUPERADMINISTRADOR, New cAgendaTrabajo(pCom) With {.IdAgenda = IdAgenda, .ContratoId = pCom.MiContratoId}, Nothing)
                 Return TryCast(Participantes(False)(Clave), cAgendaTrabajo)
             End Get
         End Property

@@ -46,7 +46,11 @@ Namespace _Apunte
         ''' <summary>A height that fits the fields (px).</summary>
         Public ReadOnly Property Altoform_ As Integer
             Get
-                Return 40 * (pFormulario.CamposFormulario.Count + If(MostrarTitulo, 1, 0))
+                Dim Alto As Integer = If(MostrarTitulo, 40, 0)
+                For Each Campo As cCatalogProcesoCampo In pFormulario.CamposFormulario
+                    Alto += If(Campo.Tipo = cCatalogProcesoCampo.eTipoCampo.TextoLargo, 110, 46)
+                Next
+                Return Alto
             End Get
         End Property
 

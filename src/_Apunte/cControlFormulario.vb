@@ -63,7 +63,8 @@ Namespace _Apunte
                 Texto.InnerHtml = HttpUtility.HtmlEncode(Campo.Valor).Replace(vbCrLf, "<br/>").Replace(vbLf, "<br/>")
                 Return Texto
             End If
-            Dim Caja As New TextBox With {.ID = IdCampo(Campo), .Text = Campo.Valor, .CssClass = "form-control"}
+            Dim Caja As TextBox = If(Campo.Tipo = cCatalogProcesoCampo.eTipoCampo.TextoLargo, New cCajaTextoLargo, New TextBox)
+            Caja.ID = IdCampo(Campo) : Caja.Text = Campo.Valor : Caja.CssClass = "form-control"
             If Campo.Tipo = cCatalogProcesoCampo.eTipoCampo.TextoLargo Then Caja.TextMode = TextBoxMode.MultiLine : Caja.Rows = 4
             If AlCambiar IsNot Nothing Then Caja.Attributes("onchange") = AlCambiar
             Return Caja
@@ -113,6 +114,22 @@ Namespace _Apunte
             If RecargarDatos Then pFormulario.CargarDatosDelformularioXId(pFormulario.IdRegistroDatos, False, False, False)
             If LimpiarTocado AndAlso pTocado IsNot Nothing Then pTocado.Value = String.Empty
             ConstruirCampos()
+        End Sub
+    End Class
+End Namespace
+
+Namespace _Apunte
+    ''' <summary>
+    ''' A multi-line text box that renders on its own: a page's HtmlTable indents what it holds,
+    ''' and that indentation would go into the text area's value.
+    ''' </summary>
+    Public Class cCajaTextoLargo
+        Inherits TextBox
+
+        Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
+            Dim Texto As New IO.StringWriter
+            MyBase.Render(New HtmlTextWriter(Texto, String.Empty))
+            writer.Write(Texto.ToString)
         End Sub
     End Class
 End Namespace

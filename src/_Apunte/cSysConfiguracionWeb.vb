@@ -3,6 +3,13 @@ Namespace _Apunte
     ''' <summary>The layout settings of the process page, read from Configuracion.</summary>
     Public Class cSysConfiguracionWeb
 
+        ''' <summary>A setting's value as a member of its enum (by name, ignoring case); Defecto when it is none.</summary>
+        Private Shared Function Str2Enum(Of T As Structure)(ByVal Valor As String, ByVal Defecto As T) As T
+            Dim e As T
+            If [Enum].TryParse(Of T)(If(Valor, String.Empty).Trim, True, e) Then Return e
+            Return Defecto
+        End Function
+
         ''' <summary>Where the section tabs go (CONFIG_PROCESO_SECCIONES_POSICION).</summary>
         Public Class PosicionSecciones
             Public Enum ePosicionSecciones
@@ -15,9 +22,7 @@ Namespace _Apunte
             End Enum
 
             Public Shared Function Str2ePosicionSecciones(ByVal Valor As String) As ePosicionSecciones
-                Dim e As ePosicionSecciones
-                If [Enum].TryParse(Of ePosicionSecciones)(If(Valor, String.Empty).Trim, True, e) Then Return e
-                Return ePosicionSecciones.Arriba
+                Return Str2Enum(Valor, ePosicionSecciones.Arriba)
             End Function
 
             Public Shared Function PosicionConfig(ByVal Com As cComunArea) As ePosicionSecciones
@@ -35,9 +40,7 @@ Namespace _Apunte
             End Enum
 
             Public Shared Function Str2ePosicionBifurcaciones(ByVal Valor As String) As ePosicionBifurcaciones
-                Dim e As ePosicionBifurcaciones
-                If [Enum].TryParse(Of ePosicionBifurcaciones)(If(Valor, String.Empty).Trim, True, e) Then Return e
-                Return ePosicionBifurcaciones.Arriba
+                Return Str2Enum(Valor, ePosicionBifurcaciones.Arriba)
             End Function
         End Class
 
@@ -49,9 +52,7 @@ Namespace _Apunte
             End Enum
 
             Public Shared Function Str2ePosicionAcciones(ByVal Valor As String) As PosicionAcciones
-                Dim e As PosicionAcciones
-                If [Enum].TryParse(Of PosicionAcciones)(If(Valor, String.Empty).Trim, True, e) Then Return e
-                Return PosicionAcciones.Arriba
+                Return Str2Enum(Valor, PosicionAcciones.Arriba)
             End Function
         End Class
 
@@ -63,9 +64,7 @@ Namespace _Apunte
             End Enum
 
             Public Shared Function Str2eMododoDePresentacionAgenda(ByVal Valor As String) As eMododoDePresentacionAgenda
-                Dim e As eMododoDePresentacionAgenda
-                If [Enum].TryParse(Of eMododoDePresentacionAgenda)(If(Valor, String.Empty).Trim, True, e) Then Return e
-                Return eMododoDePresentacionAgenda.Normal
+                Return Str2Enum(Valor, eMododoDePresentacionAgenda.Normal)
             End Function
         End Class
     End Class

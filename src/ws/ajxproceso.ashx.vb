@@ -23,6 +23,14 @@ Public Class ajxproceso
             Select Case Contexto.Request.QueryString("m")
                 Case "autocompleteUiProyectList"
                     Resultado = Json.Serialize(ProyectosXTexto(Aux.pb_Com, CStr(Datos("query"))))
+                Case "autocompleteProyecto_Select"
+                    Dim P As cProyecto = cProyecto.LoadXId(Aux.pb_Com, CStr(Datos("value")))
+                    If P Is Nothing Then
+                        Resultado = Aux.pb_Com.GetWord("¬Valor no encontrado", Nothing)
+                    Else
+                        Aux.pAgenda.IdProyecto = P.Id : Aux.pAgenda.IdCliente = P.IdCliente
+                        Resultado = String.Empty
+                    End If
                 Case Else
                     Contexto.Response.StatusCode = 404 : Exit Sub
             End Select

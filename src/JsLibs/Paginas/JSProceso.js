@@ -288,9 +288,12 @@ function autocompleteUiProyectList(texto, formulario, idCliente, sesion, campo) 
         { query: texto, formulario: formulario, id: String(idCliente), identif: sesion, campo: campo }, '[]');
 }
 
-// Projects: the project picked goes to DropDownListProyecto (read by the save) and its name to the
-// box and to TxtListClienteAux (which the box falls back to).
-function autocompleteProyecto_Select(valor, etiqueta) {
+// Projects: the project picked is set on the item kept by the server (the page fills the project
+// field from it on every request); its name goes to the box and to TxtListClienteAux (which the
+// box falls back to). value is '' or the error.
+function autocompleteProyecto_Select(valor, etiqueta, formulario, id, sesion, campo) {
+    var r = WFProceso_MetodoPagina('autocompleteProyecto_Select', { value: String(valor), identif: sesion }, '');
+    if (r.error) return { value: 'Error ' + r.error.status + ' ' + r.error.statusText };
     $('#DropDownListProyecto').val(valor);
     $('#TxtListClienteAux').val(etiqueta);
     $('#TxtListCliente').val(etiqueta);

@@ -1,0 +1,207 @@
+''' <summary>J8–J10: the activity / process page opens, creates and saves items, and the rules they rest on.</summary>
+<Collection("site")>
+Public Class ProcesoTests
+    Private ReadOnly Site As SiteFixture
+
+    Public Sub New(fixture As SiteFixture)
+        Site = fixture
+    End Sub
+
+    Private Shared Function Campo(html As String, id As String) As String
+        Dim m = Regex.Match(html, "<input\b[^>]*\bid=""" & id & """[^>]*>")
+        Return If(m.Success, SiteFixture.Attributes(m.Value)("value"), Nothing)
+    End Function
+
+    ''' <summary>Picks a project for the page's unsaved item as the autocomplete does.</summary>
+    Private Shared Sub ElegirProyecto(http As HttpClient, sesion As String, proyecto As String)
+        Dim r = http.PostAsync("ws/ajxproceso.ashx?m=autocompleteProyecto_Select",
+                               New StringContent("{""identif"":""" & sesion & """,""value"":""" & proyecto & """}", Encoding.UTF8, "application/json")).Result
+        Assert.Equal("{""d"":""""}", r.Content.ReadAsStringAsync().Result)
+    End Sub
+
+    Private Function Guardar(http As HttpClient, url As String, html As String, campos As Dictionary(Of String, String), Optional boton As String = "guardar") As (Status As Integer, Html As String, Location As String)
+        Return Site.PostBack(http, url, html, campos, boton)
+    End Function
+
+    ''' <summary>Creates an item through the page (Id=0&amp;TA=..) with a project; returns its page's URL.</summary>
+    Private Function Crear(http As HttpClient, url As String, campos As Dictionary(Of String, String)) As String
+        Dim page = Site.GetPage(http, url)
+        ElegirProyecto(http, "WFProceso0", "1")
+        Dim r = Guardar(http, url, page.Html, campos)
+        Assert.Equal(302, r.Status)
+        Return r.Location.Substring(r.Location.LastIndexOf("WFProceso.aspx", StringComparison.Ordinal))
+    End Function
+
+    ''' <summary>Puts the seed meeting back as the activity list's tests expect it (a save moves its last action to today).</summary>
+    Private Sub Restaurar1002()
+        Site.DbScalar("UPDATE Agenda SET Fecha = '2024-03-05 11:30:00', Asunto = 'Reunión de seguimiento de flota', FUltAcc = '202403051130' WHERE Id = 1002")
+    End Sub
+
+    <Fact>
+    Public Sub AParticipantOpensTheProcessInItsPhaseWithTheFormEditableAndItIsMarkedSeen()
+        Site.DbScalar("UPDATE AgendaTrabajo SET Visto = 0 WHERE IdAgenda = 1005")
+        Using http = Site.Client("ana")
+            Dim page = Site.GetPage(http, "WFProceso.aspx?Id=1005&navigate=1")
+            Assert.Equal(200, page.Status)
+            Assert.Contains("Vacaciones de verano: Solicitud de vacaciones/Petición", page.Html)
+            Assert.Equal("06/03/2024", Campo(page.Html, "TFecha"))
+            Assert.Equal("Vacaciones de verano", Campo(page.Html, "TAsunto"))
+            Assert.Equal("01/08/2024", Campo(page.Html, "CF_vacaciones_peticion_Campo_desde"))
+            Assert.Contains(">Enviar a aprobaci&#243;n<", page.Html)
+            Assert.Matches("<span>Participantes</span><span class="" contador[^""]*"">1<", page.Html)
+        End Using
+        Assert.Equal(1L, CLng(Site.DbScalar("SELECT Visto FROM AgendaTrabajo WHERE IdAgenda = 1005 AND ContratoId = 2")))
+        Assert.True(CLng(Site.DbScalar("SELECT count(*) FROM Auditoria WHERE Objeto = 'Proceso' AND IdObjeto = '1005' AND Accion = 4")) > 0)
+    End Sub
+
+    <Fact>
+    Public Sub DateAndTimeShowInEachUsersTimeZone()
+        Try
+            Using ana = Site.Client("ana"), luis = Site.Client("luis")
+                Dim enMadrid = Site.GetPage(ana, "WFProceso.aspx?Id=1002&navigate=1").Html
+                Dim enMexico = Site.GetPage(luis, "WFProceso.aspx?Id=1002&navigate=1").Html
+                Assert.Equal("11:30", Campo(enMadrid, "THoraHM"))
+                Assert.Equal("04:30", Campo(enMexico, "THoraHM"))
+                Assert.Equal("01:30", Campo(enMexico, "TDurEstimadaHM"))
+                ' Saved from Mexico, the time is stored back in the system's zone.
+                Dim r = Guardar(luis, "WFProceso.aspx?Id=1002&navigate=1", enMexico, New Dictionary(Of String, String) From {{"THoraHM", "05:00"}})
+                Assert.Equal(302, r.Status)
+            End Using
+            Assert.Equal("2024-03-05 12:00:00", CStr(Site.DbScalar("SELECT Fecha FROM Agenda WHERE Id = 1002")))
+        Finally
+            Restaurar1002()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WhoMayOpenAnItemFollowsParticipationAndTheIncorporateSetting()
+        Using luis = Site.Client("luis"), admin = Site.Client("admin")
+            ' never: a user who takes no part is sent away with the message.
+            Dim r = Site.GetPage(luis, "WFProceso.aspx?Id=1005&navigate=1")
+            Assert.Equal(302, r.Status)
+            Assert.Contains("no se encuentra o está deshabilitado", Site.GetPage(luis, "WFInicioform.aspx").Html)
+            ' The super-administrator opens any item without being added.
+            Assert.Equal(200, Site.GetPage(admin, "WFProceso.aspx?Id=1005&navigate=1").Status)
+            Assert.Equal(0L, CLng(Site.DbScalar("SELECT count(*) FROM AgendaTrabajo WHERE IdAgenda = 1005 AND ContratoId = 1")))
+            ' ask: the user is added, and sees the form of a phase that someone else holds read-only.
+            Site.DbScalar("UPDATE Configuracion SET Valor2 = 'ask' WHERE Clave = 'CONFIG_AGENDA_INCORPORAR_A_AGENDA'")
+            Try
+                Dim page = Site.GetPage(luis, "WFProceso.aspx?Id=1005&navigate=1")
+                Assert.Equal(200, page.Status)
+                Assert.Null(Campo(page.Html, "CF_vacaciones_peticion_Campo_desde"))
+                Assert.Contains("id=""CF_vacaciones_peticion_Campo_desde"">01/08/2024<", page.Html)
+            Finally
+                Site.DbScalar("UPDATE Configuracion SET Valor2 = 'never' WHERE Clave = 'CONFIG_AGENDA_INCORPORAR_A_AGENDA'")
+            End Try
+            Assert.Equal(1L, CLng(Site.DbScalar("SELECT count(*) FROM AgendaTrabajo WHERE IdAgenda = 1005 AND ContratoId = 3")))
+        End Using
+        Site.DbScalar("DELETE FROM AgendaTrabajo WHERE IdAgenda = 1005 AND ContratoId = 3")
+    End Sub
+
+    <Fact>
+    Public Sub ANewSendingIsStoredOnlyByItsFirstSaveWhichOpensItsId()
+        Dim antes = CLng(Site.DbScalar("SELECT count(*) FROM Agenda"))
+        Using http = Site.Client("ana")
+            Dim url = "WFProceso.aspx?Id=0&TA=2&navigate=1"
+            Dim page = Site.GetPage(http, url)
+            Assert.Equal(200, page.Status)
+            Assert.Equal(antes, CLng(Site.DbScalar("SELECT count(*) FROM Agenda")))
+            ' A sending needs a project.
+            Dim sinProyecto = Guardar(http, url, page.Html, New Dictionary(Of String, String) From {{"TAsunto", "Envío de muestras"}})
+            Assert.Contains("Es necesario seleccionar un proyecto", sinProyecto.Html)
+            ElegirProyecto(http, "WFProceso0", "2")
+            Dim r = Guardar(http, url, sinProyecto.Html, New Dictionary(Of String, String) From {{"TAsunto", "Envío de muestras"}, {"CF_agenda_datos$Campo_descripcion", "Tres cajas"}})
+            Assert.Equal(302, r.Status)
+            Dim id = Regex.Match(r.Location, "WFProceso\.aspx\?Id=(\d+)&navigate=1$").Groups(1).Value
+            Assert.Equal("Envío de muestras|Tres cajas|2|2", CStr(Site.DbScalar("SELECT Asunto || '|' || Descripcion || '|' || IdProyecto || '|' || IdCreador FROM Agenda WHERE Tipo = 2 AND Id = " & id)))
+            Assert.Equal(1L, CLng(Site.DbScalar("SELECT count(*) FROM AgendaTrabajo WHERE ContratoId = 2 AND IdAgenda = " & id)))
+            Dim abierto = Site.GetPage(http, r.Location)
+            Assert.Equal("Envío de muestras", Campo(abierto.Html, "TAsunto"))
+            Assert.Contains("Se han guardado los datos", abierto.Html)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ANewProcessStartsInItsFirstPhaseWithItsFormDataAndAMacroPresetsANewItem()
+        Using http = Site.Client("ana")
+            Dim macro = Site.GetPage(http, "WFProceso.aspx?Id=0&TA=2&macro=1&navigate=1")
+            Assert.Equal("Envío de documentación a Talleres Norte", Campo(macro.Html, "TAsunto"))
+            Assert.Equal("Talleres Norte - Renovación de flota", Campo(macro.Html, "TxtListCliente"))
+            Dim url = "WFProceso.aspx?Id=0&TA=5&TP=1&navigate=1"
+            Dim page = Site.GetPage(http, url)
+            Assert.Contains("Solicitud de vacaciones/Petición", page.Html)
+            ElegirProyecto(http, "WFProceso0", "1")
+            Dim r = Guardar(http, url, page.Html, New Dictionary(Of String, String) From {{"TAsunto", "Puente de mayo"}, {"CF_vacaciones_peticion$Campo_desde", "01/05/2025"}})
+            Assert.Equal(302, r.Status)
+            Dim id = Regex.Match(r.Location, "Id=(\d+)").Groups(1).Value
+            Assert.Equal("1|1", CStr(Site.DbScalar("SELECT CatalogProcesoId || '|' || CatalogFaseId FROM Proceso WHERE IdAgenda = " & id)))
+            Assert.Equal("01/05/2025", CStr(Site.DbScalar("SELECT Desde FROM ProcesoDatos WHERE Id = " & id)))
+            Assert.Equal(2L, CLng(Site.DbScalar("SELECT ContratoId FROM ProcesoContrato WHERE IdAgenda = " & id)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SavingWritesTheHeaderAndThePhaseFormAndRefreshDiscardsChanges()
+        Using http = Site.Client("ana")
+            Dim url = Crear(http, "WFProceso.aspx?Id=0&TA=5&TP=1&navigate=1", New Dictionary(Of String, String) From {{"TAsunto", "Semana santa"}})
+            Dim id = Regex.Match(url, "Id=(\d+)").Groups(1).Value
+            Dim page = Site.GetPage(http, url)
+            Dim refresco = Guardar(http, url, page.Html, New Dictionary(Of String, String) From {{"TAsunto", "No se guarda"}}, "refrescar")
+            Assert.Equal(302, refresco.Status)
+            Assert.Equal("Semana santa", CStr(Site.DbScalar("SELECT Asunto FROM Agenda WHERE Id = " & id)))
+            page = Site.GetPage(http, url)
+            Dim r = Guardar(http, url, page.Html, New Dictionary(Of String, String) From {{"TAsunto", "Semana santa en familia"}, {"CF_vacaciones_peticion$Campo_motivo", "Familia"}})
+            Assert.Equal(302, r.Status)
+            Dim abierto = Site.GetPage(http, url)
+            Assert.Equal("Semana santa en familia", Campo(abierto.Html, "TAsunto"))
+            Assert.Matches(">\s*Familia</textarea>", abierto.Html)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ASaveOverAnotherUsersNewerSaveIsRefusedWithTheConcurrentChangeMessage()
+        Using ana = Site.Client("ana"), luis = Site.Client("luis")
+            Dim url = "WFProceso.aspx?Id=1002&navigate=1"
+            Dim deLuis = Site.GetPage(luis, url)
+            Threading.Thread.Sleep(1100)
+            Dim deAna = Site.GetPage(ana, url)
+            Assert.Equal(302, Guardar(ana, url, deAna.Html, New Dictionary(Of String, String) From {{"TAsunto", "Cambio de Ana"}}).Status)
+            Dim r = Guardar(luis, url, deLuis.Html, New Dictionary(Of String, String) From {{"TAsunto", "Cambio de Luis"}})
+            Assert.Equal(302, r.Status)
+            Assert.Contains("modificados simultáneamente", Site.GetPage(luis, r.Location).Html)
+        End Using
+        Assert.Equal("Cambio de Ana", CStr(Site.DbScalar("SELECT Asunto FROM Agenda WHERE Id = 1002")))
+        Restaurar1002()
+    End Sub
+
+    <Fact>
+    Public Sub OnlyTheCreatorOrTheSuperAdministratorMayDeleteAndDeletingLeavesWithAMessage()
+        Using ana = Site.Client("ana")
+            Assert.DoesNotContain("name=""suprimir""", Site.GetPage(ana, "WFProceso.aspx?Id=1002&navigate=1").Html)
+            Dim url = Crear(ana, "WFProceso.aspx?Id=0&TA=2&navigate=1", New Dictionary(Of String, String) From {{"TAsunto", "Para borrar"}})
+            Dim id = Regex.Match(url, "Id=(\d+)").Groups(1).Value
+            Dim page = Site.GetPage(ana, url)
+            Dim r = Guardar(ana, url, page.Html, Nothing, "suprimir")
+            Assert.Equal(302, r.Status)
+            Assert.Contains("La actividad ha sido eliminada", Site.GetPage(ana, "WFInicioform.aspx").Html)
+            Assert.Equal(0L, CLng(Site.DbScalar("SELECT count(*) FROM Agenda WHERE Id = " & id)))
+            Assert.Equal(0L, CLng(Site.DbScalar("SELECT count(*) FROM AgendaTrabajo WHERE IdAgenda = " & id)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SaveAndLeaveAndCancelGoBackToThePageVisitedBefore()
+        Using ana = Site.Client("ana")
+            Site.GetPage(ana, "WFInicioform.aspx?id=1&value=1")
+            Dim url = Crear(ana, "WFProceso.aspx?Id=0&TA=2&navigate=1", New Dictionary(Of String, String) From {{"TAsunto", "Para salir"}})
+            Dim page = Site.GetPage(ana, url)
+            Dim r = Guardar(ana, url, page.Html, New Dictionary(Of String, String) From {{"TAsunto", "Guardado al salir"}}, "guardarSalir")
+            Assert.Equal(302, r.Status)
+            Assert.EndsWith("WFInicioform.aspx?id=1&value=1", r.Location)
+            page = Site.GetPage(ana, url)
+            Dim cancelar = Site.PostBack(ana, url, page.Html, New Dictionary(Of String, String) From {{"TAsunto", "No se guarda"}, {"WFProceso_ImageButtonCabecera_Cancelar.x", "1"}, {"WFProceso_ImageButtonCabecera_Cancelar.y", "1"}}, Nothing)
+            Assert.EndsWith("WFInicioform.aspx?id=1&value=1", cancelar.Location)
+        End Using
+        Assert.Equal(1L, CLng(Site.DbScalar("SELECT count(*) FROM Agenda WHERE Asunto = 'Guardado al salir'")))
+    End Sub
+End Class
