@@ -284,7 +284,7 @@ Partial Public Class WFProceso
         End Try
     End Sub
     Protected Sub RadioButtonCambiarFormulario_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim mIdCtrl As String = CType(sender, WebControls.Button).ID.Replace("BTN_BIFURCACION_CAMBIARFORMULARIO_", "")
+        Dim mIdCtrl As String = CType(sender, WebControls.Button).ID.Replace("BTN_BIFURCACION_CAMBIARFORMULARIO_POST_", "").Replace("BTN_BIFURCACION_CAMBIARFORMULARIO_", "")
 
         Dim mIdCtrlHiddenValue As String = "BTN_BIFURCACION_CAMBIARFORMULARIO_HIDDEN_" & mIdCtrl
 

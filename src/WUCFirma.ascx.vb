@@ -37,9 +37,11 @@ Public Class WUCFirma
 
     Public Sub ExpandirVistaModal()
         DivVentana.Style("display") = "block"
+        WUCResponder.CapaModal(Me, True)
     End Sub
 
     Private Sub ButtonFirmado_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonFirmado.Click
+        WUCResponder.CapaModal(Me, False)
         If Metodo_Guardar IsNot Nothing Then Metodo_Guardar(sender, New ImageClickEventArgs(0, 0))
     End Sub
 End Class

@@ -4,6 +4,7 @@
     <div class="panel-body">
         <textarea id="TxtRespuesta" runat="server" class="form-control" rows="5"></textarea>
         <asp:Button ID="ButtonAceptarRespuesta" runat="server" />
-        <span id="SpanCancelar" runat="server" onclick="$(this).closest('.PWResponder').hide();"><img id="ImgCancelar" runat="server" alt="" /></span>
+        <span id="SpanCancelar" runat="server" onclick="$(this).next().click();"><img id="ImgCancelar" runat="server" alt="" /></span>
+        <asp:Button ID="ButtonCancelarRespuesta" runat="server" style="display:none" />
     </div>
 </div>

@@ -12,6 +12,7 @@ Public Class WUCResponder
     Protected WithEvents TxtRespuesta As HtmlTextArea
     Protected WithEvents ButtonAceptarRespuesta As Button
     Protected WithEvents SpanCancelar As HtmlGenericControl
+    Protected WithEvents ButtonCancelarRespuesta As Button
     Protected WithEvents ImgCancelar As HtmlImage
 
     Public Pag_ As Page
@@ -35,6 +36,7 @@ Public Class WUCResponder
     Public WriteOnly Property TxtCancelar As String
         Set(ByVal Valor As String)
             SpanCancelar.Attributes("title") = Valor
+            ButtonCancelarRespuesta.Text = Valor
         End Set
     End Property
 
@@ -64,9 +66,29 @@ Public Class WUCResponder
     ''' <summary>Opens the dialog.</summary>
     Public Sub ExpandirVistaModal()
         DivVentana.Style("display") = "block"
+        CapaModal(Me, True)
+    End Sub
+
+    ''' <summary>
+    ''' Opens or closes the page's layer that holds the control (its parent): the page keeps its
+    ''' open layers as a stack of ids in Hidden_IndicativoModal and shows the top one.
+    ''' </summary>
+    Friend Shared Sub CapaModal(ByVal Control As Control, ByVal Abrir As Boolean)
+        Dim Indicativo As HtmlInputHidden = TryCast(Control.Page.FindControl("Hidden_IndicativoModal"), HtmlInputHidden)
+        If Indicativo Is Nothing Then Exit Sub
+        Dim Pila As New cStringStack(Indicativo.Value)
+        Dim Capa As String = Control.Parent.ID
+        If Abrir AndAlso Pila.Peek.Value <> Capa Then Pila.Push(New cStringStackItem(Capa))
+        If Not Abrir AndAlso Pila.Peek.Value = Capa Then Pila.Pop()
+        Indicativo.Value = Pila.ToString
+    End Sub
+
+    Private Sub ButtonCancelarRespuesta_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonCancelarRespuesta.Click
+        CapaModal(Me, False)
     End Sub
 
     Private Sub ButtonAceptarRespuesta_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonAceptarRespuesta.Click
+        CapaModal(Me, False)
         Dim Args As New ImageClickEventArgs(0, 0)
         If GuardarAlAceptar AndAlso Metodo_Guardar IsNot Nothing Then Metodo_Guardar(sender, Args)
         If Metodo_ActualizarRespuestas IsNot Nothing Then Metodo_ActualizarRespuestas(sender, Args)

@@ -44,10 +44,16 @@ Public Module cUtilMisc
         Dim Estilo As HtmlLink = TryCast(Pagina.FindControl("MyStylesheet"), HtmlLink)
         If Not Estilo Is Nothing Then Estilo.Href = Pagina.ResolveUrl("~/Estilos/Estilos.css") : Estilo.Attributes("rel") = "stylesheet"
         Dim Cs As ClientScriptManager = Pagina.ClientScript
-        Cs.RegisterClientScriptInclude(GetType(cComunArea), "jquery", Pagina.ResolveUrl("~/JsLibs/jquery/jquery.min.js"))
-        ' Before Bootstrap, so that Bootstrap's tooltip and button stay in place (autocomplete, date picker).
-        Cs.RegisterClientScriptInclude(GetType(cComunArea), "jqueryui", Pagina.ResolveUrl("~/JsLibs/jquery-ui/jquery-ui.min.js"))
-        Cs.RegisterClientScriptInclude(GetType(cComunArea), "bootstrap", Pagina.ResolveUrl("~/JsLibs/bootstrap/js/bootstrap.min.js"))
+        ' jQuery UI before Bootstrap, so that Bootstrap's tooltip and button stay in place (autocomplete,
+        ' date picker). In the head when there is one, so that the scripts a page adds there find them.
+        Dim Librerias() As String = {"~/JsLibs/jquery/jquery.min.js", "~/JsLibs/jquery-ui/jquery-ui.min.js", "~/JsLibs/bootstrap/js/bootstrap.min.js"}
+        For i As Integer = 0 To Librerias.Length - 1
+            If Pagina.Header Is Nothing Then
+                Cs.RegisterClientScriptInclude(GetType(cComunArea), Librerias(i), Pagina.ResolveUrl(Librerias(i)))
+            Else
+                Pagina.Header.Controls.AddAt(i, fAux_HeaderScript(Pagina.ResolveUrl(Librerias(i)), Pagina.Session.SessionID))
+            End If
+        Next
         If Not Pagina.Header Is Nothing Then
             Dim Bootstrap As New HtmlLink With {.Href = Pagina.ResolveUrl("~/JsLibs/bootstrap/css/bootstrap.min.css")}
             Bootstrap.Attributes("rel") = "stylesheet"

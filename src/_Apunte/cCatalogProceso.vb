@@ -200,6 +200,9 @@ Namespace _Apunte
         Public FormularioSoloLectura As Boolean = False
         ''' <summary>The branch's action: SQL run with @p0 = the item's id; the rows it returns (TipoFuncion, Valor) are its result functions.</summary>
         Public Accion As String = String.Empty
+        ''' <summary>The branch's validation: the column of the item's record that must hold a value, and the message when it does not.</summary>
+        Public ValidarCampo As String = String.Empty
+        Public ValidarMensaje As String = String.Empty
         Private pCatalogProceso As cCatalogProceso
         Private pFaseDestino As cCatalogProcesoFase
 
@@ -228,6 +231,8 @@ Namespace _Apunte
             NombreFormulario = s.Campo("Formulario") & ""
             FormularioSoloLectura = s.CampoNumSiExiste("FormularioSoloLectura") <> 0
             Accion = s.Campo("Accion") & ""
+            ValidarCampo = s.Campo("ValidarCampo") & ""
+            ValidarMensaje = s.Campo("ValidarMensaje") & ""
             Return True
         End Function
 
@@ -263,9 +268,15 @@ Namespace _Apunte
             Return pFaseDestino
         End Function
 
-        ''' <summary>Checks the answer against the form; "" when it is valid, else the message.</summary>
+        ''' <summary>
+        ''' Checks the answer against the form's record as stored (the rules that ran before may have
+        ''' written it): "" when ValidarCampo holds a value, else ValidarMensaje.
+        ''' </summary>
         Public Function ValidarRespuesta(ByVal Formulario As cCatalogFormulario) As String
-            Return String.Empty
+            If cUtilCadena.IsNull(ValidarCampo) OrElse Formulario Is Nothing OrElse Formulario.CamposFormulario.Count = 0 Then Return String.Empty
+            Dim Tabla As String = CType(Formulario.CamposFormulario(1), cCatalogProcesoCampo).Tabla
+            Dim Valor As Object = pCatalogProceso.pCom.BaseDatos.Escalar("SELECT " & ValidarCampo & " FROM " & Tabla & " WHERE Id = @p0", Formulario.IdRegistroDatos)
+            Return If(Valor Is Nothing OrElse IsDBNull(Valor) OrElse cUtilCadena.IsNull(Valor), ValidarMensaje, String.Empty)
         End Function
 
         ''' <summary>The documents the user must sign before advancing (none when empty).</summary>
@@ -298,10 +309,11 @@ Namespace _Apunte
     <Serializable()> Public Class cCatalogFormulario_Proceso
         Inherits cCatalogFormulario
 
-        ''' <summary>A form known by name only (header loaded).</summary>
+        ''' <summary>A form known by its header (name and title).</summary>
         Public Sub New(ByVal Com As cComunArea, ByVal aNombre As String)
             MyBase.New(Com)
             Nombre = aNombre
+            Titulo = Com.BaseDatos.Escalar("SELECT Titulo FROM Formulario WHERE Nombre = @p0", aNombre) & ""
             EstadoDecarga = eEstadoDeCargaDelFormulario.CabeceraCargada
         End Sub
 

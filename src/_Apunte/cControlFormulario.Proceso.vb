@@ -61,9 +61,15 @@ Namespace _Apunte
         End Property
 
         ''' <summary>Draws the form, read-only or editable.</summary>
+        ''' <summary>Draws the form, read-only or editable, with the branch's form over it when one was opened.</summary>
         Public Sub ConstruirControl(ByVal aSoloLectura As Boolean, ByVal Reservado As Integer, ByVal Reservado2 As Integer, ByVal HaCambiadoElFormulario As Boolean, ByVal Reservado3 As Boolean)
             SoloLectura = aSoloLectura
             ConstruirCampos()
+            ControlParaCrearFormulariosModales = Nothing
+            Dim Bifurcacion As cCatalogProcesoRespuesta = pFormulario.FormularioAsociado_Bifurcacion
+            If pFormulario.FormularioAsociado IsNot Nothing AndAlso Bifurcacion IsNot Nothing Then
+                ConstruirFormularioModal(pFormulario.FormularioAsociado.Nombre, pFormulario.IdRegistroDatos, Bifurcacion.FormularioSoloLectura, True, Nothing, True, String.Empty, String.Empty)
+            End If
         End Sub
 
         ''' <summary>Whether the values can be saved; Mensaje tells why not.</summary>
@@ -89,7 +95,7 @@ Namespace _Apunte
             Dim Modal As cControlCampoConFormularioModal = TryCast(Contenedor, cControlCampoConFormularioModal)
             If Modal Is Nothing Then
                 Modal = If(pFormulario.FormularioAsociado_Bifurcacion Is Nothing, New cControlCampoConFormularioModal, New cControlFormularioAsociado_Bifurcacion)
-                Modal.ID = "MF_" & ID
+                Modal.ID = "MF_" & Me.ID
                 Controls.Add(Modal)
                 ControlParaCrearFormulariosModales = Modal
             End If
@@ -101,6 +107,14 @@ Namespace _Apunte
             Modal.MiControlFormularioModal.MostrarTitulo = True
             Modal.Controls.Add(Modal.MiControlFormularioModal)
             Modal.MiControlFormularioModal.ConstruirControl(aSoloLectura, 0, 0, True, False)
+            Dim Bifurcacion As cCatalogProcesoRespuesta = pFormulario.FormularioAsociado_Bifurcacion
+            If Bifurcacion IsNot Nothing Then
+                ' Accepting the branch's form advances through the branch (its hidden button, RadioButtonAvanzarDesdeFormularioDeFase_Click).
+                Dim Aceptar As New HtmlInputButton With {.Value = pFormulario.MiCom.GetWord("¬Aceptar", Nothing)}
+                Aceptar.Attributes("class") = "btn btn-default PWButton"
+                Aceptar.Attributes("onclick") = "$('#INFO_BIFURCACION_ID').val('" & Bifurcacion.Id & "'); $('#BTN_BIFURCACION_CAMBIARFORMULARIO_POST_" & Bifurcacion.Id & "').click();"
+                Modal.Controls.Add(Aceptar)
+            End If
             Modal.Style("display") = "block"
         End Sub
     End Class
@@ -117,9 +131,12 @@ Namespace _Apunte
             Attributes("class") = "PWFormularioModal"
         End Sub
 
+        ''' <summary>Closes the layer: the form under it forgets the form it showed.</summary>
         Public Sub CerrarModal()
             Style("display") = "none"
             MiControlFormularioModal = Nothing
+            Dim Principal As cControlFormulario = TryCast(Parent, cControlFormulario)
+            If Principal IsNot Nothing Then Principal.pFormulario.FormularioAsociado = Nothing : Principal.pFormulario.FormularioAsociado_Bifurcacion = Nothing
         End Sub
     End Class
 

@@ -112,8 +112,10 @@ Namespace _Apunte
             pBifurcacionEnCurso = Bifurcacion
         End Sub
 
-        ''' <summary>Runs the rules of the branch in course that belong to a moment.</summary>
+        ''' <summary>Runs the rules of the branch in course that belong to a moment (values set by earlier moments are seen by later ones).</summary>
         Public Sub EjecutarReglasXMomento(ByVal Momento As cRegla.eMomentoDeEjecucion)
+            If pBifurcacionEnCurso Is Nothing Then Exit Sub
+            cRegla.EjecutarReglas(pCom, CatalogProcesoId, pBifurcacionEnCurso.Id, Momento, AgendaId)
         End Sub
 
         ''' <summary>
@@ -124,6 +126,8 @@ Namespace _Apunte
                                        ByVal EjecutarLaAccion As Boolean, ByVal Reservado As Boolean, ByRef Mensaje As String, ByRef ModificaFecha As Boolean, ByRef InvalidarFaseActual As Boolean) As Boolean
             Dim Bd As cbasedatos = pCom.BaseDatos
             Dim Destino As cCatalogProcesoFase = Bifurcacion.CatalogFaseDestino(False)
+            pBifurcacionEnCurso = Bifurcacion
+            EjecutarReglasXMomento(cRegla.eMomentoDeEjecucion.RolesSiguienteFase)
             Dim Contratos As New List(Of Long)
             For Each C As Long In Destino.Tipo_Rol.ContratosRol()
                 Contratos.Add(C)
@@ -147,6 +151,7 @@ Namespace _Apunte
             FechaHoraFase = New cCIBFechaHora(Ahora)
             If Destino.EsFinal Then FechaHoraFinal = New cCIBFechaHora(Ahora)
             pFase = Destino : pContratos = Nothing
+            EjecutarReglasXMomento(cRegla.eMomentoDeEjecucion.Despues)
             CambioDeFase = True
             Return True
         End Function

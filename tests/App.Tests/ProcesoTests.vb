@@ -9,7 +9,9 @@ Public Class ProcesoTests
 
     Private Shared Function Campo(html As String, id As String) As String
         Dim m = Regex.Match(html, "<input\b[^>]*\bid=""" & id & """[^>]*>")
-        Return If(m.Success, SiteFixture.Attributes(m.Value)("value"), Nothing)
+        If Not m.Success Then Return Nothing
+        Dim a = SiteFixture.Attributes(m.Value)
+        Return If(a.ContainsKey("value"), a("value"), "")
     End Function
 
     ''' <summary>Picks a project for the page's unsaved item as the autocomplete does.</summary>
@@ -204,4 +206,128 @@ Public Class ProcesoTests
         End Using
         Assert.Equal(1L, CLng(Site.DbScalar("SELECT count(*) FROM Agenda WHERE Asunto = 'Guardado al salir'")))
     End Sub
+#Region "J11-J12: advancing through a branch"
+    ''' <summary>ana's new vacation request of the days given; returns its page's URL.</summary>
+    Private Function NuevaPeticion(ana As HttpClient, dias As String) As String
+        Return Crear(ana, "WFProceso.aspx?Id=0&TA=5&TP=1&navigate=1", New Dictionary(Of String, String) From {{"TAsunto", "Petición de " & dias & " días"}, {"CF_vacaciones_peticion$Campo_dias", dias}})
+    End Function
+
+    ''' <summary>Clicks a branch as the branch bar does: its id in INFO_BIFURCACION_ID, then the save button.</summary>
+    Private Function Avanzar(http As HttpClient, url As String, bifurcacion As String, Optional campos As Dictionary(Of String, String) = Nothing) As (Status As Integer, Html As String, Location As String)
+        Dim todos As New Dictionary(Of String, String) From {{"INFO_BIFURCACION_ID", bifurcacion}}
+        If campos IsNot Nothing Then
+            For Each c In campos
+                todos(c.Key) = c.Value
+            Next
+        End If
+        Return Site.PostBack(http, url, Site.GetPage(http, url).Html, todos, "TabButtonGuardar_pButton")
+    End Function
+
+    Private Function Fase(url As String) As Long
+        Return CLng(Site.DbScalar("SELECT CatalogFaseId FROM Proceso WHERE IdAgenda = " & Regex.Match(url, "Id=(\d+)").Groups(1).Value))
+    End Function
+
+    <Fact>
+    Public Sub AdvancingMovesTheProcessToTheBranchsPhaseWithItsHolderAndHistory()
+        Using ana = Site.Client("ana"), admin = Site.Client("admin")
+            Dim url = NuevaPeticion(ana, "5")
+            Dim id = Regex.Match(url, "Id=(\d+)").Groups(1).Value
+            Dim r = Avanzar(ana, url, "1")
+            Assert.Equal(302, r.Status)
+            Assert.Equal(2L, Fase(url))
+            Assert.Equal("1|2|1|2", CStr(Site.DbScalar("SELECT CatalogFaseId || '|' || CatalogFaseDestinoId || '|' || IdBifurcacion || '|' || ContratoId FROM ProcesoHistorico WHERE IdAgenda = " & id)))
+            Assert.Equal(1L, CLng(Site.DbScalar("SELECT ContratoId FROM ProcesoContrato WHERE IdAgenda = " & id)))
+            Dim deAna = Site.GetPage(ana, r.Location)
+            Assert.Contains("La petición se ha enviado a aprobación", deAna.Html)
+            Assert.Contains("Solicitud de vacaciones/Aprobaci", deAna.Html)
+            Assert.DoesNotContain("name=""CF_vacaciones_aprobacion$Campo_observaciones""", deAna.Html)
+            Dim deAdmin = Site.GetPage(admin, url)
+            Assert.Contains("name=""CF_vacaciones_aprobacion$Campo_observaciones""", deAdmin.Html)
+            Assert.Contains("WFFormulario.aspx?form=vacaciones.peticion&amp;id=" & id, deAdmin.Html)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ARuleOnTheFormRefusesTheBranchWithItsValidationMessage()
+        Using ana = Site.Client("ana")
+            Dim url = NuevaPeticion(ana, "20")
+            Dim r = Avanzar(ana, url, "1")
+            Assert.Equal(200, r.Status)
+            Assert.Contains("No se pueden pedir más de 15 días seguidos", r.Html)
+            Assert.Equal(1L, Fase(url))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AMissingFieldFailsTheBranchValidationAndASelectableRoleOpensTheSelector()
+        Using ana = Site.Client("ana")
+            Dim url = Crear(ana, "WFProceso.aspx?Id=0&TA=5&TP=2&navigate=1", New Dictionary(Of String, String) From {{"TAsunto", "Alta de Ferretería Sur"}})
+            Dim id = Regex.Match(url, "Id=(\d+)").Groups(1).Value
+            Assert.Contains("Falta el CIF del cliente", Avanzar(ana, url, "3").Html)
+            Dim r = Avanzar(ana, url, "3", New Dictionary(Of String, String) From {{"CF_cliente_datos$Campo_cif", "B87654321"}})
+            Assert.Equal(200, r.Status)
+            Assert.Contains("WFSelectorEmpleados.aspx?modo=14&amp;identif=" & id & "_DELEGAR&amp;campoforzarpostback=ButtonResultadoRollEmpleadoSeleccionable&amp;DatoEmpleado=PROCESO_" & id & "_INTERCAMBIO", r.Html)
+            Assert.Equal(4L, Fase(url))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AMandatoryCommentOpensTheAnswerDialogAndTheAdvanceGoesOnWithIt()
+        Using ana = Site.Client("ana"), admin = Site.Client("admin")
+            Dim url = NuevaPeticion(ana, "3")
+            Dim id = Regex.Match(url, "Id=(\d+)").Groups(1).Value
+            Avanzar(ana, url, "1")
+            Dim r = Avanzar(admin, url, "4")
+            Assert.Equal(200, r.Status)
+            Assert.Contains("id=""Hidden_IndicativoModal"" type=""hidden"" value=""DivResponder""", r.Html)
+            Assert.Equal(2L, Fase(url))
+            Dim respondida = Site.PostBack(admin, url, r.Html, New Dictionary(Of String, String) From {{"WUCResponderActividad$TxtRespuesta", "Esas fechas no"}}, "WUCResponderActividad$ButtonAceptarRespuesta")
+            Assert.Equal(302, respondida.Status)
+            Assert.Equal(1L, Fase(url))
+            Assert.Equal("Esas fechas no|1", CStr(Site.DbScalar("SELECT Texto || '|' || ContratoId FROM AgendaRespuesta WHERE IdAgenda = " & id)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ABranchFormOpensOverThePhaseFormAndAdvancingFromItRunsTheAssigningRule()
+        Using ana = Site.Client("ana"), admin = Site.Client("admin")
+            Dim url = NuevaPeticion(ana, "2")
+            Dim id = Regex.Match(url, "Id=(\d+)").Groups(1).Value
+            Avanzar(ana, url, "1")
+            Dim page = Site.GetPage(admin, url)
+            Dim modal = Site.PostBack(admin, url, page.Html, New Dictionary(Of String, String) From {{"INFO_BIFURCACION_ID", "2"}}, "BTN_BIFURCACION_CAMBIARFORMULARIO_2")
+            Dim campo = Regex.Match(modal.Html, "name=""([^""]*\$CF_vacaciones_resolucion\$Campo_resolucion)""").Groups(1).Value
+            Assert.NotEqual("", campo)
+            Dim r = Site.PostBack(admin, url, modal.Html, New Dictionary(Of String, String) From {{campo, "Concedidas"}}, "BTN_BIFURCACION_CAMBIARFORMULARIO_POST_2")
+            Assert.Equal(302, r.Status)
+            Assert.Equal(3L, Fase(url))
+            Assert.Equal("Concedidas|1|¬Aprobada por dirección", CStr(Site.DbScalar("SELECT Resolucion || '|' || Aprobado || '|' || Dictamen FROM ProcesoDatos WHERE Id = " & id)))
+            Assert.NotNull(Site.DbScalar("SELECT FechaFin FROM Proceso WHERE IdAgenda = " & id))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheBranchActionsResultsTellTheUserAndRedirect()
+        Using ana = Site.Client("ana")
+            Dim r = Avanzar(ana, "WFProceso.aspx?Id=1020&navigate=1", "5")
+            Assert.Equal(302, r.Status)
+            Assert.EndsWith("WFInicioform.aspx?id=1", r.Location)
+            Assert.Contains("Cliente dado de alta", Site.GetPage(ana, "WFInicioform.aspx?id=1").Html)
+            Assert.Equal(6L, Fase("Id=1020"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AConsultFormShowsTheItemsDataReadOnlyToItsParticipants()
+        Const Url = "WFFormulario.aspx?form=vacaciones.peticion&id=1005&identif=x&modo=page&readonly=1&cab=1&titulo=Consulta%20de%20la%20petici%C3%B3n&concambios=1"
+        Using ana = Site.Client("ana"), luis = Site.Client("luis")
+            Dim page = Site.GetPage(ana, Url)
+            Assert.Equal(200, page.Status)
+            Assert.Contains(">Consulta de la petici&#243;n<", page.Html)
+            Assert.Contains("id=""CF_vacaciones_peticion_Campo_desde"">01/08/2024<", page.Html)
+            Assert.DoesNotContain("<input name=""CF_vacaciones_peticion", page.Html)
+            Assert.Equal(302, Site.GetPage(luis, Url).Status)
+        End Using
+    End Sub
+#End Region
 End Class
