@@ -50,6 +50,8 @@ Namespace _Apunte
                 For Each Campo As cCatalogProcesoCampo In pFormulario.CamposFormulario
                     Alto += If(Campo.Tipo = cCatalogProcesoCampo.eTipoCampo.TextoLargo, 110, 46)
                 Next
+                Dim Modal As cControlCampoConFormularioModal = TryCast(ControlParaCrearFormulariosModales, cControlCampoConFormularioModal)
+                If Modal IsNot Nothing AndAlso Modal.MiControlFormularioModal IsNot Nothing Then Alto += Modal.MiControlFormularioModal.Altoform_ + 50
                 Return Alto
             End Get
         End Property
@@ -116,6 +118,9 @@ Namespace _Apunte
                 Modal.Controls.Add(Aceptar)
             End If
             Modal.Style("display") = "block"
+            ' The page sized the form's container for the form alone.
+            Dim Caja As HtmlControl = TryCast(Parent, HtmlControl)
+            If Caja IsNot Nothing AndAlso Caja.Style("height") IsNot Nothing Then Caja.Style("height") = (Altoform_ + 30) & "px"
         End Sub
     End Class
 
