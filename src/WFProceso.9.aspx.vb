@@ -580,6 +580,8 @@ Partial Class WFProceso
                     Catch ex As Exception
 
                     End Try
+                    ' Under Mono this Catch may swallow the end of the response: the save ends here.
+                    Return True
                 End If
             End If
 

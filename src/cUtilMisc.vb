@@ -127,6 +127,9 @@ Public Module cUtilMisc
     ''' </summary>
     Public Sub MensajeRedirect(ByVal Mensaje As String, ByVal Response As HttpResponse, ByVal Sesion As HttpSessionState, Optional ByVal PaginaDestino As String = "",
                                Optional ByVal TerminarRespuesta As Boolean = True, Optional ByVal Reservado As Integer = 0, Optional ByVal Reservado2 As Boolean = False)
+        ' Under Mono the page may run on after Response.End when a Catch swallows its abort: the
+        ' first redirect of a response keeps its destination and message.
+        If Response.IsRequestBeingRedirected Then Exit Sub
         Sesion(SESION_MENSAJE) = " alert('" & Cadena2Alert(Mensaje) & "');"
         Dim Destino As String = "WFInicioform.aspx"
         If cUtilCadena.IsNotNull(PaginaDestino) AndAlso PaginaDestino.EndsWith(".aspx", StringComparison.OrdinalIgnoreCase) AndAlso IO.File.Exists(HttpContext.Current.Server.MapPath("~/" & PaginaDestino)) Then Destino = PaginaDestino
