@@ -170,9 +170,9 @@ Partial Public Class WFProceso
             Dim pIDControlASimularBotonEnSuperior As String
             Dim pURL_WFSelectorEmpleados As String = "./WFSelectorEmpleados.aspx"
             pIDControlASimularBotonEnSuperior = String.Empty
-            ' The selector gets the ID of the hidden result button it must trigger.
-            ' Nuevo_Notificado and the Proponer_area, Proponer_grupo and Proponer_rol modes fall
-            ' to Case Else and share the selectable-role button.
+            ' The selector gets the ID of the hidden result button it must trigger. The
+            ' Proponer_area, Proponer_grupo and Proponer_rol modes fall to Case Else and share the
+            ' selectable-role button.
             Select Case Modo
                 Case cAuxProceso.eModoDeUsarElSelectorDeEmpleados.Delegar
                     pIDControlASimularBotonEnSuperior = ButtonResultadoSelectorEmpleadosDelegar.ID
@@ -180,7 +180,7 @@ Partial Public Class WFProceso
                 Case cAuxProceso.eModoDeUsarElSelectorDeEmpleados.Proponer_Delegado
                     pIDControlASimularBotonEnSuperior = ButtonResultadoSelectorEmpleadosAniadirDelegado.ID
 
-                Case cAuxProceso.eModoDeUsarElSelectorDeEmpleados.Nuevo_Participante
+                Case cAuxProceso.eModoDeUsarElSelectorDeEmpleados.Nuevo_Participante, cAuxProceso.eModoDeUsarElSelectorDeEmpleados.Nuevo_Notificado
                     pIDControlASimularBotonEnSuperior = ButtonResultadoAniadirParticipante.ID
 
                 Case Else
@@ -503,8 +503,7 @@ Partial Public Class WFProceso
     End Sub
 
     ''' <summary>
-    ''' Nuevo_Notificado has no result button of its own; its selector reports back through the
-    ''' selectable-role button.
+    ''' Nuevo_Notificado reports back through the add-participant button, as Nuevo_Participante.
     ''' </summary>
     Protected Sub LinkButtonNuevoNotificado_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try

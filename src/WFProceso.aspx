@@ -191,6 +191,10 @@
                                 <input type="text" id="TxtNuevoComoParticipante" runat="server" class="form-control PWTextBox" autocomplete="off" />
                             </div>
                             <div id="ScrNuevoComoParticipante" runat="server"></div>
+                            <%-- The same, picked in the employee selector (the modal's mode: 0 participant, 1 notified). --%>
+                            <a href="#" onclick="$('#MdlActMdPart').modal('hide'); $($('#MdlActMdPart_Tit').attr('data-partmode') === '1' ? '#LinkButtonNuevoNotificado' : '#LinkButtonNuevoParticipante').click(); return false;">Elegir en el selector de empleados</a>
+                            <asp:Button ID="LinkButtonNuevoParticipante" runat="server" OnClick="LinkButtonNuevoParticipante_Click" style="display:none" />
+                            <asp:Button ID="LinkButtonNuevoNotificado" runat="server" OnClick="LinkButtonNuevoNotificado_Click" style="display:none" />
                         </div>
                     </div>
                 </div>

@@ -866,7 +866,7 @@ Partial Class WFSelectorEmpleados
             End If
 
             'Actualiza la variable de sesión de intercambio
-            Session(pVariableSesionIntercambioEmpleado) = pAux.pEmpleadoSeleccionado.IDContrato
+            Session(pVariableSesionIntercambioEmpleado) = DatoEmpleadoElegido()
 
             'Bandera para no guardar al salir de la página
             SwichOff.Value = "1"
@@ -946,7 +946,7 @@ Partial Class WFSelectorEmpleados
             NuevoGrupo.Save()
 
             cCom.MiEmpleadoObject.GruposContrato(False).Add(NuevoGrupo, NuevoGrupo.Id)
-            Me.HiddenElementoVisible.Value = Me.WFSelectorEmpleados_DivGestionGrupos.ID
+            Me.HiddenElementoVisible.Value = "2"
 
             Me.HiddenGrupoSeleccionado.Value = NuevoGrupo.Id
             Me.HiddenNombreGrupoSeleccionado.Value = NuevoGrupo.Nombre
@@ -984,7 +984,8 @@ Partial Class WFSelectorEmpleados
             Dim ElementoDelCombo As ListItem
             For Each ElementoDelCombo In Me.DropDownListGrupos.Items
                 If ElementoDelCombo.Value = Me.HiddenGrupoSeleccionado.Value Then
-                    Me.DropDownListGrupos.Items.Remove(ElementoDelCombo.Text)
+                    Me.DropDownListGrupos.Items.Remove(ElementoDelCombo)
+                    Exit For
                 End If
             Next
 
@@ -998,7 +999,7 @@ Partial Class WFSelectorEmpleados
         End Try
     End Sub
 
-    Protected Sub ImageButtonAniadirAlGrupo_Click(ByVal sender As Object, ByVal e As ImageClickEventArgs) Handles ButtonAniadirAlGrupo.Click
+    Protected Sub ImageButtonAniadirAlGrupo_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonAniadirAlGrupo.Click
         Try
 
             If Me.pAux.pEmpleadoSeleccionado Is Nothing Then
@@ -1034,7 +1035,7 @@ Partial Class WFSelectorEmpleados
         End Try
     End Sub
 
-    Protected Sub ImageButtonSacarDelGrupo_Click(ByVal sender As Object, ByVal e As ImageClickEventArgs) Handles ButtonSacarDelGrupo.Click
+    Protected Sub ImageButtonSacarDelGrupo_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonSacarDelGrupo.Click
         Try
 
             If Me.pAux.pEmpleadoSeleccionado Is Nothing Then
@@ -1076,6 +1077,14 @@ Partial Class WFSelectorEmpleados
     ''' Evento de selección (Almacena el empleado y cierra la ventana modal actual)
     ''' </summary>
     ''' <remarks></remarks>
+    ''' <summary>
+    ''' What goes back to the calling page: the contract picked, as text; a new notified person
+    ''' as "contract|mode", as the process page reads it.
+    ''' </summary>
+    Private Function DatoEmpleadoElegido() As String
+        Return Me.pAux.pEmpleadoSeleccionado.IDContrato & If(pModo = cAuxProceso.eModoDeUsarElSelectorDeEmpleados.Nuevo_Notificado, "|" & CInt(eModoAgenda.ModoParticipanteNotificado), String.Empty)
+    End Function
+
     Protected Sub Aux_AceptarEmpleado()
         Try
             'Si no hay empleado seleccionado no se hace nada
@@ -1085,7 +1094,7 @@ Partial Class WFSelectorEmpleados
             End If
 
             'Actualiza la variable de sesión de intercambio
-            Session(Me.pVariableSesionIntercambioEmpleado) = Me.pAux.pEmpleadoSeleccionado.IDContrato
+            Session(Me.pVariableSesionIntercambioEmpleado) = DatoEmpleadoElegido()
 
             'Bandera para no guardar al salir de la página
             Me.SwichOff.Value = "1"

@@ -1,25 +1,29 @@
 ''' <summary>What the process pages draw of an item: participants, files, phase history; and its read mark.</summary>
 Public Class cAuxProceso
 
-    ''' <summary>What the employee selector is opened for. WFProceso's comments give Delegar = 2 and Proponer_Delegado = 6.</summary>
+    ''' <summary>
+    ''' What the employee selector is opened for. The process page's name for a use and the
+    ''' selector's name for the list it shows stand for the same mode (WFProceso's comments give
+    ''' Delegar = 2 and Proponer_Delegado = 6).
+    ''' </summary>
     Public Enum eModoDeUsarElSelectorDeEmpleados
         Ninguno = 0
         SelectEmpleado = 1
         Delegar = 2
+        SelectXRolParcial = 2
         SelectXArea = 3
+        Proponer_area = 3
         SelectXGrupoIdReunion = 4
+        Proponer_grupo = 4
         SelectXRol = 5
+        Proponer_rol = 5
+        SeleccionRol_paraCargarLlamadaApunte = 5
+        cargarTipoEmpleadoSeleccionRolUsuario = 5
+        SeleccionRolConsultor = 5
         Proponer_Delegado = 6
+        SelectXDesignacionParcial = 6
         Nuevo_Participante = 7
         Nuevo_Notificado = 8
-        Proponer_area = 9
-        Proponer_grupo = 10
-        Proponer_rol = 11
-        SelectXRolParcial = 12
-        SelectXDesignacionParcial = 13
-        SeleccionRol_paraCargarLlamadaApunte = 14
-        cargarTipoEmpleadoSeleccionRolUsuario = 15
-        SeleccionRolConsultor = 16
     End Enum
 
     ''' <summary>Where a list is drawn: the process page, the print view, a mail, ...</summary>

@@ -110,6 +110,25 @@ Partial Public Module cUtilMisc
         Contenedor.Controls.Add(Div)
     End Sub
 
+#Region "Celdas de tabla"
+    ''' <summary>A table cell holding HTML, with a width and a class.</summary>
+    Public Function NewCell(ByVal Html As String, ByVal Ancho As String, ByVal Clase As String) As TableCell
+        Return Celda(New TableCell, Html, Ancho, Clase)
+    End Function
+
+    ''' <summary>A header cell holding HTML, with a width and a class.</summary>
+    Public Function NewHCell(ByVal Html As String, ByVal Ancho As String, ByVal Clase As String) As TableHeaderCell
+        Return Celda(New TableHeaderCell, Html, Ancho, Clase)
+    End Function
+
+    Private Function Celda(Of T As TableCell)(ByVal C As T, ByVal Html As String, ByVal Ancho As String, ByVal Clase As String) As T
+        C.Text = Html
+        C.CssClass = Clase
+        If cUtilCadena.IsNotNull(Ancho) Then C.Style("width") = Ancho
+        Return C
+    End Function
+#End Region
+
 #Region "Zonas horarias"
     Private Function Convertir(ByVal Fecha As cCIBFecha, ByVal Com As cComunArea, ByVal Origen As TimeZoneInfo, ByVal Destino As TimeZoneInfo) As cCIBFechaHora
         If Fecha Is Nothing OrElse Fecha.IsNothing Then Return New cCIBFechaHora

@@ -55,6 +55,9 @@ Public Module cUtilMisc
             End If
         Next
         If Not Pagina.Header Is Nothing Then
+            ' What the head holds is set again on every request; kept out of the view state, the
+            ' controls added here shift no saved state onto the page's own head controls.
+            Pagina.Header.EnableViewState = False
             Dim Bootstrap As New HtmlLink With {.Href = Pagina.ResolveUrl("~/JsLibs/bootstrap/css/bootstrap.min.css")}
             Bootstrap.Attributes("rel") = "stylesheet"
             Pagina.Header.Controls.AddAt(0, Bootstrap)

@@ -13,7 +13,7 @@ ALTER TABLE Empleado ADD COLUMN TimeZone TEXT;
 ALTER TABLE CatalogAgenda ADD COLUMN Minutos INTEGER DEFAULT 0;
 ALTER TABLE CatalogAgenda ADD COLUMN Formulario TEXT;
 ALTER TABLE CatalogProceso ADD COLUMN DiasPlazo INTEGER DEFAULT 30;
--- TipoRol: 0 none, 1 fixed contracts (CatalogRolContrato of IdRol), 2-4 picked while advancing.
+-- IdRol: the role (CatalogRol) whose contracts get the phase.
 ALTER TABLE CatalogFase ADD COLUMN Formulario TEXT;
 ALTER TABLE CatalogFase ADD COLUMN SoloLectura INTEGER DEFAULT 0;
 ALTER TABLE CatalogFase ADD COLUMN AvanceObligatorio INTEGER DEFAULT 0;
@@ -21,7 +21,6 @@ ALTER TABLE CatalogFase ADD COLUMN EsFinal INTEGER DEFAULT 0;
 ALTER TABLE CatalogFase ADD COLUMN TipoFinal INTEGER DEFAULT 0;
 ALTER TABLE CatalogFase ADD COLUMN Porcentaje INTEGER DEFAULT 0;
 ALTER TABLE CatalogFase ADD COLUMN DiasPlazo INTEGER DEFAULT 0;
-ALTER TABLE CatalogFase ADD COLUMN TipoRol INTEGER DEFAULT 0;
 ALTER TABLE CatalogFase ADD COLUMN IdRol INTEGER;
 ALTER TABLE Proceso ADD COLUMN FechaFase TEXT;
 ALTER TABLE Proceso ADD COLUMN FechaFin TEXT;
@@ -35,7 +34,9 @@ CREATE TABLE CatalogBifurcacion (Id INTEGER PRIMARY KEY, CatalogFaseId INTEGER N
   OmitirValidacion INTEGER DEFAULT 0, ComentarioObligatorio INTEGER DEFAULT 0, DescRespuesta TEXT, SalirEnAvanceFase INTEGER DEFAULT 0, ModoTransaccion INTEGER DEFAULT 0,
   Formulario TEXT, FormularioSoloLectura INTEGER DEFAULT 0, Accion TEXT, ValidarCampo TEXT, ValidarMensaje TEXT);
 CREATE TABLE CatalogFormularioConsulta (Id INTEGER PRIMARY KEY AUTOINCREMENT, CatalogFaseId INTEGER, IdBifurcacion INTEGER, Formulario TEXT NOT NULL);
-CREATE TABLE CatalogRolContrato (IdRol INTEGER NOT NULL, ContratoId INTEGER NOT NULL REFERENCES Contrato(Id));
+-- Tipo: 1 fixed contracts, 2-4 one of them is picked by who advances into the phase.
+CREATE TABLE CatalogRol (Id INTEGER PRIMARY KEY, Nombre TEXT NOT NULL, Tipo INTEGER DEFAULT 1);
+CREATE TABLE CatalogRolContrato (IdRol INTEGER NOT NULL REFERENCES CatalogRol(Id), ContratoId INTEGER NOT NULL REFERENCES Contrato(Id));
 -- Buttons of a phase (CatalogFaseId) or of an agenda kind (TipoAgenda); with neither, of every item.
 -- Grupo: 101 section tab, 102 toolbar control, 103 branch bar. IdTipo: the predefined button
 -- (cCatalogProcesoBoton.eBotonPredefinido) or, from 1000 on, a custom action (Accion).
@@ -95,12 +96,13 @@ UPDATE CatalogAgenda SET Minutos = 120 WHERE Tipo = 6;
 -- Client registration: Datos → Validación (its holder is picked by who sends it; the CIF is
 -- required) → Alta (final; validating tells the user and goes to the clients' repository).
 UPDATE CatalogFase SET Formulario = 'vacaciones.peticion', Porcentaje = 0, DiasPlazo = 5 WHERE Id = 1;
-UPDATE CatalogFase SET Formulario = 'vacaciones.aprobacion', Porcentaje = 50, DiasPlazo = 3, TipoRol = 1, IdRol = 1 WHERE Id = 2;
+UPDATE CatalogFase SET Formulario = 'vacaciones.aprobacion', Porcentaje = 50, DiasPlazo = 3, IdRol = 1 WHERE Id = 2;
 UPDATE CatalogFase SET Formulario = 'vacaciones.peticion', SoloLectura = 1, EsFinal = 1, TipoFinal = 1, Porcentaje = 100 WHERE Id = 3;
 UPDATE CatalogFase SET Formulario = 'cliente.datos', Porcentaje = 0 WHERE Id = 4;
-UPDATE CatalogFase SET Formulario = 'cliente.validacion', Porcentaje = 50, TipoRol = 2, IdRol = 2 WHERE Id = 5;
+UPDATE CatalogFase SET Formulario = 'cliente.validacion', Porcentaje = 50, IdRol = 2 WHERE Id = 5;
 INSERT INTO CatalogFase (Id, CatalogProcesoId, Nombre, Orden, Formulario, SoloLectura, EsFinal, TipoFinal, Porcentaje) VALUES (6, 2, 'Alta', 3, 'cliente.datos', 1, 1, 1, 100);
-INSERT INTO CatalogRolContrato (IdRol, ContratoId) VALUES (1, 1);
+INSERT INTO CatalogRol (Id, Nombre, Tipo) VALUES (1, '¬Dirección', 1), (2, '¬Validación de clientes', 2);
+INSERT INTO CatalogRolContrato (IdRol, ContratoId) VALUES (1, 1), (2, 1), (2, 3);
 INSERT INTO CatalogBifurcacion (Id, CatalogFaseId, CatalogFaseDestinoId, Texto, Orden, MsjAyuda, MsjOK, ValidarCampo, ValidarMensaje) VALUES
   (1, 1, 2, '¬Enviar a aprobación', 1, '¬Envía la petición al director', '¬La petición se ha enviado a aprobación', 'Conforme', '¬No se pueden pedir más de 15 días seguidos'),
   (2, 2, 3, '¬Aprobar', 1, NULL, '¬La petición ha quedado aprobada', NULL, NULL),

@@ -98,7 +98,7 @@ Namespace _Apunte
             CatalogTipoFinal = s.CampoNumSiExiste("TipoFinal")
             Porcentaje = s.CampoNumSiExiste("Porcentaje")
             DiasPlazo = s.CampoNumSiExiste("DiasPlazo")
-            Tipo_Rol = cCatalogRol.GetApropiateRolObject(CatalogProceso.pCom, CInt(s.CampoNumSiExiste("TipoRol")), s.CampoNumSiExiste("IdRol"))
+            Tipo_Rol = cCatalogRol.GetApropiateRolObject(CatalogProceso.pCom, s.CampoNumSiExiste("IdRol"), Nothing)
         End Sub
 
         Public ReadOnly Property CatalogProceso As cCatalogProceso
@@ -166,8 +166,8 @@ Namespace _Apunte
         ''' <summary>The contracts that hold the phase's role, keyed by contract id.</summary>
         Public Function GetRolesDeLaFase() As Collection
             Dim Lista As New Collection
-            For Each Contrato As Long In Tipo_Rol.ContratosRol()
-                If Not Lista.Contains(CStr(Contrato)) Then Lista.Add(Contrato, CStr(Contrato))
+            For Each Contrato As cContratoRolInfo In Tipo_Rol.ContratosRol()
+                If Not Lista.Contains(CStr(Contrato.IdContrato)) Then Lista.Add(Contrato.IdContrato, CStr(Contrato.IdContrato))
             Next
             Return Lista
         End Function
@@ -340,38 +340,49 @@ Namespace _Apunte
         End Function
     End Class
 
-    ''' <summary>A phase's role: who gets the phase. A fixed role names its contracts (CatalogRolContrato).</summary>
+    ''' <summary>A role of the catalogue (CatalogRol): who gets a phase. Its contracts are in CatalogRolContrato.</summary>
     <Serializable()> Public Class cCatalogRol
         Public Tipo As ComunApunte.eTipoRol = ComunApunte.eTipoRol.Ninguno
         Public Id As Long
+        Public Nombre As String = String.Empty
         <NonSerialized()> Protected pCom As cComunArea
 
-        Public Shared Function GetApropiateRolObject(ByVal Com As cComunArea, ByVal aTipo As ComunApunte.eTipoRol, ByVal aId As Long) As cCatalogRol
+        ''' <summary>The role object of a role id (selectable roles get their own kind); a role that does not exist is none.</summary>
+        Public Shared Function GetApropiateRolObject(ByVal Com As cComunArea, ByVal IdRol As Object, ByVal Proceso As cProceso) As cCatalogRol
+            Dim Tipo As Object = Com.BaseDatos.Escalar("SELECT Tipo FROM CatalogRol WHERE Id = @p0", IdRol)
+            Dim eTipo As ComunApunte.eTipoRol = If(Tipo Is Nothing OrElse IsDBNull(Tipo), ComunApunte.eTipoRol.Ninguno, CType(CInt(Tipo), ComunApunte.eTipoRol))
             Dim R As cCatalogRol
-            Select Case aTipo
+            Select Case eTipo
                 Case ComunApunte.eTipoRol.deSeleccionEnFaseGenerica_Por_Usuario_TipoEmpleadoEmpresa, ComunApunte.eTipoRol.deSeleccionEnFaseGenerica_por_Tipo_y_Por_Numero_de_contrato, ComunApunte.eTipoRol.deSeleccionEnFaseGenerica_Por_Consultor_Tipo
                     R = New cCatalogRolSeleccionable
                 Case Else
                     R = New cCatalogRol
             End Select
-            R.pCom = Com : R.Tipo = aTipo : R.Id = aId
+            R.pCom = Com
+            R.LoadXId(IdRol)
             Return R
         End Function
 
+        Public Function LoadXId(ByVal IdRol As Object) As Boolean
+            Dim s As New cSelect_(pCom.BaseDatos, "SELECT Id, Nombre, Tipo FROM CatalogRol WHERE Id = @p0", IdRol)
+            If s.EOF Then Return False
+            Id = CLng(s.Campo("Id")) : Nombre = s.Campo("Nombre") & "" : Tipo = CInt(s.CampoNumSiExiste("Tipo"))
+            Return True
+        End Function
+
         ''' <summary>The contracts that hold the role.</summary>
-        Public Overridable Function ContratosRol() As List(Of Long)
-            Dim Lista As New List(Of Long)
-            If Id = 0 Then Return Lista
-            Dim s As New cSelect_(pCom.BaseDatos, "SELECT ContratoId FROM CatalogRolContrato WHERE IdRol = @p0", Id)
+        Public Overridable Function ContratosRol() As List(Of cContratoRolInfo)
+            Dim Lista As New List(Of cContratoRolInfo)
+            Dim s As New cSelect_(pCom.BaseDatos, "SELECT ContratoId FROM CatalogRolContrato WHERE IdRol = @p0 ORDER BY ContratoId", Id)
             Do Until s.EOF
-                Lista.Add(CLng(s.Campo("ContratoId")))
+                Lista.Add(New cContratoRolInfo With {.IdContrato = CLng(s.Campo("ContratoId"))})
                 s.MoveNext()
             Loop
             Return Lista
         End Function
     End Class
 
-    ''' <summary>A role whose holder the advancing user picks (employee selector).</summary>
+    ''' <summary>A role whose holder the advancing user picks (employee selector) among the role's contracts.</summary>
     <Serializable()> Public Class cCatalogRolSeleccionable
         Inherits cCatalogRol
         Private pElegidos As New List(Of Long)
@@ -393,8 +404,10 @@ Namespace _Apunte
             If Not pElegidos.Contains(Contrato) Then pElegidos.Add(Contrato)
         End Sub
 
-        Public Overrides Function ContratosRol() As List(Of Long)
-            Return New List(Of Long)(pElegidos)
+        ''' <summary>Who was picked; before that, who may be picked.</summary>
+        Public Overrides Function ContratosRol() As List(Of cContratoRolInfo)
+            If pElegidos.Count = 0 Then Return MyBase.ContratosRol()
+            Return pElegidos.Select(Function(C) New cContratoRolInfo With {.IdContrato = C}).ToList
         End Function
     End Class
 End Namespace

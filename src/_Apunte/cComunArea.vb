@@ -46,7 +46,7 @@ Namespace _Apunte
 
         Public ReadOnly Property MiContratoId As Long
             Get
-                Return If(pEmpleado Is Nothing, 0, pEmpleado.IDContrato)
+                Return If(pEmpleado Is Nothing, 0, CLng(pEmpleado.IDContrato))
             End Get
         End Property
 

@@ -2,7 +2,7 @@ Namespace _Apunte
 
     ''' <summary>What identifies a person: contract and national id.</summary>
     <Serializable()> Public Class cEmpleadoBase
-        Public IDContrato As Long
+        Public IDContrato As String = String.Empty
         Public DNI As String = String.Empty
     End Class
 
@@ -34,17 +34,26 @@ Namespace _Apunte
             End Get
         End Property
 
-        Public Function LoadXContrato(ByVal Contrato As Long) As Boolean
-            Dim s As New _Comunes.cSelect_(pCom.BaseDatos, "SELECT e.Id, c.Id AS IdContrato, e.Nombre, e.Apellidos, e.DNI, e.Login, c.IdArea, a.Nombre AS NbArea, c.IdPuesto, p.Nombre AS NbPuesto, c.Activo, c.SuperAdministrador, e.TimeZone FROM Contrato c JOIN Empleado e ON e.Id = c.IdEmpleado LEFT JOIN Area a ON a.Id = c.IdArea LEFT JOIN Puesto p ON p.Id = c.IdPuesto WHERE c.Id = @p0", Contrato)
+        ''' <summary>The employees' columns, by contract (alias c; e the employee, a the area, p the post).</summary>
+        Friend Const SQL_EMPLEADOS As String = "SELECT e.Id, c.Id AS IdContrato, e.Nombre, e.Apellidos, e.DNI, e.Login, c.IdArea, a.Nombre AS NbArea, c.IdPuesto, p.Nombre AS NbPuesto, c.Activo, c.SuperAdministrador, e.TimeZone FROM Contrato c JOIN Empleado e ON e.Id = c.IdEmpleado LEFT JOIN Area a ON a.Id = c.IdArea LEFT JOIN Puesto p ON p.Id = c.IdPuesto"
+
+        ''' <summary>Loads the employee of a contract id; False when there is none (or the id is no number).</summary>
+        Public Function LoadXContrato(ByVal Contrato As Object) As Boolean
+            If Not IsNumeric(Contrato) Then Return False
+            Dim s As New _Comunes.cSelect_(pCom.BaseDatos, SQL_EMPLEADOS & " WHERE c.Id = @p0", Contrato)
             If s.EOF Then Return False
+            Leer(s)
+            Return True
+        End Function
+
+        ''' <summary>Fills the employee from the cursor's current row (SQL_EMPLEADOS).</summary>
+        Friend Sub Leer(ByVal s As _Comunes.cSelect_)
             Id = s.Campo("Id") : IDContrato = s.Campo("IdContrato")
             Nombre = s.Campo("Nombre") & "" : Apellidos = s.Campo("Apellidos") & "" : DNI = s.Campo("DNI") & "" : Login = s.Campo("Login") & ""
             IdArea = s.CampoNumSiExiste("IdArea") : NbArea = s.Campo("NbArea") & ""
             IdPuesto = s.CampoNumSiExiste("IdPuesto") : NbPuesto = s.Campo("NbPuesto") & ""
             Activo = s.CampoNumSiExiste("Activo") <> 0 : SuperAdministrador = s.CampoNumSiExiste("SuperAdministrador") <> 0
             TimeZone = s.Campo("TimeZone") & ""
-
-            Return True
-        End Function
+        End Sub
     End Class
 End Namespace

@@ -129,8 +129,8 @@ Namespace _Apunte
             pBifurcacionEnCurso = Bifurcacion
             EjecutarReglasXMomento(cRegla.eMomentoDeEjecucion.RolesSiguienteFase)
             Dim Contratos As New List(Of Long)
-            For Each C As Long In Destino.Tipo_Rol.ContratosRol()
-                Contratos.Add(C)
+            For Each C As cContratoRolInfo In Destino.Tipo_Rol.ContratosRol()
+                Contratos.Add(C.IdContrato)
             Next
             If Contratos.Count = 0 Then
                 For Each C As Long In ContratosFaseActual(True)
@@ -156,10 +156,11 @@ Namespace _Apunte
             Return True
         End Function
 
-        ''' <summary>The role the employee selector offers when delegating (the current phase's role).</summary>
+        ''' <summary>The role the employee selector offers when delegating: the current phase's; empty when it has none.</summary>
         Public ReadOnly Property Tipo_Rol_Delegar As String
             Get
-                Return CStr(CatalogFase(False).Tipo_Rol.Id)
+                Dim Rol As cCatalogRol = CatalogFase(False).Tipo_Rol
+                Return If(Rol.Id = 0, String.Empty, CStr(Rol.Id))
             End Get
         End Property
 
@@ -176,23 +177,30 @@ Namespace _Apunte
             Return ElUsuarioActualPuedeDelegar(B)
         End Function
 
-        ''' <summary>The contract takes the phase alone.</summary>
+        ''' <summary>The contract takes the phase alone; the notice stays among the item's answers.</summary>
         Public Sub AsumirControlDelProceso(ByVal Contrato As Long, ByRef Mensaje As String)
             pCom.BaseDatos.Ejecutar("DELETE FROM ProcesoContrato WHERE IdAgenda = @p0", AgendaId)
-            AniadirDelegadoControlDelProceso(Contrato, Contrato, Mensaje)
+            DarControl(Contrato, Contrato, Mensaje)
         End Sub
 
-        ''' <summary>The phase passes from one contract to another.</summary>
+        ''' <summary>The phase passes from one contract to another; the notice stays among the item's answers.</summary>
         Public Sub DelegarControlDelProceso(ByVal DeContrato As Long, ByVal AContrato As Long, ByRef Mensaje As String)
             pCom.BaseDatos.Ejecutar("DELETE FROM ProcesoContrato WHERE IdAgenda = @p0 AND ContratoId = @p1", AgendaId, DeContrato)
-            AniadirDelegadoControlDelProceso(DeContrato, AContrato, Mensaje)
+            DarControl(DeContrato, AContrato, Mensaje)
         End Sub
 
-        ''' <summary>Another contract shares the phase (and takes part in the item).</summary>
+        ''' <summary>Another contract shares the phase (and takes part in the item); the notice stays among the item's answers.</summary>
         Public Sub AniadirDelegadoControlDelProceso(ByVal DeContrato As Long, ByVal AContrato As Long, ByRef Mensaje As String)
+            DarControl(DeContrato, AContrato, Mensaje)
+        End Sub
+
+        Private Sub DarControl(ByVal DeContrato As Long, ByVal AContrato As Long, ByVal Aviso As String)
             pCom.BaseDatos.Ejecutar("INSERT INTO ProcesoContrato (IdAgenda, ContratoId) SELECT @p0, @p1 WHERE NOT EXISTS (SELECT 1 FROM ProcesoContrato WHERE IdAgenda = @p0 AND ContratoId = @p1)", AgendaId, AContrato)
             Dim t As New cAgendaTrabajo With {.IdAgenda = AgendaId, .ContratoId = AContrato, .IdContratoQuienIncorpora = DeContrato}
             t.Insert(pCom)
+            If cUtilCadena.IsNotNull(Aviso) Then
+                pCom.BaseDatos.Ejecutar("INSERT INTO AgendaRespuesta (IdAgenda, IdFase, ContratoId, Fecha, Texto) VALUES (@p0, @p1, @p2, datetime('now','localtime'), @p3)", AgendaId, CatalogFaseId, DeContrato, Aviso)
+            End If
             pContratos = Nothing
         End Sub
 
@@ -239,7 +247,7 @@ Namespace _Apunte
             End If
             Com.BaseDatos.Ejecutar("INSERT INTO Proceso (IdAgenda, CatalogProcesoId, CatalogFaseId, FechaInicio, FechaFase, FechaCaducidad) SELECT @p0, @p1, @p2, datetime('now','localtime'), datetime('now','localtime'), datetime('now','localtime', '+' || COALESCE(DiasPlazo, 30) || ' days') FROM CatalogProceso WHERE Id = @p1", AgendaId, CatalogProcesoId, CatalogFaseId)
             Id = Com.BaseDatos.UltimoId
-            Dim Contratos As List(Of Long) = CatalogFase(True).Tipo_Rol.ContratosRol()
+            Dim Contratos As List(Of Long) = CatalogFase(True).Tipo_Rol.ContratosRol().Select(Function(C) C.IdContrato).ToList
             If Contratos.Count = 0 Then Contratos.Add(Com.MiContratoId)
             For Each C As Long In Contratos
                 Com.BaseDatos.Ejecutar("INSERT INTO ProcesoContrato (IdAgenda, ContratoId) VALUES (@p0, @p1)", AgendaId, C)

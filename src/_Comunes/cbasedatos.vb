@@ -166,6 +166,12 @@ Namespace _Comunes
             Return pTabla.Rows(pFila)(Columna)
         End Function
 
+        ''' <summary>The field at a position as a number; PorDefecto when it is empty or no number.</summary>
+        Public Function CampoNumSiExiste(ByVal Columna As Integer, ByVal PorDefecto As Double) As Double
+            Dim v As Object = Campo(Columna)
+            Return If(IsDBNull(v) OrElse Not IsNumeric(v), PorDefecto, Val(v))
+        End Function
+
         ''' <summary>The field as a number, 0 when the column is missing or empty.</summary>
         Public Function CampoNumSiExiste(ByVal Columna As String) As Double
             If Not pTabla.Columns.Contains(Columna) OrElse IsDBNull(Campo(Columna)) Then Return 0

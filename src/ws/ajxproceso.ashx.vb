@@ -23,6 +23,20 @@ Public Class ajxproceso
             Select Case Contexto.Request.QueryString("m")
                 Case "autocompleteUiProyectList"
                     Resultado = Json.Serialize(ProyectosXTexto(Aux.pb_Com, CStr(Datos("query"))))
+                Case "WFProceso_autocompletePartUiSearch"
+                    Dim Lista As New List(Of Dictionary(Of String, Object))
+                    Dim Participantes As Collection = Aux.pAgenda.Participantes(False)
+                    For Each E As cEmpleado In cEmpleado.EmpleadosXTextoBusqueda(Aux.pb_Com, CStr(Datos("query")), True, String.Empty, -1, "full")
+                        Lista.Add(New Dictionary(Of String, Object) From {{"value", E.IDContrato}, {"label", E.NombreCompleto & If(cUtilCadena.IsNull(E.NbPuesto), String.Empty, " (" & E.NbPuesto & ")")},
+                                  {"active", E.Activo}, {"exist", Participantes.Contains(CStr(E.IDContrato))}})
+                    Next
+                    Resultado = Json.Serialize(Lista)
+                Case "WFProceso_autocompletePartUiSelected"
+                    ' The person picked, as the page's result buttons read it: "contract|mode" for a
+                    ' participant or notified person, the contract alone to delegate (D, AD).
+                    Dim Modo As String = CStr(If(Datos.ContainsKey("modo"), Datos("modo"), String.Empty))
+                    Contexto.Session("PROCESO_" & Aux.pAgenda.IdAgenda & "_INTERCAMBIO") = CStr(Datos("value")) & If(IsNumeric(Modo), "|" & Modo, String.Empty)
+                    Resultado = String.Empty
                 Case "autocompleteProyecto_Select"
                     Dim P As cProyecto = cProyecto.LoadXId(Aux.pb_Com, CStr(Datos("value")))
                     If P Is Nothing Then

@@ -259,15 +259,23 @@ Public Class ProcesoTests
     End Sub
 
     <Fact>
-    Public Sub AMissingFieldFailsTheBranchValidationAndASelectableRoleOpensTheSelector()
+    Public Sub AMissingFieldFailsTheBranchValidationAndASelectableRoleIsPickedInTheSelector()
         Using ana = Site.Client("ana")
             Dim url = Crear(ana, "WFProceso.aspx?Id=0&TA=5&TP=2&navigate=1", New Dictionary(Of String, String) From {{"TAsunto", "Alta de Ferretería Sur"}})
             Dim id = Regex.Match(url, "Id=(\d+)").Groups(1).Value
             Assert.Contains("Falta el CIF del cliente", Avanzar(ana, url, "3").Html)
             Dim r = Avanzar(ana, url, "3", New Dictionary(Of String, String) From {{"CF_cliente_datos$Campo_cif", "B87654321"}})
             Assert.Equal(200, r.Status)
-            Assert.Contains("WFSelectorEmpleados.aspx?modo=14&amp;identif=" & id & "_DELEGAR&amp;campoforzarpostback=ButtonResultadoRollEmpleadoSeleccionable&amp;DatoEmpleado=PROCESO_" & id & "_INTERCAMBIO", r.Html)
+            Dim selector = HttpUtility.HtmlDecode(Regex.Match(r.Html, "src=""\./(WFSelectorEmpleados\.aspx[^""]*)""").Groups(1).Value)
+            Assert.Equal("WFSelectorEmpleados.aspx?modo=5&identif=" & id & "_DELEGAR&campoforzarpostback=ButtonResultadoRollEmpleadoSeleccionable&DatoEmpleado=PROCESO_" & id & "_INTERCAMBIO&rol=2", selector)
             Assert.Equal(4L, Fase(url))
+            ' The selector offers the role's people; the one picked gets the new phase.
+            Dim lista = Site.GetPage(ana, selector).Html
+            Assert.Equal({"TR1", "TR3"}, Regex.Matches(lista, "id=""(TR\d+)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray)
+            Site.PostBack(ana, selector, lista, New Dictionary(Of String, String) From {{"HiddenIdSeleccionado", "3"}}, "BotonSeleccionar")
+            Assert.Equal(302, Site.PostBack(ana, url, r.Html, Nothing, "ButtonResultadoRollEmpleadoSeleccionable").Status)
+            Assert.Equal(5L, Fase(url))
+            Assert.Equal(3L, CLng(Site.DbScalar("SELECT ContratoId FROM ProcesoContrato WHERE IdAgenda = " & id)))
         End Using
     End Sub
 
