@@ -338,4 +338,111 @@ Public Class ProcesoTests
         End Using
     End Sub
 #End Region
+#Region "J25, J13, J14: people"
+    Private Shared Function Selector(html As String) As String
+        Return HttpUtility.HtmlDecode(Regex.Match(html, "src=""\./(WFSelectorEmpleados\.aspx[^""]*)""").Groups(1).Value)
+    End Function
+
+    ''' <summary>Opens the selector's search tab and searches the text, as the user does.</summary>
+    Private Function Buscar(http As HttpClient, url As String, texto As String) As (Status As Integer, Html As String, Location As String)
+        Dim pestania = Site.PostBack(http, url, Site.GetPage(http, url).Html, Nothing, "TabButtonBuscar")
+        Return Site.PostBack(http, url, pestania.Html, New Dictionary(Of String, String) From {{"TextBoxBuscarDialog", texto}}, "HdnButtonAceptarBusqueda")
+    End Function
+
+    Private Function Participante(url As String, contrato As Integer) As Object
+        Return Site.DbScalar("SELECT Modo FROM AgendaTrabajo WHERE IdAgenda = " & Regex.Match(url, "Id=(\d+)").Groups(1).Value & " AND ContratoId = " & contrato)
+    End Function
+
+    <Fact>
+    Public Sub TheSelectorFindsBySurnameAndItsPickComesBackAsANotifiedParticipant()
+        Using ana = Site.Client("ana")
+            Dim url = Crear(ana, "WFProceso.aspx?Id=0&TA=2&navigate=1", New Dictionary(Of String, String) From {{"TAsunto", "Con notificado"}})
+            Dim abierta = Site.PostBack(ana, url, Site.GetPage(ana, url).Html, Nothing, "LinkButtonNuevoNotificado")
+            Dim sel = Selector(abierta.Html)
+            Assert.StartsWith("WFSelectorEmpleados.aspx?modo=8&", sel)
+            Dim encontrados = Buscar(ana, sel, "Pérez")
+            Assert.Equal({"TR3"}, Regex.Matches(encontrados.Html, "id=""(TR\d+)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray)
+            Dim elegido = Site.PostBack(ana, sel, encontrados.Html, New Dictionary(Of String, String) From {{"HiddenIdSeleccionado", "3"}}, "BotonSeleccionar")
+            Assert.Contains("id=""SwichOff"" type=""hidden"" value=""1""", elegido.Html)
+            Dim lista = Site.PostBack(ana, url, abierta.Html, Nothing, "ButtonResultadoAniadirParticipante")
+            Assert.Matches("Luis P&#233;rez</td><td>Notificado", lista.Html)
+            Assert.Equal(302, Site.PostBack(ana, url, lista.Html, Nothing, "guardar").Status)
+            Assert.Equal(1L, CLng(Participante(url, 3)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AParticipantAddedByAutocompleteIsStoredByTheSave()
+        Using ana = Site.Client("ana")
+            Dim url = Crear(ana, "WFProceso.aspx?Id=0&TA=2&navigate=1", New Dictionary(Of String, String) From {{"TAsunto", "Con participante"}})
+            Dim page = Site.GetPage(ana, url)
+            Dim sesion = "WFProceso" & Regex.Match(url, "Id=(\d+)").Groups(1).Value
+            Dim busqueda = http_Post(ana, "WFProceso_autocompletePartUiSearch", "{""identif"":""" & sesion & """,""query"":""Pér""}")
+            Assert.Contains("Luis Pérez (Técnico)", busqueda)
+            Assert.Equal("{""d"":""""}", http_Post(ana, "WFProceso_autocompletePartUiSelected", "{""identif"":""" & sesion & """,""value"":""3"",""modo"":""0""}"))
+            Dim lista = Site.PostBack(ana, url, page.Html, Nothing, "ButtonResultadoAniadirParticipante")
+            Assert.Matches("Luis P&#233;rez</td><td>Participante", lista.Html)
+            Assert.Null(Participante(url, 3))
+            Site.PostBack(ana, url, lista.Html, Nothing, "guardar")
+            Assert.Equal(0L, CLng(Participante(url, 3)))
+        End Using
+    End Sub
+
+    Private Shared Function http_Post(http As HttpClient, metodo As String, json As String) As String
+        Return http.PostAsync("ws/ajxproceso.ashx?m=" & metodo, New StringContent(json, Encoding.UTF8, "application/json")).Result.Content.ReadAsStringAsync().Result
+    End Function
+
+    <Fact>
+    Public Sub OnlyWhoDoesNotHoldThePhaseMayAssumeItAndAssumingStoresTheNotice()
+        Using ana = Site.Client("ana"), admin = Site.Client("admin")
+            Dim url = NuevaPeticion(ana, "4")
+            Dim id = Regex.Match(url, "Id=(\d+)").Groups(1).Value
+            Dim deAna = Site.GetPage(ana, url).Html
+            Assert.DoesNotContain("AsumirActividad(", deAna)
+            Assert.Contains("name=""BotonBifurcacionDelegar""", deAna)
+            Dim deAdmin = Site.GetPage(admin, url).Html
+            Assert.Contains("AsumirActividad(", deAdmin)
+            Assert.DoesNotContain("name=""BotonBifurcacionDelegar""", deAdmin)
+            Assert.Equal(302, Site.PostBack(admin, url, deAdmin, Nothing, "ButtonAsumirActividad").Status)
+            Assert.Equal(1L, CLng(Site.DbScalar("SELECT ContratoId FROM ProcesoContrato WHERE IdAgenda = " & id)))
+            Assert.Contains("ha asumido el control", CStr(Site.DbScalar("SELECT Texto FROM AgendaRespuesta WHERE ContratoId = 1 AND IdAgenda = " & id)))
+            Assert.Contains("Admin Sistema ha asumido el control de la fase", Site.GetPage(admin, url).Html)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DelegatingHandsThePhaseToThePersonPicked()
+        Using ana = Site.Client("ana")
+            Dim url = NuevaPeticion(ana, "6")
+            Dim id = Regex.Match(url, "Id=(\d+)").Groups(1).Value
+            Dim page = Site.GetPage(ana, url).Html
+            Assert.Equal("{""d"":""""}", http_Post(ana, "WFProceso_autocompletePartUiSelected", "{""identif"":""WFProceso" & id & """,""value"":""3"",""modo"":""D""}"))
+            Assert.Equal(302, Site.PostBack(ana, url, page, Nothing, "ButtonResultadoSelectorEmpleadosDelegar").Status)
+            Assert.Equal(3L, CLng(Site.DbScalar("SELECT ContratoId FROM ProcesoContrato WHERE IdAgenda = " & id)))
+            Assert.Equal(1L, CLng(Site.DbScalar("SELECT count(*) FROM AgendaTrabajo WHERE ContratoId = 3 AND IdAgenda = " & id)))
+            Assert.Contains("ha delegado el control exclusivo de la fase a%]Luis Pérez", CStr(Site.DbScalar("SELECT Texto FROM AgendaRespuesta WHERE IdAgenda = " & id)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GroupsAreCreatedFilledEmptiedAndDeletedButFavouritesStay()
+        Const Sel = "WFSelectorEmpleados.aspx?modo=1&identif=grupos&DatoEmpleado=PRUEBA_GRUPOS&campoforzarpostback=x"
+        Using ana = Site.Client("ana")
+            Dim encontrados = Buscar(ana, Sel, "Pérez")
+            Site.PostBack(ana, Sel, encontrados.Html, New Dictionary(Of String, String) From {{"HiddenIdSeleccionado", "3"}}, "BotonSeleccionar")
+            ' Opened again, luis is the person chosen.
+            Dim page = Site.PostBack(ana, Sel, Site.GetPage(ana, Sel).Html, Nothing, "TabButtonMisGrupos").Html
+            page = Site.PostBack(ana, Sel, page, New Dictionary(Of String, String) From {{"TextBoxNombreNuevoGrupo", "Guardias"}}, "HdnButtonNuevoGrupo").Html
+            Dim grupo = CStr(Site.DbScalar("SELECT Id FROM GrupoContrato WHERE Nombre = 'Guardias' AND IdContrato = 2"))
+            page = Site.PostBack(ana, Sel, page, New Dictionary(Of String, String) From {{"HiddenDropDownListGruposSelected", grupo}}, "ButtonAniadirAlGrupo").Html
+            Assert.Equal(1L, CLng(Site.DbScalar("SELECT count(*) FROM GrupoContratoMiembro WHERE ContratoId = 3 AND IdGrupo = " & grupo)))
+            page = Site.PostBack(ana, Sel, page, New Dictionary(Of String, String) From {{"HiddenDropDownListGruposSelected", grupo}}, "ButtonSacarDelGrupo").Html
+            Assert.Equal(0L, CLng(Site.DbScalar("SELECT count(*) FROM GrupoContratoMiembro WHERE IdGrupo = " & grupo)))
+            page = Site.PostBack(ana, Sel, page, New Dictionary(Of String, String) From {{"HiddenGrupoSeleccionado", "0"}}, "HdnButtonEliminarGrupo").Html
+            Assert.Contains("Favoritos no puede borrarse", page)
+            page = Site.PostBack(ana, Sel, page, New Dictionary(Of String, String) From {{"HiddenGrupoSeleccionado", grupo}}, "HdnButtonEliminarGrupo").Html
+            Assert.Equal(0L, CLng(Site.DbScalar("SELECT count(*) FROM GrupoContrato WHERE Id = " & grupo)))
+        End Using
+    End Sub
+#End Region
 End Class
