@@ -161,7 +161,7 @@ Partial Public Class WFProceso
 
         End Try
     End Sub
-    Protected Sub ButtonDeleteArchivo_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs)
+    Friend Sub ButtonDeleteArchivo_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs)
         Try
             ' The file id is whatever follows the BTNEliminarArchivo_ prefix in the button id. Ids
             ' that are not on the agenda are ignored.

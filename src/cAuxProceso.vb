@@ -73,8 +73,35 @@ Public Class cAuxProceso
     Public Shared Sub CargarHorarioParticipantes_(ByVal Com As cComunArea, ByVal Agenda As cAgenda, ByVal Contenedor As Control, ByVal Pagina As Page, ByVal Fecha As cCIBFecha)
     End Sub
 
-    ''' <summary>The item's files.</summary>
+    ''' <summary>
+    ''' The item's files: clicking a name opens it (ButtonDFicheroH gets its key, ButtonDFichero
+    ''' posts); on the process page each row has its delete button BTNEliminarArchivo_&lt;key&gt;.
+    ''' </summary>
     Public Shared Sub CargarListaArchivos(ByVal Com As cComunArea, ByVal Agenda As cAgenda, ByVal Contenedor As Control, ByVal Modo As eModoPresentacionProceso, ByVal Mail As Boolean)
+        Contenedor.Controls.Clear()
+        Dim Pagina As WFProceso = TryCast(Contenedor.Page, WFProceso)
+        Dim T As HtmlGenericControl = Tabla({String.Empty, Com.GetWord("¬Nombre", Nothing), Com.GetWord("¬Tamaño", Nothing)}, New List(Of String()))
+        Dim Archivos As Collection = Agenda.Archivos(False)
+        For i As Integer = 1 To Archivos.Count
+            Dim A As cAgendaArchivo = Archivos(i)
+            Dim Clave As String = If(cUtilCadena.IsNull(A.Id), A.RutaArchivoTemporal.GetHashCode.ToString, A.Id)
+            Dim Fila As New HtmlGenericControl("tr")
+            Dim Borrar As New HtmlGenericControl("td")
+            If Pagina IsNot Nothing AndAlso Not Mail Then
+                Dim Boton As New ImageButton With {.ID = "BTNEliminarArchivo_" & Clave, .ImageUrl = cAppIco.UrlIcoXNombre("erase.png", Com), .ToolTip = Com.GetWord("¬Eliminar", Nothing)}
+                Boton.OnClientClick = "return confirm(" & cUtilCadena.Str2JavascriptParametro(Com.GetWord("¬¿Desea eliminar el archivo?", Nothing), "'") & ");"
+                AddHandler Boton.Click, AddressOf Pagina.ButtonDeleteArchivo_Click
+                Borrar.Controls.Add(Boton)
+            End If
+            Dim Nombre As New HtmlGenericControl("td")
+            Nombre.Controls.Add(New HtmlAnchor With {.HRef = "#", .InnerText = A.Nombre})
+            CType(Nombre.Controls(0), HtmlAnchor).Attributes("onclick") = "$('#ButtonDFicheroH').val('" & Clave & "'); $('#ButtonDFichero').click(); return false;"
+            Fila.Controls.Add(Borrar)
+            Fila.Controls.Add(Nombre)
+            Fila.Controls.Add(New HtmlGenericControl("td") With {.InnerText = Format(A.Tamano / 1024, "0.0") & " KB"})
+            T.Controls.Add(Fila)
+        Next
+        Contenedor.Controls.Add(T)
     End Sub
 
     ''' <summary>The phase history of a process: from, to, by whom and when.</summary>
@@ -103,12 +130,33 @@ Public Class cAuxProceso
         Return String.Empty
     End Function
 
-    ''' <summary>Deletes one of the item's files.</summary>
+    ''' <summary>Deletes one of the item's files: a stored one from the database, one not stored yet from the temporary folder.</summary>
     Public Shared Sub DeleteArchivo_Agenda(ByVal Com As cComunArea, ByVal Agenda As cAgenda, ByVal IdArchivo As String, ByVal EsNuevo As Boolean)
+        Dim A As cAgendaArchivo = Agenda.Archivos(False)(IdArchivo)
+        If cUtilCadena.IsNull(A.Id) Then
+            If IO.File.Exists(A.RutaArchivoTemporal) Then IO.File.Delete(A.RutaArchivoTemporal)
+        Else
+            Com.BaseDatos.Ejecutar("DELETE FROM AgendaArchivo WHERE Id = @p0 AND IdAgenda = @p1", A.Id, Agenda.IdAgenda)
+        End If
+        Agenda.Archivos(False).Remove(IdArchivo)
     End Sub
 
-    ''' <summary>Sends one of the item's files to the browser.</summary>
+    ''' <summary>Sends one of the item's files to the browser, as a download.</summary>
     Public Shared Sub AbrirArchivo_Agenda(ByVal Com As cComunArea, ByVal Agenda As cAgenda, ByVal IdArchivo As String, ByVal Pagina As Page)
+        If Not Agenda.Archivos(False).Contains(IdArchivo) Then Exit Sub
+        Dim A As cAgendaArchivo = Agenda.Archivos(False)(IdArchivo)
+        Dim Contenido() As Byte
+        If cUtilCadena.IsNull(A.Id) Then
+            Contenido = IO.File.ReadAllBytes(A.RutaArchivoTemporal)
+        Else
+            Contenido = CType(Com.BaseDatos.Escalar("SELECT Contenido FROM AgendaArchivo WHERE Id = @p0 AND IdAgenda = @p1", A.Id, Agenda.IdAgenda), Byte())
+        End If
+        Dim R As HttpResponse = Pagina.Response
+        R.Clear()
+        R.ContentType = MimeMapping.GetMimeMapping(A.Nombre)
+        R.AddHeader("Content-Disposition", "attachment; filename=""" & A.Nombre.Replace("""", String.Empty) & """")
+        R.BinaryWrite(Contenido)
+        R.End()
     End Sub
 
     ''' <summary>Adds the links to the items that follow this one.</summary>

@@ -381,6 +381,16 @@ Namespace _Apunte
                     Trabajo.IdAgenda = IdAgenda
                     Trabajo.Insert(pCom)
                 Next
+                ' The files added since the last save.
+                If Not pArchivos Is Nothing Then
+                    For Each A As cAgendaArchivo In pArchivos
+                        If cUtilCadena.IsNull(A.Id) Then
+                            A.IdOrigen = IdAgenda
+                            If Not A.Insert() Then Throw New Exception(pCom.GetWord("¬Error al guardar el archivo", Nothing) & " " & A.Nombre)
+                        End If
+                    Next
+                    pArchivos = Nothing
+                End If
                 If Not pFormulario Is Nothing AndAlso pFormulario.CamposFormulario.Count > 0 Then
                     pFormulario.IdRegistroDatos = IdAgenda
                     If Not pFormulario.GuardarDatosDelFormulario(ErrTxt) Then Throw New Exception(ErrTxt)
