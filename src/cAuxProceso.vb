@@ -118,6 +118,25 @@ Public Class cAuxProceso
         Contenedor.Controls.Add(Tabla({Com.GetWord("¬Fecha", Nothing), Com.GetWord("¬Fase", Nothing), Com.GetWord("¬Respuesta", Nothing), Com.GetWord("¬Nueva fase", Nothing), Com.GetWord("¬Usuario", Nothing)}, Filas))
     End Sub
 
+    ''' <summary>
+    ''' The item's answers, newest first, as HTML: who, when and the text (its [%..%] blocks
+    ''' translated); those after the user's previous access are marked unread (class sinleer).
+    ''' </summary>
+    Public Shared Function HtmlRespuestas(ByVal Com As cComunArea, ByVal Agenda As cAgenda, ByVal AnteriorAcceso As cCIBFecha) As String
+        Dim Html As New Text.StringBuilder("<ul class='list-group PWRespuestas'>")
+        If cUtilCadena.IsNull(Agenda.IdAgenda) Then Return Html.Append("</ul>").ToString
+        Dim s As New cSelect_(Com.BaseDatos, "SELECT r.Fecha, r.Texto, e.Nombre || ' ' || COALESCE(e.Apellidos, '') AS Quien FROM AgendaRespuesta r LEFT JOIN Contrato c ON c.Id = r.ContratoId LEFT JOIN Empleado e ON e.Id = c.IdEmpleado WHERE r.IdAgenda = @p0 ORDER BY r.Fecha DESC, r.Id DESC", Agenda.IdAgenda)
+        Dim Desde As String = If(AnteriorAcceso Is Nothing OrElse AnteriorAcceso.IsNothing, String.Empty, CStr(AnteriorAcceso.ToSql))
+        Do Until s.EOF
+            Dim Fecha As String = CStr(s.Campo("Fecha"))
+            Dim Texto As String = Text.RegularExpressions.Regex.Replace(s.Campo("Texto") & "", "\[%(.*?)%\]", Function(m) Com.GetWord(m.Groups(1).Value, Nothing))
+            Html.Append("<li class='list-group-item" & If(String.CompareOrdinal(Fecha, Desde) > 0, " sinleer", String.Empty) & "'><b>" & HttpUtility.HtmlEncode(s.Campo("Quien") & "") & "</b> <small>" &
+                        HttpUtility.HtmlEncode(cUtilMisc.TimezoneSistema_A_TimeZoneUsuario(New cCIBFechaHora(Fecha), Com).ToString(Com.FormatoFechaHora)) & "</small><div>" & HttpUtility.HtmlEncode(Texto).Replace(vbLf, "<br/>") & "</div></li>")
+            s.MoveNext()
+        Loop
+        Return Html.Append("</ul>").ToString
+    End Function
+
     ''' <summary>Marks the item read (or unread) for the current user and records the access.</summary>
     Public Shared Sub MarcarcomoVisto(ByVal Agenda As cAgenda, ByVal Pagina As Page, ByVal Visto As Boolean)
         If cUtilCadena.IsNull(Agenda.IdAgenda) Then Exit Sub

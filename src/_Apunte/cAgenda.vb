@@ -190,10 +190,10 @@ Namespace _Apunte
             Participantes(True)
         End Sub
 
-        ''' <summary>Marks the item unseen for the participants other than the current user.</summary>
-        Public Sub CambiarANoVistoRestoDeParticipantes(ByVal Reservado As Boolean, ByVal Reservado2 As Boolean, Optional ByVal Reservado3 As Boolean = False)
-            If cUtilCadena.IsNull(IdAgenda) Then Exit Sub
-            pCom.BaseDatos.Ejecutar("UPDATE AgendaTrabajo SET Visto = 0 WHERE IdAgenda = @p0 AND ContratoId <> @p1", IdAgenda, pCom.MiContratoId)
+        ''' <summary>Marks the item unseen for every other participant (Todos), or else for its creator (Creador).</summary>
+        Public Sub CambiarANoVistoRestoDeParticipantes(ByVal Todos As Boolean, ByVal Creador As Boolean, Optional ByVal Reservado As Boolean = False)
+            If cUtilCadena.IsNull(IdAgenda) OrElse Not (Todos Or Creador) Then Exit Sub
+            pCom.BaseDatos.Ejecutar("UPDATE AgendaTrabajo SET Visto = 0 WHERE IdAgenda = @p0 AND ContratoId <> @p1 AND (@p2 = 1 OR ContratoId = (SELECT IdCreador FROM Agenda WHERE Id = @p0))", IdAgenda, pCom.MiContratoId, If(Todos, 1, 0))
         End Sub
 
         ''' <summary>The project the item belongs to; Nothing when none.</summary>

@@ -37,6 +37,9 @@ Public Class ajxproceso
                     Dim Modo As String = CStr(If(Datos.ContainsKey("modo"), Datos("modo"), String.Empty))
                     Contexto.Session("PROCESO_" & Aux.pAgenda.IdAgenda & "_INTERCAMBIO") = CStr(Datos("value")) & If(IsNumeric(Modo), "|" & Modo, String.Empty)
                     Resultado = String.Empty
+                Case "AsncRespuestas"
+                    ' A text not stored yet (kept for the save) is not stored here: the list is what is stored.
+                    Resultado = cAuxProceso.HtmlRespuestas(Aux.pb_Com, Aux.pAgenda, Aux.Fecha_AnteriorAcceso)
                 Case "autocompleteProyecto_Select"
                     Dim P As cProyecto = cProyecto.LoadXId(Aux.pb_Com, CStr(Datos("value")))
                     If P Is Nothing Then
