@@ -135,11 +135,11 @@ Partial Class WFProceso
             SelectTipoActividad.Controls.Clear()
 
             SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬--- Selecciona un tipo de actividad ---"), -1))
-            SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬Actividad"), 0))
-            SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬Envio"), 1))
-            SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬Reunion"), 2))
-            SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬Llamada"), 3))
-            SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬Visita"), 4))
+            SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬Actividad"), eCatalogAgenda.Actividades))
+            SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬Envio"), eCatalogAgenda.Envio))
+            SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬Reunion"), eCatalogAgenda.Reunion))
+            SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬Llamada"), eCatalogAgenda.Llamada))
+            SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬Visita"), eCatalogAgenda.Visita))
 
             'lista de Procesos disponibles para crear avisos o procesos desde el principio
             Dim ListaProcesos As Collection = cProceso.ListaProcesos(Me.cCom)

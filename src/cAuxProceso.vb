@@ -178,7 +178,13 @@ Public Class cAuxProceso
         R.End()
     End Sub
 
-    ''' <summary>Adds the links to the items that follow this one.</summary>
+    ''' <summary>Adds to the menu of the next items the link to one of them (in its own window, or in this one).</summary>
     Public Shared Sub Agenda_AddSiguienteS(ByVal Com As cComunArea, ByVal Agenda As cAgenda, ByVal Contenedor As HtmlControl, ByVal NuevaVentana As Boolean, ByVal Modo As Object)
+        Dim Href As String = Com.CrearCredencial("WFProceso.aspx?Id=" & Agenda.IdAgenda & If(NuevaVentana, String.Empty, "&navigate=1"), String.Empty)
+        Dim Enlace As New HtmlAnchor With {.HRef = Href, .InnerText = Agenda.Descripcion_}
+        If NuevaVentana Then Enlace.Attributes("onclick") = "javascript:AbrirVentanaTruncada('" & Href & "','Proceso_" & Agenda.IdAgenda & "'); return false;"
+        Dim Li As New HtmlGenericControl("li")
+        Li.Controls.Add(Enlace)
+        Contenedor.Controls.Add(Li)
     End Sub
 End Class

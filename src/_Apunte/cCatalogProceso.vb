@@ -279,9 +279,18 @@ Namespace _Apunte
             Return If(Valor Is Nothing OrElse IsDBNull(Valor) OrElse cUtilCadena.IsNull(Valor), ValidarMensaje, String.Empty)
         End Function
 
-        ''' <summary>The documents the user must sign before advancing (none when empty).</summary>
+        ''' <summary>The item the branch is being taken for (set when the process starts running it).</summary>
+        Friend IdAgendaEnCurso As Long
+
+        ''' <summary>The branch's documents (CatalogBifurcacionDocumento) not signed yet for the item in course, keyed by name (none when empty).</summary>
         Public Function DocumentosParafirmar() As Collection
-            Return New Collection
+            Dim Lista As New Collection
+            Dim s As New cSelect_(pCatalogProceso.pCom.BaseDatos, "SELECT d.Nombre FROM CatalogBifurcacionDocumento d WHERE d.IdBifurcacion = @p0 AND NOT EXISTS (SELECT 1 FROM AgendaFirma f WHERE f.IdAgenda = @p1 AND f.IdBifurcacion = d.IdBifurcacion AND f.Documento = d.Nombre AND f.Firmado = 1) ORDER BY d.Nombre", Id, IdAgendaEnCurso)
+            Do Until s.EOF
+                Lista.Add(New cDocumentoFirma With {.IdAgenda = IdAgendaEnCurso, .IdBifurcacion = Id, .Nombre = CStr(s.Campo("Nombre"))}, CStr(s.Campo("Nombre")))
+                s.MoveNext()
+            Loop
+            Return Lista
         End Function
     End Class
 
@@ -409,5 +418,14 @@ Namespace _Apunte
             If pElegidos.Count = 0 Then Return MyBase.ContratosRol()
             Return pElegidos.Select(Function(C) New cContratoRolInfo With {.IdContrato = C}).ToList
         End Function
+    End Class
+End Namespace
+
+Namespace _Apunte
+    ''' <summary>A document an item must have signed to advance through a branch.</summary>
+    <Serializable()> Public Class cDocumentoFirma
+        Public IdAgenda As Long
+        Public IdBifurcacion As String = String.Empty
+        Public Nombre As String = String.Empty
     End Class
 End Namespace

@@ -82,7 +82,7 @@ Namespace _Apunte
         Public Msjconfirm As String = String.Empty
         Public MsjconfirmType As cApunteGen.eTiposDeAlert = cApunteGen.eTiposDeAlert.Question
         Public Asincrono As Boolean = False
-        ''' <summary>A custom button's action: SQL run with @p0 = the item's id.</summary>
+        ''' <summary>A custom button's action: SQL run with @p0 = the item's id; the rows it returns (TipoFuncion, Valor) are its result functions.</summary>
         Public Accion As String = String.Empty
         <NonSerialized()> Private pCom As cComunArea
 
@@ -118,8 +118,7 @@ Namespace _Apunte
         ''' <summary>Runs the custom action; Nothing (with Err) when it fails.</summary>
         Public Function EvaluarYEjecutaraccion(ByVal Agenda As cAgenda, ByVal Formulario As cCatalogFormulario, ByRef Err As String) As cCalculo_Botones
             Try
-                pCom.BaseDatos.Ejecutar(Accion, Agenda.IdAgenda)
-                Return New cCalculo_Botones
+                Return New cCalculo_Botones With {.FuncionesResultadoCalculo = New cCalculoAccionResultados(pCom.BaseDatos, Accion, Agenda.IdAgenda)}
             Catch ex As Exception
                 Err = ex.Message
                 Return Nothing

@@ -31,10 +31,14 @@ Namespace _Apunte
         End Function
     End Class
 
-    ''' <summary>The token the signature application receives for the documents to sign.</summary>
+    ''' <summary>The token the signature application receives: the documents to sign are kept under it (AgendaFirma).</summary>
     Public Class cTokenFirma
         Public Shared Function CrearTokenFirma(ByVal Com As cComunArea, ByVal Documentos As Collection) As String
-            Return cUtilCadena.RamdomString(32)
+            Dim Token As String = cUtilCadena.RamdomString(32)
+            For Each D As cDocumentoFirma In Documentos
+                Com.BaseDatos.Ejecutar("INSERT INTO AgendaFirma (Token, IdAgenda, IdBifurcacion, Documento, Firmado, IdContrato) VALUES (@p0, @p1, @p2, @p3, 0, @p4)", Token, D.IdAgenda, D.IdBifurcacion, D.Nombre, Com.MiContratoId)
+            Next
+            Return Token
         End Function
     End Class
 End Namespace

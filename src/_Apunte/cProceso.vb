@@ -110,6 +110,7 @@ Namespace _Apunte
         ''' <summary>Starts a branch's rules: the rules of later moments run for this branch.</summary>
         Public Sub InicializaEjecucionDeReglas_(ByVal Bifurcacion As cCatalogProcesoRespuesta)
             pBifurcacionEnCurso = Bifurcacion
+            Bifurcacion.IdAgendaEnCurso = AgendaId
         End Sub
 
         ''' <summary>Runs the rules of the branch in course that belong to a moment (values set by earlier moments are seen by later ones).</summary>

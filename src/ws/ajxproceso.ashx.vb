@@ -40,6 +40,8 @@ Public Class ajxproceso
                 Case "AsncRespuestas"
                     ' A text not stored yet (kept for the save) is not stored here: the list is what is stored.
                     Resultado = cAuxProceso.HtmlRespuestas(Aux.pb_Com, Aux.pAgenda, Aux.Fecha_AnteriorAcceso)
+                Case "NuevaActividadSiguiente"
+                    Resultado = NuevaActividadSiguiente(Aux, Datos)
                 Case "autocompleteProyecto_Select"
                     Dim P As cProyecto = cProyecto.LoadXId(Aux.pb_Com, CStr(Datos("value")))
                     If P Is Nothing Then
@@ -57,6 +59,34 @@ Public Class ajxproceso
             Aux.pb_Com.BaseDatos.Cerrar()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Creates the item that follows the page's one (IdAnterior), with the date, time, duration,
+    ''' kind (and process), subject and project given, its creator as participant and, when asked,
+    ''' the current item's participants; answers the address that opens it.
+    ''' </summary>
+    Private Shared Function NuevaActividadSiguiente(ByVal Aux As cWFProcesoAux_, ByVal Datos As Dictionary(Of String, Object)) As String
+        Dim Com As cComunArea = Aux.pb_Com
+        Dim Anterior As cAgenda = Aux.pAgenda
+        Dim Nueva As New cAgenda(Com) With {.Tipo = CInt(Datos("tipo")), .Creador = Com.MiEmpleadoObject, .Asunto = CStr(Datos("asunto")), .IdAnterior = Anterior.IdAgenda,
+                                            .IdProyecto = Anterior.IdProyecto, .IdCliente = Anterior.IdCliente}
+        Dim Dia As Date = Date.ParseExact(CStr(Datos("fecha")), Com.FormatoFecha, Com.Cultura)
+        Dim Hora As Date
+        If Not cControlCampoFechaBase.MyTyparse_Hora(Com, CStr(Datos("hora")), Hora) Then Hora = Dia
+        Dim EnSistema As cCIBFechaHora = cUtilMisc.TimeZoneUsuario_A_TimezoneSistema(New cCIBFechaHora(Dia.Year, Dia.Month, Dia.Day, Hora.Hour, Hora.Minute), Com)
+        Nueva.Fecha = New cCIBFecha(EnSistema) : Nueva.Hora = New cCIBFecha(EnSistema)
+        Nueva.DuracionEstimada = CInt(TimeSpan.Parse(CStr(Datos("duracion")) & ":00").TotalMinutes)
+        If Nueva.Tipo = eCatalogAgenda.Proceso Then Nueva.NuevoProceso(CStr(Datos("tipoProceso")))
+        Nueva.Participantes(False)
+        If CBool(Datos("copiarParticipantes")) Then
+            For Each T As cAgendaTrabajo In Anterior.Participantes(True)
+                If Not Nueva.Participantes(False).Contains(CStr(T.ContratoId)) Then Nueva.Participantes(False).Add(New cAgendaTrabajo With {.ContratoId = T.ContratoId, .Modo = T.Modo, .IdContratoQuienIncorpora = Com.MiContratoId}, CStr(T.ContratoId))
+            Next
+        End If
+        Dim Err As String = String.Empty
+        If Not Nueva.Save(Err) Then Throw New Exception(Err)
+        Return Com.CrearCredencial("./WFProceso.aspx?Id=" & Nueva.IdAgenda, String.Empty)
+    End Function
 
     ''' <summary>The projects whose name or client's name contains the text, as the autocomplete lists them.</summary>
     Private Shared Function ProyectosXTexto(ByVal Com As cComunArea, ByVal Texto As String) As List(Of Dictionary(Of String, Object))

@@ -246,7 +246,7 @@ function NuevaActividadSiguiente(sesion, nuevaVentana) {
     if (!r.value) return;
     $('#MdlActMdNewA').modal('hide');
     if (nuevaVentana) AbrirVentanaTruncada(r.value, '');
-    else window.location.href = r.value;
+    else window.location.href = r.value + '&navigate=1';
 }
 
 // Custom button run without a postback: the page runs it with the form's data.
