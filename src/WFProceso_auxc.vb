@@ -80,6 +80,7 @@ Partial Class WFProceso
         cUtilMisc.Util_CrearTimeControl(DivFChProx, "THoraHMNA", cCIBFFFechaSiguiente.ToString(cCom.FormatoHora), Me, cCom)
 
         MdlActMdNewA_Body.Controls.Add(cUtilMisc.fAux_Script(cUtilMisc.Script_Para_ActivarDatepicker(cCom, TextFecha.ID)))
+        cUtilMisc.faux_AddMaskLibrary(Me)
         MdlActMdNewA_Body.Controls.Add(cUtilMisc.fAux_Script(" $('#" & THoraHM.ID & "').mask('00:00');"))
 
         'duración

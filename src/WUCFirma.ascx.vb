@@ -1,6 +1,7 @@
 ''' <summary>
 ''' The signature dialog: it shows the signature application at URLTk. When the documents are
-''' signed, the application clicks ButtonFirmado, which runs Metodo_Guardar.
+''' signed, the application clicks ButtonFirmado, which runs Metodo_Guardar; Cerrar (ButtonCancelar)
+''' closes it and leaves the phase as it was.
 ''' </summary>
 Public Class WUCFirma
     Inherits System.Web.UI.UserControl
@@ -10,6 +11,7 @@ Public Class WUCFirma
     Protected WithEvents DivVentana As HtmlGenericControl
     Protected WithEvents IFrameFirma As HtmlGenericControl
     Protected WithEvents ButtonFirmado As Button
+    Protected WithEvents ButtonCancelar As Button
     Protected WithEvents SpanCancelar As HtmlGenericControl
     Protected WithEvents ImgCancelar As HtmlImage
     Protected WithEvents SpanTxtCancelar As HtmlGenericControl
@@ -38,6 +40,10 @@ Public Class WUCFirma
     Public Sub ExpandirVistaModal()
         DivVentana.Style("display") = "block"
         WUCResponder.CapaModal(Me, True)
+    End Sub
+
+    Private Sub ButtonCancelar_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonCancelar.Click
+        WUCResponder.CapaModal(Me, False)
     End Sub
 
     Private Sub ButtonFirmado_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonFirmado.Click

@@ -175,7 +175,10 @@ Public Class cAuxProceso
         R.ContentType = MimeMapping.GetMimeMapping(A.Nombre)
         R.AddHeader("Content-Disposition", "attachment; filename=""" & A.Nombre.Replace("""", String.Empty) & """")
         R.BinaryWrite(Contenido)
-        R.End()
+        ' The page goes on after the file (its callers catch what Response.End throws): what it renders is not sent.
+        R.Flush()
+        R.SuppressContent = True
+        HttpContext.Current.ApplicationInstance.CompleteRequest()
     End Sub
 
     ''' <summary>Adds to the menu of the next items the link to one of them (in its own window, or in this one).</summary>

@@ -389,7 +389,7 @@ Public Class ProcesoTests
     End Sub
 
     Private Shared Function http_Post(http As HttpClient, metodo As String, json As String) As String
-        Return http.PostAsync("ws/ajxproceso.ashx?m=" & metodo, New StringContent(json, Encoding.UTF8, "application/json")).Result.Content.ReadAsStringAsync().Result
+        Return Herramienta(http, "ws/ajxproceso.ashx?m=" & metodo, json)
     End Function
 
     <Fact>
@@ -442,6 +442,133 @@ Public Class ProcesoTests
             Assert.Contains("Favoritos no puede borrarse", page)
             page = Site.PostBack(ana, Sel, page, New Dictionary(Of String, String) From {{"HiddenGrupoSeleccionado", grupo}}, "HdnButtonEliminarGrupo").Html
             Assert.Equal(0L, CLng(Site.DbScalar("SELECT count(*) FROM GrupoContrato WHERE Id = " & grupo)))
+        End Using
+    End Sub
+#End Region
+#Region "J15-J18: documents, answers, toolbar extras and the signature step"
+    Private Function Subir(http As HttpClient, url As String, html As String, nombre As String, contenido As String) As (Status As Integer, Html As String, Location As String)
+        Return Site.PostBack(http, url, html, Nothing, "ButtonAgregarFichero", ("FileUploadArchivoOld", nombre, Encoding.UTF8.GetBytes(contenido)))
+    End Function
+
+    Private Shared Function Id(url As String) As String
+        Return Regex.Match(url, "Id=(\d+)").Groups(1).Value
+    End Function
+
+    ''' <summary>POSTs JSON to one of the site's web methods (its address); answers its JSON.</summary>
+    Private Shared Function Herramienta(http As HttpClient, direccion As String, json As String) As String
+        Return http.PostAsync(direccion, New StringContent(json, Encoding.UTF8, "application/json")).Result.Content.ReadAsStringAsync().Result
+    End Function
+
+    <Fact>
+    Public Sub TwoFilesUploadedAreOpenedOneIsDeletedAndTheSaveStoresTheOther()
+        Using ana = Site.Client("ana")
+            Dim url = NuevaPeticion(ana, "2")
+            Dim page = Subir(ana, url, Site.GetPage(ana, url).Html, "uno.txt", "primero").Html
+            page = Subir(ana, url, page, "dos.txt", "segundo").Html
+            Assert.Contains("dos.txt", page)
+            Assert.Equal(0L, CLng(Site.DbScalar("SELECT count(*) FROM AgendaArchivo WHERE IdAgenda = " & Id(url))))
+            Dim claves = Regex.Matches(HttpUtility.HtmlDecode(page), "\$\('#ButtonDFicheroH'\)\.val\('([^']*)'\)")
+            Dim abierto = Site.PostBack(ana, url, page, New Dictionary(Of String, String) From {{"ButtonDFicheroH", claves(1).Groups(1).Value}}, "ButtonDFichero")
+            Assert.Equal("segundo", abierto.Html)
+            page = Site.PostBack(ana, url, page, Nothing, Regex.Match(page, "name=""([^""]*BTNEliminarArchivo_[^""]*)""").Groups(1).Value).Html
+            Assert.DoesNotContain("uno.txt", page)
+            Site.PostBack(ana, url, page, Nothing, "guardar")
+            Assert.Equal("dos.txt", CStr(Site.DbScalar("SELECT group_concat(Nombre) FROM AgendaArchivo WHERE IdAgenda = " & Id(url))))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AForbiddenFileTypeIsRefusedAndTheStoreAtOnceSettingStoresAFileWithoutASave()
+        Using ana = Site.Client("ana")
+            Dim url = NuevaPeticion(ana, "2")
+            Dim r = Subir(ana, url, Site.GetPage(ana, url).Html, "programa.exe", "MZ")
+            Assert.Contains("Tipo de archivo no permitido: exe", r.Html)
+            Assert.DoesNotContain("programa.exe", r.Html)
+            Site.DbScalar("UPDATE Opcion SET Habilitado = 1 WHERE Clave = 'CONFIG_AGENDA_GUARDAR_ARCHIVOS_AL_INCORPORAR'")
+            Try
+                Subir(ana, url, Site.GetPage(ana, url).Html, "ya.txt", "ahora")
+                Assert.Equal("ya.txt", CStr(Site.DbScalar("SELECT group_concat(Nombre) FROM AgendaArchivo WHERE IdAgenda = " & Id(url))))
+            Finally
+                Site.DbScalar("UPDATE Opcion SET Habilitado = 0 WHERE Clave = 'CONFIG_AGENDA_GUARDAR_ARCHIVOS_AL_INCORPORAR'")
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ANotifyAllAndAReplyToTheCreatorReachTheOtherParticipantAsUnread()
+        Using ana = Site.Client("ana"), luis = Site.Client("luis")
+            Dim url = NuevaPeticion(ana, "2")
+            Site.DbScalar("INSERT INTO AgendaTrabajo (IdAgenda, ContratoId, Visto, FUltAcc) VALUES (" & Id(url) & ", 3, 1, '2024-01-01 00:00:00')")
+            Site.GetPage(ana, url)
+            Assert.Equal("{""d"":[""""]}", Herramienta(ana, "ws/ajxtool.asmx/agendaRespuestaResponder", "{""identif"":""WFProceso" & Id(url) & """,""t"":true,""c"":true,""r"":""Aviso para todos""}"))
+            Assert.Equal(0L, CLng(Site.DbScalar("SELECT Visto FROM AgendaTrabajo WHERE ContratoId = 3 AND IdAgenda = " & Id(url))))
+            Site.GetPage(luis, url)
+            Assert.Matches("sinleer'><b>Ana Garc[^<]*</b> <small>[^<]*</small><div>Aviso para todos<", Regex.Unescape(http_Post(luis, "AsncRespuestas", "{""identif"":""WFProceso" & Id(url) & """}")))
+            Assert.Equal("{""d"":[""""]}", Herramienta(luis, "ws/ajxtool.asmx/agendaRespuestaResponder", "{""identif"":""WFProceso" & Id(url) & """,""t"":false,""c"":true,""r"":""Respuesta""}"))
+            Assert.Equal(0L, CLng(Site.DbScalar("SELECT Visto FROM AgendaTrabajo WHERE ContratoId = 2 AND IdAgenda = " & Id(url))))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WithoutTheStoreAtOnceSettingAnAnswerIsStoredByTheSave()
+        Site.DbScalar("UPDATE Opcion SET Habilitado = 0 WHERE Clave = 'CONFIG_AGENDA_GUARDAR_RESPUESTAS_AL_INCORPORAR'")
+        Try
+            Using ana = Site.Client("ana")
+                Dim url = NuevaPeticion(ana, "2")
+                Dim page = Site.GetPage(ana, url).Html
+                Assert.Contains("id=""WUCResponderajx""", page)
+                Site.PostBack(ana, url, page, New Dictionary(Of String, String) From {{"WUCResponderajx", "Guardada al grabar"}}, "guardar")
+                Assert.Equal("Guardada al grabar", CStr(Site.DbScalar("SELECT Texto FROM AgendaRespuesta WHERE IdAgenda = " & Id(url))))
+            End Using
+        Finally
+            Site.DbScalar("UPDATE Opcion SET Habilitado = 1 WHERE Clave = 'CONFIG_AGENDA_GUARDAR_RESPUESTAS_AL_INCORPORAR'")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheMarkTogglesANextActivityOpensWithPreviousBackAndACustomButtonRuns()
+        Using ana = Site.Client("ana")
+            Dim url = NuevaPeticion(ana, "2")
+            Dim page = Site.GetPage(ana, url).Html
+            Dim sesion = "{""identif"":""WFProceso" & Id(url) & """"
+            Assert.Contains("""1""", Herramienta(ana, "ws/ajxtool.asmx/agendaMarca", sesion & "}"))
+            Assert.Equal(1L, CLng(Site.DbScalar("SELECT Marca FROM AgendaTrabajo WHERE ContratoId = 2 AND IdAgenda = " & Id(url))))
+            Dim siguiente = http_Post(ana, "NuevaActividadSiguiente", sesion & ",""fecha"":""20/12/2026"",""hora"":""10:00"",""duracion"":""01:00"",""tipo"":""1"",""tipoProceso"":"""",""asunto"":""Paso siguiente"",""copiarParticipantes"":true}")
+            Dim nueva = Regex.Match(siguiente, "WFProceso\.aspx\?Id=(\d+)").Groups(1).Value
+            Assert.Equal(Id(url), CStr(Site.DbScalar("SELECT IdAnterior FROM Agenda WHERE Asunto = 'Paso siguiente' AND Id = " & nueva)))
+            Dim abierta = Site.GetPage(ana, "WFProceso.aspx?Id=" & nueva & "&navigate=1").Html
+            Assert.Contains("location.href=&#39;WFProceso.aspx?Id=" & Id(url) & "&amp;navigate=1&#39;", abierta)
+            Assert.Contains("WFProceso.aspx?Id=" & nueva, Site.GetPage(ana, url).Html)
+            Dim r = Site.PostBack(ana, url, Site.GetPage(ana, url).Html, Nothing, "cabctrlcustom1000")
+            Assert.Contains("La actividad está en curso", r.Html)
+            Assert.Equal(1L, CLng(Site.DbScalar("SELECT EstadoActividad FROM Agenda WHERE Id = " & Id(url))))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ABranchWithADocumentToSignAdvancesOnceTheSignatureApplicationSignsIt()
+        Using ana = Site.Client("ana")
+            Dim url = NuevaPeticion(ana, "3")
+            Dim r = Avanzar(ana, url, "6")
+            Dim token = Regex.Match(r.Html, "src=""\.\./webfirma/firmad\.aspx\?tk=(\w+)""").Groups(1).Value
+            Assert.Equal(1L, Fase(url))
+            Assert.Contains("""documento"":""Petición de vacaciones"",""firmado"":true", ana.PostAsync("ws/firmas.ashx?tk=" & token, Nothing).Result.Content.ReadAsStringAsync().Result)
+            Assert.Equal(302, Site.PostBack(ana, url, r.Html, Nothing, "WUCFirmaDocumentos$ButtonFirmado").Status)
+            Assert.Equal(2L, Fase(url))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AClosedSignatureDialogLeavesThePhaseAsItWas()
+        Using ana = Site.Client("ana")
+            Dim url = NuevaPeticion(ana, "3")
+            Dim r = Avanzar(ana, url, "6")
+            Assert.Contains("PWFirma panel panel-default"" style=""display:block", r.Html)
+            r = Site.PostBack(ana, url, r.Html, Nothing, "WUCFirmaDocumentos$ButtonCancelar")
+            Assert.Contains("PWFirma panel panel-default"" style=""display:none", r.Html)
+            Assert.Contains("id=""DivCapaModal"" class=""WFProcesoCapaModal"" style=""display:none", r.Html)
+            Assert.Equal(1L, Fase(url))
+            Assert.Equal(0L, CLng(Site.DbScalar("SELECT count(*) FROM AgendaFirma WHERE Firmado = 1 AND IdAgenda = " & Id(url))))
         End Using
     End Sub
 #End Region

@@ -116,7 +116,7 @@ Public Class SiteFixture
     ''' Nothing removes the field), then the clicked button's name=value. A clickedButton that is no
     ''' submit button of the form becomes __EVENTTARGET (a link button or auto postback).
     ''' </summary>
-    Public Function PostBack(http As HttpClient, url As String, html As String, fields As Dictionary(Of String, String), clickedButton As String) As (Status As Integer, Html As String, Location As String)
+    Public Function PostBack(http As HttpClient, url As String, html As String, fields As Dictionary(Of String, String), clickedButton As String, Optional upload As (Field As String, FileName As String, Content As Byte()) = Nothing) As (Status As Integer, Html As String, Location As String)
         Dim form = Regex.Match(html, "<form\b.*?</form>", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
         Dim body = If(form.Success, form.Value, html)
         Dim values As New List(Of KeyValuePair(Of String, String))
@@ -128,7 +128,9 @@ Public Class SiteFixture
             Dim kind = If(a.ContainsKey("type"), a("type").ToLowerInvariant(), "text")
             Dim value = If(a.ContainsKey("value"), a("value"), "")
             Select Case kind
-                Case "submit", "button", "image", "reset"
+                Case "image"
+                    If a("name") = clickedButton Then values.Add(Pair(clickedButton & ".x", "1")) : values.Add(Pair(clickedButton & ".y", "1")) : clickedButton = Nothing
+                Case "submit", "button", "reset"
                     If a("name") = clickedButton Then buttonValue = value
                 Case "checkbox", "radio"
                     If a.ContainsKey("checked") Then values.Add(Pair(a("name"), If(a.ContainsKey("value"), value, "on")))
@@ -190,6 +192,14 @@ Public Class SiteFixture
             End If
         End If
 
+        If upload.Field IsNot Nothing Then
+            Dim multipart As New MultipartFormDataContent()
+            For Each p In values
+                multipart.Add(New StringContent(p.Value, Encoding.UTF8), p.Key)
+            Next
+            multipart.Add(New ByteArrayContent(upload.Content), upload.Field, upload.FileName)
+            Return Answer(http.PostAsync(url, multipart).Result)
+        End If
         Dim encoded = String.Join("&", values.Select(Function(p) HttpUtility.UrlEncode(p.Key) & "=" & HttpUtility.UrlEncode(p.Value)))
         Dim content As New StringContent(encoded, Encoding.UTF8, "application/x-www-form-urlencoded")
         Return Answer(http.PostAsync(url, content).Result)

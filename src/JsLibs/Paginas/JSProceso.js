@@ -62,9 +62,26 @@ function WFProceso_MetodoPagina(metodo, datos, siFalla, alTerminar) {
 function WFProceso_SubirArchivos(ficheros) {
     var destino = document.getElementById('FileUploadArchivoOld');
     if (!ficheros || ficheros.length === 0 || !destino) return;
-    destino.files = ficheros;
     PantallaEnEspera('');
-    $('#ButtonAgregarFichero').click();
+    // The page takes one file a postback: all but the last are posted in turn with the form's
+    // state, the last one by the button, whose answer shows them all.
+    var lista = Array.prototype.slice.call(ficheros);
+    var ultimo = lista.pop();
+    var cadena = Promise.resolve();
+    lista.forEach(function (f) {
+        cadena = cadena.then(function () {
+            var datos = new FormData(destino.form);
+            datos.set('FileUploadArchivoOld', f);
+            datos.set('ButtonAgregarFichero', '+');
+            return fetch(destino.form.action, { method: 'POST', body: datos, credentials: 'include' });
+        });
+    });
+    cadena.then(function () {
+        var dt = new DataTransfer();
+        dt.items.add(ultimo);
+        destino.files = dt.files;
+        $('#ButtonAgregarFichero').click();
+    });
 }
 
 // ---- Waiting layer and messages ----
