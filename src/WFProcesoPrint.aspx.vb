@@ -95,7 +95,7 @@ Partial Public Class WFProcesoPrint
     ''' <summary>
     ''' Replies newer than this date are counted as unread in Respuestas2Html.
     ''' </summary>
-    Protected Fecha_AnteriorAcceso As _Comunes.cALVAVEXFecha = New _Comunes.cALVAVEXFecha
+    Protected Fecha_AnteriorAcceso As cALVAVEXFecha = New cALVAVEXFecha
 
     Protected Overloads Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
@@ -1115,6 +1115,7 @@ Partial Public Class WFProcesoPrint
 
 
                 Dim Btn_AceptarRespuesta As Button = New Button
+                Btn_AceptarRespuesta.ID = "ProcesoPrint_BtnResponder"
                 Btn_AceptarRespuesta.Text = cCom.GetWord("¬Aceptar", Nothing)
                 Btn_AceptarRespuesta.CssClass = " btn btn-default PWButton "
                 Btn_AceptarRespuesta.Style("margin") = "5px"

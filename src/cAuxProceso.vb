@@ -123,18 +123,9 @@ Public Class cAuxProceso
     ''' translated); those after the user's previous access are marked unread (class sinleer).
     ''' </summary>
     Public Shared Function HtmlRespuestas(ByVal Com As cComunArea, ByVal Agenda As cAgenda, ByVal AnteriorAcceso As cCIBFecha) As String
-        Dim Html As New Text.StringBuilder("<ul class='list-group PWRespuestas'>")
-        If cUtilCadena.IsNull(Agenda.IdAgenda) Then Return Html.Append("</ul>").ToString
-        Dim s As New cSelect_(Com.BaseDatos, "SELECT r.Fecha, r.Texto, e.Nombre || ' ' || COALESCE(e.Apellidos, '') AS Quien FROM AgendaRespuesta r LEFT JOIN Contrato c ON c.Id = r.ContratoId LEFT JOIN Empleado e ON e.Id = c.IdEmpleado WHERE r.IdAgenda = @p0 ORDER BY r.Fecha DESC, r.Id DESC", Agenda.IdAgenda)
-        Dim Desde As String = If(AnteriorAcceso Is Nothing OrElse AnteriorAcceso.IsNothing, String.Empty, CStr(AnteriorAcceso.ToSql))
-        Do Until s.EOF
-            Dim Fecha As String = CStr(s.Campo("Fecha"))
-            Dim Texto As String = Text.RegularExpressions.Regex.Replace(s.Campo("Texto") & "", "\[%(.*?)%\]", Function(m) Com.GetWord(m.Groups(1).Value, Nothing))
-            Html.Append("<li class='list-group-item" & If(String.CompareOrdinal(Fecha, Desde) > 0, " sinleer", String.Empty) & "'><b>" & HttpUtility.HtmlEncode(s.Campo("Quien") & "") & "</b> <small>" &
-                        HttpUtility.HtmlEncode(cUtilMisc.TimezoneSistema_A_TimeZoneUsuario(New cCIBFechaHora(Fecha), Com).ToString(Com.FormatoFechaHora)) & "</small><div>" & HttpUtility.HtmlEncode(Texto).Replace(vbLf, "<br/>") & "</div></li>")
-            s.MoveNext()
-        Loop
-        Return Html.Append("</ul>").ToString
+        Dim Vista As New cVistaPrevia(Com, False)
+        Vista.GenerarPreviewWebMensajes(Agenda.IdAgenda, AnteriorAcceso, String.Empty, 0)
+        Return Vista.HtmlC.ToString
     End Function
 
     ''' <summary>Marks the item read (or unread) for the current user and records the access.</summary>
@@ -189,5 +180,28 @@ Public Class cAuxProceso
         Dim Li As New HtmlGenericControl("li")
         Li.Controls.Add(Enlace)
         Contenedor.Controls.Add(Li)
+    End Sub
+
+    ''' <summary>Gives a table the inline styles a mail reader needs (it keeps no style sheet).</summary>
+    Public Shared Sub Preview_TableStyleForMailIt(ByVal T As HtmlTable)
+        T.Style("border-collapse") = "collapse"
+        T.Style("width") = "100%"
+        For Each Fila As HtmlTableRow In T.Rows
+            For Each Celda As HtmlTableCell In Fila.Cells
+                Celda.Style("padding") = "2px 5px"
+                Celda.Style("vertical-align") = "top"
+            Next
+        Next
+    End Sub
+
+    Public Shared Sub Preview_TableStyleForMailIt(ByVal T As WebControls.Table)
+        T.Style("border-collapse") = "collapse"
+        T.Style("width") = "100%"
+        For Each Fila As WebControls.TableRow In T.Rows
+            For Each Celda As WebControls.TableCell In Fila.Cells
+                Celda.Style("padding") = "2px 5px"
+                Celda.Style("border") = "1px solid #ddd"
+            Next
+        Next
     End Sub
 End Class

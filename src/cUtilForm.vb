@@ -16,4 +16,14 @@ Public Module cUtilForm
         C.ConstruirCampos()
         Return C
     End Function
+
+    ''' <summary>Sends the file that a form's file field names (one of the item's files) to the browser.</summary>
+    Public Sub DownloadFileFromCampo(ByVal Com As cComunArea, ByVal Pagina As Page, ByVal Formulario As cCatalogFormulario, ByVal IdAgenda As String, ByVal NombreCampo As String)
+        If Not Formulario.CamposFormulario.Contains(NombreCampo) Then Exit Sub
+        Dim Agenda As New cAgenda(Com)
+        Agenda.LoadXId(IdAgenda)
+        For Each A As cAgendaArchivo In Agenda.Archivos(False)
+            If A.Nombre = CType(Formulario.CamposFormulario(NombreCampo), cCatalogProcesoCampo).Valor Then cAuxProceso.AbrirArchivo_Agenda(Com, Agenda, A.Id, Pagina) : Exit Sub
+        Next
+    End Sub
 End Module

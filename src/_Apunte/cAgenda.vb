@@ -102,14 +102,11 @@ Namespace _Apunte
             End Get
         End Property
 
-        ''' <summary>The duration in minutes (as DuracionEstimada).</summary>
-        Public Property Minutos As Integer
+        ''' <summary>The duration (DuracionEstimada, in minutes) as hours and minutes, HHMM: 90 minutes are 130.</summary>
+        Public ReadOnly Property Minutos As Integer
             Get
-                Return DuracionEstimada
+                Return (DuracionEstimada \ 60) * 100 + DuracionEstimada Mod 60
             End Get
-            Set(ByVal Valor As Integer)
-                DuracionEstimada = Valor
-            End Set
         End Property
 
         Public ReadOnly Property Titulo As String
@@ -118,8 +115,8 @@ Namespace _Apunte
             End Get
         End Property
 
-        ''' <summary>Loads the item; a missing item raises a cCIBException.</summary>
-        Public Sub LoadXId(ByVal Id As String)
+        ''' <summary>Loads the item (True); a missing item raises a cCIBException.</summary>
+        Public Function LoadXId(ByVal Id As String) As Boolean
             Dim s As New cSelect_(pCom.BaseDatos, "SELECT a.*, c.IdEmpleado FROM Agenda a LEFT JOIN Contrato c ON c.Id = a.IdCreador WHERE a.Id = @p0", Id)
             If s.EOF Then Throw New cCIBException(pCom, pCom.GetWord("¬El recurso al que intenta acceder no se encuentra o está deshabilitado", Nothing) & " [" & Id & "]", "cAgenda.LoadXId")
             IdAgenda = CStr(s.Campo("Id"))
@@ -149,7 +146,8 @@ Namespace _Apunte
                 pProceso = New cProceso(pCom)
                 If Not pProceso.LoadXAgenda(IdAgenda) Then pProceso = Nothing
             End If
-        End Sub
+            Return True
+        End Function
 
         ''' <summary>
         ''' The participants keyed by contract id: cAgendaTrabajo rows once loaded from the
@@ -203,6 +201,42 @@ Namespace _Apunte
                 Return cProyecto.LoadXId(pCom, IdProyecto)
             End Get
         End Property
+
+        Public ReadOnly Property NbCliente As String
+            Get
+                Return If(Proyecto Is Nothing, String.Empty, Proyecto.NbCliente)
+            End Get
+        End Property
+
+        Public ReadOnly Property NBProyecto As String
+            Get
+                Return If(Proyecto Is Nothing, String.Empty, Proyecto.Nombre)
+            End Get
+        End Property
+
+        Public ReadOnly Property NombreCompletoCreador As String
+            Get
+                Return If(Creador Is Nothing, String.Empty, Creador.NombreCompleto)
+            End Get
+        End Property
+
+        Public ReadOnly Property EsProceso As Boolean
+            Get
+                Return Proceso IsNot Nothing
+            End Get
+        End Property
+
+        ''' <summary>The item's contact people (AgendaContacto).</summary>
+        Public Function Contactos(ByVal Recargar As Boolean) As Collection
+            Dim Lista As New Collection
+            Dim s As New cSelect_(pCom.BaseDatos, "SELECT * FROM AgendaContacto WHERE IdAgenda = @p0 ORDER BY Id", IdAgenda)
+            Do Until s.EOF
+                Lista.Add(New cAgendaContacto With {.NombreCompleto = s.Campo("Nombre") & "", .NbPuesto = s.Campo("Puesto") & "", .Telefono = s.Campo("Telefono") & "", .Movil = s.Campo("Movil") & "",
+                                                    .Fax = s.Campo("Fax") & "", .eMail = s.Campo("eMail") & "", .Direccion = s.Campo("Direccion") & ""})
+                s.MoveNext()
+            Loop
+            Return Lista
+        End Function
 
         ''' <summary>Whether the user sees the whole header: a notified participant sees the answers only.</summary>
         Public ReadOnly Property VerCabeceraCompleta As Boolean
@@ -449,7 +483,7 @@ Namespace _Apunte
         Public ContratoId As Long
         Public Modo As eModoAgenda = eModoAgenda.ModoParticipanteNormal
         Public Visto As Boolean = False
-        Public Marca As Boolean = False
+        Private pMarca As Boolean = False
         Public IdContratoQuienIncorpora As Long
         Public FUltAcc As Object
         Public ParticipanteNb As String = String.Empty
@@ -466,6 +500,17 @@ Namespace _Apunte
             pCom = Com
         End Sub
 
+        ''' <summary>The user's follow-up mark; setting it stores it on a stored row.</summary>
+        Public Property Marca As Boolean
+            Get
+                Return pMarca
+            End Get
+            Set(ByVal Valor As Boolean)
+                pMarca = Valor
+                If Id <> 0 AndAlso pCom IsNot Nothing Then pCom.BaseDatos.Ejecutar("UPDATE AgendaTrabajo SET Marca = @p0 WHERE Id = @p1", If(Valor, 1, 0), Id)
+            End Set
+        End Property
+
         ''' <summary>Adds this participant to its item (as Insert(Com), with the context it was made with).</summary>
         Public Sub Insert()
             Insert(pCom)
@@ -475,8 +520,8 @@ Namespace _Apunte
             Dim Lista As New List(Of cAgendaTrabajo)
             Dim s As New cSelect_(Com.BaseDatos, "SELECT Id, IdAgenda, ContratoId, Modo, Visto, Marca, IdContratoQuienIncorpora, FUltAcc FROM AgendaTrabajo WHERE IdAgenda = @p0 ORDER BY Id", IdAgenda)
             Do Until s.EOF
-                Lista.Add(New cAgendaTrabajo With {.Id = s.Campo("Id"), .IdAgenda = s.Campo("IdAgenda"), .ContratoId = s.Campo("ContratoId"), .Modo = CInt(s.CampoNumSiExiste("Modo")),
-                          .Visto = s.CampoNumSiExiste("Visto") <> 0, .Marca = s.CampoNumSiExiste("Marca") <> 0, .IdContratoQuienIncorpora = s.CampoNumSiExiste("IdContratoQuienIncorpora"), .FUltAcc = s.Campo("FUltAcc")})
+                Lista.Add(New cAgendaTrabajo(Com) With {.Id = s.Campo("Id"), .IdAgenda = s.Campo("IdAgenda"), .ContratoId = s.Campo("ContratoId"), .Modo = CInt(s.CampoNumSiExiste("Modo")),
+                          .Visto = s.CampoNumSiExiste("Visto") <> 0, .pMarca = s.CampoNumSiExiste("Marca") <> 0, .IdContratoQuienIncorpora = s.CampoNumSiExiste("IdContratoQuienIncorpora"), .FUltAcc = s.Campo("FUltAcc")})
                 s.MoveNext()
             Loop
             Return Lista

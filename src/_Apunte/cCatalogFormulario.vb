@@ -21,6 +21,9 @@ Namespace _Apunte
             InformacionCargada = 2
             CargadoSoloUnNodoXML = 3
             EstructuraFormularioCargada = 4
+            EstaczioEditor = CabeceraCargada
+            InfoFormulario = InformacionCargada
+            EstructuraFormulario = EstructuraFormularioCargada
         End Enum
 
         Public EstadoDecarga As eEstadoDeCargaDelFormulario = eEstadoDeCargaDelFormulario.SinCargar

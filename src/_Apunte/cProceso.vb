@@ -55,6 +55,11 @@ Namespace _Apunte
             Return pFase
         End Function
 
+        ''' <summary>The process's phase changes (ProcesoHistorico rows), oldest first.</summary>
+        Public Function HistorialProceso(ByVal Recargar As Boolean) As DataRowCollection
+            Return pCom.BaseDatos.Tabla("SELECT * FROM ProcesoHistorico WHERE IdAgenda = @p0 ORDER BY Id", AgendaId).Rows
+        End Function
+
         ''' <summary>The process's forms by name.</summary>
         Public ReadOnly Property Formularios As Collection
             Get

@@ -29,6 +29,12 @@ Namespace _Apunte
             Return Text.RegularExpressions.Regex.Replace(Texto, "\[\[(.*?)\]\]", Function(m) Com.GetWord(m.Groups(1).Value, Nothing))
         End Function
 
+        ''' <summary>The shown part of a subform table's cell: a list value is kept as "key|text".</summary>
+        Public Shared Function ExtraerValorParaTablaCamposFormularios(ByVal Texto As String) As String
+            If Texto Is Nothing OrElse Not Texto.Contains("|") Then Return Texto
+            Return Texto.Substring(Texto.IndexOf("|"c) + 1)
+        End Function
+
         ''' <summary>The text translated, without its icon marker.</summary>
         Public Shared Function Grupo_Icono_Idioma(ByVal Com As cComunArea, ByVal Texto As String) As String
             Return Traducir(Com, QuitarIndicadorDeIcono(Texto))

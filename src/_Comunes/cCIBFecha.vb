@@ -48,6 +48,11 @@ Namespace _Comunes
             End Get
         End Property
 
+        ''' <summary>Whether a date is missing or empty.</summary>
+        Public Shared Function IsNothingOrNull(ByVal Valor As cCIBFecha) As Boolean
+            Return Valor Is Nothing OrElse Valor.IsNothing
+        End Function
+
         Public ReadOnly Property Fecha As Date
             Get
                 If IsNothing Then Return Date.MinValue

@@ -17,8 +17,8 @@ Namespace _Comunes
             Return CStr(Valor).Trim
         End Function
 
-        Public Shared Function Str2Bool(ByVal Valor As Object) As Boolean
-            If IsNull(Valor) Then Return False
+        Public Shared Function Str2Bool(ByVal Valor As Object, Optional ByVal SiVacio As Boolean = False) As Boolean
+            If IsNull(Valor) Then Return SiVacio
             Select Case CStr(Valor).Trim.ToLowerInvariant
                 Case "1", "true", "si", "sí", "s", "yes", "on", "-1" : Return True
             End Select

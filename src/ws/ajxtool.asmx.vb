@@ -20,7 +20,6 @@ Public Class ajxtool
         If A Is Nothing OrElse A.pAgenda.ParticipanteActual Is Nothing OrElse cUtilCadena.IsNull(A.pAgenda.IdAgenda) Then Return {"¬Sesión caducada"}
         Dim Com As cComunArea = A.pb_Com
         Dim Marca As Boolean = Not A.pAgenda.Marca
-        cAgendaTrabajo.MarcarSeguimientoMasivo(Com, Marca, A.pAgenda.IdAgenda)
         A.pAgenda.ParticipanteActual.Marca = Marca
         Dim Texto As String = Com.GetWord(If(Marca, "¬Quitar marca de seguimiento", "¬Marcar para seguimiento"), Nothing)
         Com.BaseDatos.Cerrar()

@@ -451,7 +451,7 @@ Public Class ProcesoTests
     End Function
 
     Private Shared Function Id(url As String) As String
-        Return Regex.Match(url, "Id=(\d+)").Groups(1).Value
+        Return Regex.Match(url, "Id=(\d+)", RegexOptions.IgnoreCase).Groups(1).Value
     End Function
 
     ''' <summary>POSTs JSON to one of the site's web methods (its address); answers its JSON.</summary>
@@ -569,6 +569,85 @@ Public Class ProcesoTests
             Assert.Contains("id=""DivCapaModal"" class=""WFProcesoCapaModal"" style=""display:none", r.Html)
             Assert.Equal(1L, Fase(url))
             Assert.Equal(0L, CLng(Site.DbScalar("SELECT count(*) FROM AgendaFirma WHERE Firmado = 1 AND IdAgenda = " & Id(url))))
+        End Using
+    End Sub
+#End Region
+#Region "J19: the print view and the token page"
+    ''' <summary>ana's new activity of the subject given, with a contact person; returns its id.</summary>
+    Private Function NuevaActividad(ana As HttpClient, asunto As String) As String
+        Dim item = Id(Crear(ana, "WFProceso.aspx?Id=0&TA=1&navigate=1", New Dictionary(Of String, String) From {{"TAsunto", asunto}}))
+        Site.DbScalar("INSERT INTO AgendaContacto (IdAgenda, Nombre, Puesto, Telefono) VALUES (" & item & ", 'Pablo Gil', 'Encargado', '600 000 111')")
+        Return item
+    End Function
+
+    <Fact>
+    Public Sub ThePrintViewShowsTheItemsSectionsMarksItReadAndItsButtonsToggleTheMarkAndOpenAFile()
+        Using ana = Site.Client("ana")
+            Dim item = NuevaActividad(ana, "Vista de impresión")
+            Site.DbScalar("UPDATE AgendaTrabajo SET Visto = 0 WHERE IdAgenda = " & item)
+            Site.DbScalar("INSERT INTO AgendaArchivo (IdAgenda, Nombre, Tamano, Contenido) VALUES (" & item & ", 'acta.txt', 4, CAST('acta' AS BLOB))")
+            Dim url = "WFProcesoPrint.aspx?id=" & item
+            Dim page = Site.GetPage(ana, url).Html
+            Dim texto = HttpUtility.HtmlDecode(Regex.Replace(page, "<[^>]+>", " "))
+            Assert.Matches("Cliente:\s+Talleres Norte\s+Proyecto:\s+Renovación de flota\s+Asunto:\s+Vista de impresión\s+Id:\s+" & item, texto)
+            Assert.Matches("Creador:\s+Ana García", texto)
+            Assert.Matches("Duración:\s+1:0\s", texto)
+            Assert.Matches("Pablo Gil \[Encargado\]\s+Teléfono:600 000 111", texto)
+            Assert.Matches("Participantes \(1\)", texto)
+            Assert.Equal(1L, CLng(Site.DbScalar("SELECT Visto FROM AgendaTrabajo WHERE IdAgenda = " & item)))
+            Site.PostBack(ana, url, page, Nothing, "ProcesoPrint_BtnMarcar")
+            Assert.Equal(1L, CLng(Site.DbScalar("SELECT Marca FROM AgendaTrabajo WHERE IdAgenda = " & item)))
+            Dim clave = Regex.Match(HttpUtility.HtmlDecode(page), "\$\('#ButtonDFicheroH'\)\.val\('([^']*)'\)").Groups(1).Value
+            Assert.Equal("acta", Site.PostBack(ana, url, page, New Dictionary(Of String, String) From {{"ButtonDFicheroH", clave}}, "ButtonDFichero").Html)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SeveralIdsPrintEachItemWithAPageBreakBetweenThem()
+        Using ana = Site.Client("ana")
+            Dim primero = NuevaActividad(ana, "Primera impresa")
+            Dim segundo = NuevaActividad(ana, "Segunda impresa")
+            Dim page = Site.GetPage(ana, "WFProcesoPrint.aspx?id=" & primero & "," & segundo & "&print=1").Html
+            Assert.Matches("page-break-after:always;[^>]*>(?:(?!page-break).)*Primera impresa(?:(?!page-break).)*Segunda impresa", page.Replace(vbLf, " "))
+            Assert.Contains("window.print();", page)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AReplyFromThePrintViewIsStoredAndShownInItsAnswers()
+        Using ana = Site.Client("ana")
+            Dim url = "WFProcesoPrint.aspx?id=" & NuevaActividad(ana, "Con respuesta")
+            Dim r = Site.PostBack(ana, url, Site.GetPage(ana, url).Html, New Dictionary(Of String, String) From {{"WFProcesoPrintRespuesta", "Visto en la impresión"}}, "ProcesoPrint_BtnResponder")
+            Assert.Contains("<div>Visto en la impresi&#243;n</div>", r.Html)
+            Assert.Equal("Visto en la impresión", CStr(Site.DbScalar("SELECT Texto FROM AgendaRespuesta WHERE IdAgenda = " & Id(url))))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PrintingFromTheClientPlanViewGoesThroughASingleUseToken()
+        Using ana = Site.Client("ana"), luis = Site.Client("luis")
+            Dim item = NuevaActividad(ana, "Por token")
+            Dim url = "WFProcesoPrint.aspx?id=" & item & "&print=2"
+            Dim token = Regex.Match(Site.PostBack(ana, url, Site.GetPage(ana, url).Html, Nothing, "ProcesoPrint_BtnImprimir").Html, "deftk\.aspx\?tk=\w+").Value
+            Assert.Equal(403, Site.GetPage(luis, token).Status)
+            Dim r = Site.GetPage(ana, token)
+            Assert.EndsWith("WFProcesoPrint.aspx?id=" & item & "&print=1", r.Location)
+            Assert.Equal(403, Site.GetPage(ana, token).Status)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ANonParticipantIsSentAwayOrAddedAsTheIncorporateSettingSays()
+        Using ana = Site.Client("ana"), luis = Site.Client("luis")
+            Dim url = "WFProcesoPrint.aspx?id=" & NuevaActividad(ana, "Ajena")
+            Assert.EndsWith("WFInicioform.aspx", Site.GetPage(luis, url).Location)
+            Site.DbScalar("UPDATE Configuracion SET Valor2 = 'always' WHERE Clave = 'CONFIG_AGENDA_INCORPORAR_A_AGENDA'")
+            Try
+                Assert.Contains("Ajena", Site.GetPage(luis, url).Html)
+                Assert.Equal(1L, CLng(Site.DbScalar("SELECT count(*) FROM AgendaTrabajo WHERE ContratoId = 3 AND IdAgenda = " & Id(url))))
+            Finally
+                Site.DbScalar("UPDATE Configuracion SET Valor2 = 'never' WHERE Clave = 'CONFIG_AGENDA_INCORPORAR_A_AGENDA'")
+            End Try
         End Using
     End Sub
 #End Region
