@@ -103,7 +103,7 @@ Partial Public Class WFReglaEdicionForm
         'quitamos el scripts por defecto para meter los nuestros......
         MyBody.Attributes.Remove("onload")
         ' MiCom reads pb_Com, so this must run before any call to MiCom.
-        pAux.pb_Com = PrepararPagina_(Me, PreferenciasDeUsuario, False, CStr(True), True, False, False, 0, True)
+        pAux.pb_Com = PrepararPagina_(Me, PreferenciasDeUsuario, False, "./JsLibs/Paginas/JSReglaEdicionForm.js", True, False, False, 0, True)
         ' Two checks: the rule engine must be enabled, and editing must be enabled unless the user
         ' is a super administrator. Clearing form1 keeps the page from rendering any controls
         ' before the redirect.
@@ -291,9 +291,9 @@ Partial Public Class WFReglaEdicionForm
 
         'Cargar tabla
         Cargar_Apliaciones(ForzarRefresco)
-        ' Only Version2Web passes True, so a normal load refreshes the version fields only on
-        ' first load.
-        Cargar_Versiones(False)
+        ' A forced refresh (after a save, a delete or a schedule) reloads the version fields from
+        ' what is stored, as the first load does.
+        Cargar_Versiones(ForzarRefresco)
         Cargar_Condiciones(ForzarRefresco)
     End Sub
 

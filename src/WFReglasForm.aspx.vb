@@ -452,12 +452,12 @@ Partial Public Class WFReglasForm
             End If
 
             ' This ID is only produced in the grouped view for a rule with an empty IDFase. If no
-            ' row is found, CargarReglas runs again and adds only the rows whose IDs are not
-            ' already present.
+            ' row is found, the table is built again without the rule.
             Dim bro As Control = Me.TBodyReglas.FindControl("TRRGL__" & lIDRegla)
             If bro IsNot Nothing Then
                 TBodyReglas.Controls.Remove(bro)
             Else
+                TBodyReglas.Controls.Clear()
                 CargarReglas()
             End If
 
@@ -494,6 +494,7 @@ Partial Public Class WFReglasForm
             If bro IsNot Nothing Then
                 TBodyReglas.Controls.Remove(bro)
             Else
+                TBodyReglas.Controls.Clear()
                 CargarReglas()
             End If
 

@@ -112,6 +112,14 @@ Partial Public Module cUtilMisc
 
 #Region "Celdas de tabla"
     ''' <summary>A table cell holding HTML, with a width and a class.</summary>
+    ''' <summary>A cell of an HTML table (td or th) with its text, a width and a class.</summary>
+    Public Function NewHtmlCell(ByVal Texto As String, ByVal Ancho As String, ByVal Clase As String, ByVal Etiqueta As String) As HtmlTableCell
+        Dim C As New HtmlTableCell(Etiqueta) With {.InnerText = Texto}
+        C.Attributes("class") = Clase
+        If cUtilCadena.IsNotNull(Ancho) Then C.Width = Ancho
+        Return C
+    End Function
+
     Public Function NewCell(ByVal Html As String, ByVal Ancho As String, ByVal Clase As String) As TableCell
         Return Celda(New TableCell, Html, Ancho, Clase)
     End Function

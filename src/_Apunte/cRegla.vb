@@ -30,8 +30,13 @@ Namespace _Apunte
 
         Public ID As String = String.Empty
         Public Nombre As String = String.Empty
+        Public Descripcion As String = String.Empty
+        Public Estado As Boolean = True
         Public Orden As Integer
         Public TipoRegla As eTipoRegla = eTipoRegla.asignacionDirecta
+        Public MomentoEjecucion As eMomentoDeEjecucion = eMomentoDeEjecucion.Despues
+        Public CatalogProcesoID As String = String.Empty
+        Public CatalogProcesoNB As String = String.Empty
         Public OrigenDeDatosNB As String = String.Empty
         Public ObjetoResultadoNB As String = String.Empty
         Public ObjetoDictamenNB As String = String.Empty
@@ -40,6 +45,12 @@ Namespace _Apunte
         Public Sub New(ByVal Com As cComunArea)
             pCom = Com
         End Sub
+
+        Friend ReadOnly Property MiCom As cComunArea
+            Get
+                Return pCom
+            End Get
+        End Property
 
         ''' <summary>Runs, in order, the active rules of a process linked to a branch for a moment, over the item's data.</summary>
         Public Shared Sub EjecutarReglas(ByVal Com As cComunArea, ByVal CatalogProcesoId As Long, ByVal IdBifurcacion As String, ByVal Momento As eMomentoDeEjecucion, ByVal IdAgenda As Long)
@@ -92,13 +103,15 @@ Namespace _Apunte
         Public Valor As String = String.Empty
         Public Resultado As String = String.Empty
         Public Dictamen As String = String.Empty
+        ''' <summary>The conditions tried when this one holds (TipoResultado Expresion_Siguiente_Condicion), keyed by id.</summary>
+        Public CondicionesSiguientes As New Collection
+        Public MiVersion As cReglaVersion
 
         ''' <summary>The first condition that holds at a level, descending into its conditions; Nothing when none holds.</summary>
         Public Shared Function Evaluar(ByVal Com As cComunArea, ByVal IdVersion As String, ByVal IdPadre As Object, ByVal Fila As DataRow) As cReglaCondicion
             Dim s As New cSelect_(Com.BaseDatos, "SELECT * FROM REGLA_CONDICION WHERE IdVersion = @p0 AND COALESCE(IdPadre, 0) = COALESCE(@p1, 0) ORDER BY Orden, Id", IdVersion, IdPadre)
             Do Until s.EOF
-                Dim C As New cReglaCondicion With {.ID = CStr(s.Campo("Id")), .TipoResultado = CInt(s.CampoNumSiExiste("TipoResultado")), .Campo = s.Campo("Campo") & "",
-                                                   .Operador = s.Campo("Operador") & "", .Valor = s.Campo("Valor") & "", .Resultado = s.Campo("Resultado") & "", .Dictamen = s.Campo("Dictamen") & ""}
+                Dim C As cReglaCondicion = DesdeFila(s)
                 If C.Cumple(Fila) Then
                     If C.TipoResultado = eTipoReglaResultado.Expresion_Siguiente_Condicion Then Return Evaluar(Com, IdVersion, C.ID, Fila)
                     Return C
@@ -106,6 +119,12 @@ Namespace _Apunte
                 s.MoveNext()
             Loop
             Return Nothing
+        End Function
+
+        ''' <summary>The condition in the cursor's current row.</summary>
+        Friend Shared Function DesdeFila(ByVal s As cSelect_) As cReglaCondicion
+            Return New cReglaCondicion With {.ID = CStr(s.Campo("Id")), .TipoResultado = CInt(s.CampoNumSiExiste("TipoResultado")), .Campo = s.Campo("Campo") & "",
+                                             .Operador = s.Campo("Operador") & "", .Valor = s.Campo("Valor") & "", .Resultado = s.Campo("Resultado") & "", .Dictamen = s.Campo("Dictamen") & ""}
         End Function
 
         ''' <summary>Whether the condition holds on the row: numbers compare as numbers, the rest as text; "vacio" / "novacio" test for a value.</summary>

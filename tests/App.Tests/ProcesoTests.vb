@@ -651,4 +651,126 @@ Public Class ProcesoTests
         End Using
     End Sub
 #End Region
+#Region "J20-J21: the rules list and the rule editor"
+    Private Const Editor = "WFReglaEdicionForm.aspx"
+
+    ''' <summary>Makes a rule in the editor as admin does: its process and data source, its result field, moment and order, a branch and one condition; returns its id.</summary>
+    Private Function NuevaRegla(admin As HttpClient, nombre As String, orden As String, bifurcacion As String, campo As String, operador As String, valor As String, resultado As String) As String
+        Dim page = Site.PostBack(admin, Editor, Site.GetPage(admin, Editor).Html, New Dictionary(Of String, String) From {{"ReglaNombre", nombre}, {"ReglaProceso", "1"}}, "ReglaProceso").Html
+        page = Site.PostBack(admin, Editor, page, New Dictionary(Of String, String) From {{"ReglaOrigenDeDatos", "vacaciones"}}, "ReglaOrigenDeDatos").Html
+        page = Site.PostBack(admin, Editor, page, New Dictionary(Of String, String) From {{"ReglaResultado", "conforme"}, {"ReglaTipoEjec", "1"}, {"ReglaOrden", orden}, {"Aplic" & bifurcacion, "on"}}, "Button_Guardar").Html
+        page = Site.PostBack(admin, Editor, page, Nothing, "Button_AniadirCondicion").Html
+        Site.PostBack(admin, Editor, page, New Dictionary(Of String, String) From {{"CndCampoN1", campo}, {"CndOperN1", operador}, {"CndValorN1", valor}, {"CndResN1", resultado}}, "Button_Guardar")
+        Return CStr(Site.DbScalar("SELECT max(ID) FROM REGLA WHERE Nombre = '" & nombre & "'"))
+    End Function
+
+    Private Function Regla(sql As String) As String
+        Site.DbScalar(sql)
+        Return CStr(Site.DbScalar("SELECT max(ID) FROM REGLA"))
+    End Function
+
+    <Fact>
+    Public Sub TheRulesListGroupsRulesByBranchAndItsButtonsDeleteAndUnlinkThem()
+        Dim borrar = Regla("INSERT INTO REGLA (Nombre, IdCatalogProceso, OrigenDeDatosNB) VALUES ('Para borrar', 1, 'vacaciones')")
+        Dim desligar = Regla("INSERT INTO REGLA (Nombre, IdCatalogProceso, OrigenDeDatosNB) VALUES ('Para desligar', 1, 'vacaciones')")
+        Site.DbScalar("INSERT INTO REGLA_APLICACION (IdRegla, IdRespuesta) VALUES (" & desligar & ", 4)")
+        Using admin = Site.Client("admin"), ana = Site.Client("ana")
+            Dim lista = Site.GetPage(admin, "WFReglasForm.aspx").Html
+            Assert.Matches("Proceso: Solicitud de vacaciones<.*Petici&#243;n: Enviar a aprobaci&#243;n<.*M&#225;ximo de d&#237;as<.*Aprobaci&#243;n: Rechazar<.*Para desligar<", lista.Replace(vbLf, " "))
+            lista = Site.PostBack(admin, "WFReglasForm.aspx", lista, Nothing, "RGLDl_" & borrar).Html
+            Assert.DoesNotContain("Para borrar", lista)
+            Assert.Equal(0L, CLng(Site.DbScalar("SELECT count(*) FROM REGLA WHERE ID = " & borrar)))
+            lista = Site.PostBack(admin, "WFReglasForm.aspx", lista, Nothing, "RGLDl_4_" & desligar).Html
+            Assert.DoesNotContain("Aprobaci&#243;n: Rechazar<", lista)
+            Assert.Contains("Para desligar", lista)
+            Assert.Equal(0L, CLng(Site.DbScalar("SELECT count(*) FROM REGLA_APLICACION WHERE IdRegla = " & desligar)))
+            Assert.Equal(302, Site.GetPage(ana, "WFReglasForm.aspx").Status)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ARuleInUseOffersNoDeleteAndARenumberTakesOnlyANumber()
+        Dim enUso = Regla("INSERT INTO REGLA (Nombre, Orden, IdCatalogProceso, OrigenDeDatosNB) VALUES ('En uso', 3, 1, 'vacaciones')")
+        Site.DbScalar("INSERT INTO REGLA_VERSION (IdRegla, Nombre, EnUso) VALUES (" & enUso & ", 'Version.1', 1)")
+        Using admin = Site.Client("admin")
+            Dim lista = Site.GetPage(admin, "WFReglasForm.aspx").Html
+            Assert.DoesNotContain("name=""RGLDl_" & enUso & """", lista)
+            Dim orden = Regex.Match(lista, "id=""(IOrden\d+_" & enUso & ")""").Groups(1).Value
+            lista = Site.PostBack(admin, "WFReglasForm.aspx", lista, New Dictionary(Of String, String) From {{"HDRenumerar", orden}, {orden, "7"}}, "BTRenumerar").Html
+            Assert.Equal(7L, CLng(Site.DbScalar("SELECT Orden FROM REGLA WHERE ID = " & enUso)))
+            orden = Regex.Match(lista, "id=""(IOrden\d+_" & enUso & ")""").Groups(1).Value
+            lista = Site.PostBack(admin, "WFReglasForm.aspx", lista, New Dictionary(Of String, String) From {{"HDRenumerar", orden}, {orden, "siete"}}, "BTRenumerar").Html
+            Assert.Matches("id=""" & orden & """[^>]*value=""7""|value=""7""[^>]*id=""" & orden & """", lista)
+            Assert.Equal(7L, CLng(Site.DbScalar("SELECT Orden FROM REGLA WHERE ID = " & enUso)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheEditorSavesARuleWithItsBranchAndConditionTree()
+        Using admin = Site.Client("admin")
+            Dim id = NuevaRegla(admin, "Árbol", "9", "4", "Dias", ">", "30", "")
+            Try
+                Assert.Equal("Árbol|1|vacaciones|conforme|1|9", CStr(Site.DbScalar("SELECT Nombre || '|' || IdCatalogProceso || '|' || OrigenDeDatosNB || '|' || ObjetoResultadoNB || '|' || MomentoEjecucion || '|' || Orden FROM REGLA WHERE ID = " & id)))
+                Dim url = Editor & "?id=" & id
+                Dim page = Site.GetPage(admin, url).Html
+                Dim primera = Regex.Match(page, "id=""CndCampo(\d+)""").Groups(1).Value
+                page = Site.PostBack(admin, url, page, Nothing, "AddSigCnd" & primera).Html
+                page = Site.PostBack(admin, url, page, New Dictionary(Of String, String) From {{"CndCampoN1", "Motivo"}, {"CndOperN1", "contiene"}, {"CndValorN1", "puente"}, {"CndResN1", "0"}}, "AddSigCnd" & primera).Html
+                page = Site.PostBack(admin, url, page, Nothing, "UpCndN2").Html
+                page = Site.PostBack(admin, url, page, Nothing, "Button_AniadirCondicion").Html
+                page = Site.PostBack(admin, url, page, Nothing, "DelCndN3").Html
+                Site.PostBack(admin, url, page, New Dictionary(Of String, String) From {{"CndResN2", "2"}}, "Button_Guardar")
+                Dim version = "(SELECT Id FROM REGLA_VERSION WHERE IdRegla = " & id & ")"
+                Assert.Equal("0|Dias|>|30|1", CStr(Site.DbScalar("SELECT COALESCE(IdPadre, 0) || '|' || Campo || '|' || Operador || '|' || Valor || '|' || TipoResultado FROM REGLA_CONDICION WHERE IdPadre IS NULL AND IdVersion = " & version)))
+                Assert.Equal("1:|2,2:Motivo|0", CStr(Site.DbScalar("SELECT group_concat(Orden || ':' || COALESCE(Campo, '') || '|' || Resultado) FROM (SELECT * FROM REGLA_CONDICION WHERE IdPadre IS NOT NULL AND IdVersion = " & version & " ORDER BY Orden)")))
+                Assert.Contains("Aplic4"" type=""checkbox"" name=""Aplic4"" checked=""checked""", Site.GetPage(admin, url).Html)
+            Finally
+                Site.DbScalar("DELETE FROM REGLA_APLICACION WHERE IdRegla = " & id)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ARuleMadeInTheEditorDecidesWhetherABranchAdvances()
+        Using admin = Site.Client("admin"), ana = Site.Client("ana")
+            Dim id = NuevaRegla(admin, "Máximo de diez días", "5", "1", "Dias", ">", "10", "")
+            Try
+                Dim doce = NuevaPeticion(ana, "12")
+                Dim r = Avanzar(ana, doce, "1")
+                Assert.Contains("No se pueden pedir más de 15 días seguidos", r.Html)
+                Assert.Equal(1L, Fase(doce))
+                Dim ocho = NuevaPeticion(ana, "8")
+                Assert.Equal(302, Avanzar(ana, ocho, "1").Status)
+                Assert.Equal(2L, Fase(ocho))
+            Finally
+                Site.DbScalar("DELETE FROM REGLA_APLICACION WHERE IdRegla = " & id)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AVersionInUseOrAloneStaysAndAScheduleIsStoredInTheSystemsTimeZone()
+        Dim id = Regla("INSERT INTO REGLA (Nombre, IdCatalogProceso, OrigenDeDatosNB) VALUES ('Versiones', 1, 'vacaciones')")
+        Site.DbScalar("INSERT INTO REGLA_VERSION (IdRegla, Nombre) VALUES (" & id & ", 'Version.1')")
+        Dim versiones = "SELECT count(*) FROM REGLA_VERSION WHERE IdRegla = " & id
+        Site.DbScalar("UPDATE Empleado SET TimeZone = 'America/Mexico_City' WHERE Id = 1")
+        Try
+            Using admin = Site.Client("admin")
+                Dim url = Editor & "?id=" & id
+                Dim page = Site.PostBack(admin, url, Site.GetPage(admin, url).Html, Nothing, "ButtonBorrarVersion").Html
+                Assert.Equal(1L, CLng(Site.DbScalar(versiones)))
+                page = Site.PostBack(admin, url, page, Nothing, "DivControlVersiones_CrearNuevaVersion").Html
+                Assert.Equal(2L, CLng(Site.DbScalar(versiones)))
+                page = Site.PostBack(admin, url, page, New Dictionary(Of String, String) From {{"DivControlVersiones_Fdesde", "01/01/2027"}, {"DivControlVersiones_Hdesde", "10:00"}}, "DivControlVersiones_ActivarVersion").Html
+                Assert.Equal("2027-01-01 17:00:00", CStr(Site.DbScalar("SELECT FIni FROM REGLA_VERSION WHERE Nombre = 'Version.2' AND IdRegla = " & id)))
+                Site.DbScalar("UPDATE REGLA_VERSION SET EnUso = 1 WHERE IdRegla = " & id)
+                page = Site.GetPage(admin, url).Html
+                Site.PostBack(admin, url, page, Nothing, "ButtonBorrarVersion")
+                Assert.Equal(2L, CLng(Site.DbScalar(versiones)))
+            End Using
+        Finally
+            Site.DbScalar("UPDATE Empleado SET TimeZone = NULL WHERE Id = 1")
+        End Try
+    End Sub
+#End Region
 End Class

@@ -145,7 +145,7 @@ Public Class SiteFixture
             If Not a.ContainsKey("name") OrElse a.ContainsKey("disabled") Then Continue For
             Dim chosen As New List(Of String)
             Dim first As String = Nothing
-            For Each o As Match In Regex.Matches(m.Groups(2).Value, "<option\b([^>]*)>(.*?)</option>", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
+            For Each o As Match In Regex.Matches(m.Groups(2).Value, "<option\b((?:[^>""']|""[^""]*""|'[^']*')*)>(.*?)</option>", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
                 Dim oa = Attributes("<option " & o.Groups(1).Value & ">")
                 Dim v = If(oa.ContainsKey("value"), oa("value"), HttpUtility.HtmlDecode(o.Groups(2).Value.Trim()))
                 If first Is Nothing Then first = v
