@@ -66,12 +66,11 @@ Namespace _Apunte
             End Get
         End Property
 
-        ''' <summary>The version a process runs now (as Ejecutar picks it), else the newest one.</summary>
+        ''' <summary>The version a process runs now (IdVersionEnVigor), else the newest one.</summary>
         Public ReadOnly Property VersionActual As cReglaVersion
             Get
                 If TodasLasVersiones.Count = 0 Then Return Nothing
-                Dim Ahora As String = pCom.BaseDatos.Now.ToString("yyyy-MM-dd HH:mm:ss")
-                Dim IdVersion As Object = pCom.BaseDatos.Escalar("SELECT Id FROM REGLA_VERSION WHERE IdRegla = @p0 AND (FIni IS NULL OR FIni <= @p1) AND (FFin IS NULL OR FFin > @p1) ORDER BY FIni DESC, Id DESC LIMIT 1", ID, Ahora)
+                Dim IdVersion As Object = IdVersionEnVigor()
                 If IdVersion IsNot Nothing AndAlso Not IsDBNull(IdVersion) AndAlso TodasLasVersiones.Contains(CStr(IdVersion)) Then Return TodasLasVersiones(CStr(IdVersion))
                 Return TodasLasVersiones(TodasLasVersiones.Count)
             End Get

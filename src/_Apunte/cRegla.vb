@@ -64,11 +64,19 @@ Namespace _Apunte
             Loop
         End Sub
 
+        ''' <summary>
+        ''' The version in force now: the one scheduled latest among those already started, else the
+        ''' first one never scheduled (a new version runs once it is scheduled).
+        ''' </summary>
+        Friend Function IdVersionEnVigor() As Object
+            Return pCom.BaseDatos.Escalar("SELECT Id FROM REGLA_VERSION WHERE IdRegla = @p0 AND (FIni IS NULL OR FIni <= @p1) AND (FFin IS NULL OR FFin > @p1) ORDER BY FIni IS NULL, FIni DESC, Id LIMIT 1",
+                                          ID, pCom.BaseDatos.Now.ToString("yyyy-MM-dd HH:mm:ss"))
+        End Function
+
         ''' <summary>Evaluates the rule's version in force over the item's row and writes what it reaches.</summary>
         Public Sub Ejecutar(ByVal IdAgenda As Long)
             Dim Bd As cbasedatos = pCom.BaseDatos
-            Dim Ahora As String = Bd.Now.ToString("yyyy-MM-dd HH:mm:ss")
-            Dim IdVersion As Object = Bd.Escalar("SELECT Id FROM REGLA_VERSION WHERE IdRegla = @p0 AND (FIni IS NULL OR FIni <= @p1) AND (FFin IS NULL OR FFin > @p1) ORDER BY FIni DESC, Id DESC LIMIT 1", ID, Ahora)
+            Dim IdVersion As Object = IdVersionEnVigor()
             If IdVersion Is Nothing OrElse IsDBNull(IdVersion) Then Exit Sub
             Dim Tabla As String = CStr(Bd.Escalar("SELECT Tabla FROM REGLA_ORIGENDATOS WHERE lower(Nombre) = lower(@p0)", OrigenDeDatosNB))
             Dim Fila As New cSelect_(Bd, "SELECT * FROM " & Tabla & " WHERE Id = @p0", IdAgenda)
