@@ -4,13 +4,13 @@ Public Module cUtilForm
     ''' <summary>
     ''' Adds the form to the container as a control with the given id, read-only or editable;
     ''' Tocado is the hidden field marked when a value is edited (Nothing: no marking).
-    ''' MostrarTitulo heads it with the form's title.
+    ''' Autonomo: a form that stands on its own, headed by its title and with its own Guardar.
     ''' </summary>
     Public Function CrearControlFormulario_(ByVal Formulario As cCatalogFormulario, ByVal Contenedor As Control, ByVal Pagina As Page, ByVal SoloLectura As Boolean,
-                                            ByVal Id As String, ByVal Tocado As HiddenField, Optional ByVal MostrarTitulo As Boolean = False,
+                                            ByVal Id As String, ByVal Tocado As HiddenField, Optional ByVal Autonomo As Boolean = False,
                                             Optional ByVal Reservado As Boolean = False, Optional ByVal Reservado2 As Boolean = False, Optional ByVal Reservado3 As Boolean = False,
                                             Optional ByVal Reservado4 As Object = Nothing, Optional ByVal Reservado5 As Object = Nothing) As cControlFormulario
-        Dim C As New cControlFormulario(Formulario, SoloLectura, Tocado, MostrarTitulo)
+        Dim C As New cControlFormulario(Formulario, SoloLectura, Tocado, Autonomo) With {.ConBotonGuardar = Autonomo}
         C.ID = Id
         Contenedor.Controls.Add(C)
         C.ConstruirCampos()

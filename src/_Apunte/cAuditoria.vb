@@ -30,6 +30,16 @@ Namespace _Apunte
                      If(Formulario Is Nothing, String.Empty, Formulario.Nombre) & If(Bifurcacion Is Nothing, String.Empty, " [" & Bifurcacion.Id & "]") & If(Tipo Is Nothing, String.Empty, " (" & CStr(Tipo) & ")") & If(cUtilCadena.IsNull(Mensaje), String.Empty, ": " & Mensaje), Nothing)
         End Sub
 
+        ''' <summary>The user opened the organisation chart.</summary>
+        Public Sub LogAudit_Organigrama_(ByVal Com As cComunArea, ByVal Accion As eAuditoriaAccion, ByVal Descripcion As String)
+            Escribir(Com, Accion, "Organigrama", Nothing, Descripcion, Nothing)
+        End Sub
+
+        ''' <summary>The user selected an area of the organisation chart.</summary>
+        Public Sub LogAudit_OrganigramaNodeClick_(ByVal Com As cComunArea, ByVal Accion As eAuditoriaAccion, ByVal IdArea As String, ByVal Nombre As String)
+            Escribir(Com, Accion, "Organigrama", IdArea, Nombre, Nothing)
+        End Sub
+
         ''' <summary>The user opened a repository; the level is its edit level when known.</summary>
 
         Public Sub LogAudit_Repositorio_(ByVal Rep As cRepositorio, ByVal Accion As eAuditoriaAccion, ByVal InfoEd As cRepositorioInfoEdicion)

@@ -11,6 +11,8 @@ Namespace _Apunte
         Public pFormulario As cCatalogFormulario
         Public SoloLectura As Boolean
         Public MostrarTitulo As Boolean
+        ''' <summary>The form has its own Guardar, which stores the record.</summary>
+        Public ConBotonGuardar As Boolean
         Private pTocado As HiddenField
 
         Public Sub New(ByVal Formulario As cCatalogFormulario, ByVal aSoloLectura As Boolean, ByVal Tocado As HiddenField, ByVal aMostrarTitulo As Boolean)
@@ -49,6 +51,11 @@ Namespace _Apunte
                 T.Controls.Add(Fila)
             Next
             Controls.Add(T)
+            If ConBotonGuardar AndAlso Not SoloLectura Then
+                Dim Guardar As New Button With {.ID = "BotonGuardar", .Text = Com.GetWord("¬Guardar", Nothing), .CssClass = "btn btn-default PWButton"}
+                AddHandler Guardar.Click, Sub() VolcarDatosYGuardar_(String.Empty, String.Empty, True, False, False, True)
+                Controls.Add(Guardar)
+            End If
         End Sub
 
         Private Function ControlDelCampo(ByVal Campo As cCatalogProcesoCampo) As Control

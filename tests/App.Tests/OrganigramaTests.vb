@@ -1,0 +1,43 @@
+''' <summary>J23: the organisation chart, its tree's expand and filter rules, and an area's form.</summary>
+<Collection("site")>
+Public Class OrganigramaTests
+    Private ReadOnly Site As SiteFixture
+    Private Const Url = "WFOrganigramaForm.aspx"
+
+    Public Sub New(fixture As SiteFixture)
+        Site = fixture
+    End Sub
+
+    ''' <summary>Clicks the tree as the browser does: a node's path of indexes, to select (sel) or expand (ec) it.</summary>
+    Private Function Arbol(http As HttpClient, html As String, argumento As String) As String
+        Return Site.PostBack(http, Url, html, New Dictionary(Of String, String) From {{"__EVENTARGUMENT", argumento}}, "Arbol").Html
+    End Function
+
+    <Fact>
+    Public Sub SelectingAnAreaShowsItsFormAndItsGuardarStoresTheRecord()
+        Using ana = Site.Client("ana")
+            Dim page = Site.GetPage(ana, Url).Html
+            Assert.Contains("value=""Planta 1"" name=""DIVControlFormulario$Campo_ubicacion""", page)
+            page = Arbol(ana, page, "sel|0_1_0")
+            Assert.Contains("value=""Planta 3"" name=""DIVControlFormulario$Campo_ubicacion""", page)
+            Site.PostBack(ana, Url, page, New Dictionary(Of String, String) From {{"DIVControlFormulario$Campo_responsable", "Marta"}}, "DIVControlFormulario$BotonGuardar")
+            Assert.Equal("Marta|Planta 3", CStr(Site.DbScalar("SELECT Responsable || '|' || Ubicacion FROM AreaDatos WHERE Id = 7")))
+        End Using
+        Assert.True(CLng(Site.DbScalar("SELECT count(*) FROM Auditoria WHERE Objeto = 'Organigrama' AND IdObjeto = '7'")) > 0)
+    End Sub
+
+    <Fact>
+    Public Sub TheTreeOpensToItsLevelsLoadsDeeperOnesOnExpandAndTheFilterKeepsTheWayToItsAreas()
+        Using luis = Site.Client("luis")
+            Dim page = Site.GetPage(luis, Url).Html
+            Assert.Contains(">Soporte<", page)
+            Assert.DoesNotContain("Guardia nocturna", page)
+            page = Arbol(luis, page, "ec|0_1_1")
+            Assert.Contains(">Guardia nocturna<", page)
+            page = Site.PostBack(luis, Url, page, New Dictionary(Of String, String) From {{"DropDownListFiltro", "1"}}, "DropDownListFiltro").Html
+            Assert.Contains(">Ventas Norte<", page)
+            Assert.Contains(">Soporte<", page)
+            Assert.DoesNotContain("Oficina t", page)
+        End Using
+    End Sub
+End Class
