@@ -138,8 +138,9 @@ Namespace _Apunte
             Return If(v Is Nothing OrElse IsDBNull(v), String.Empty, CStr(v))
         End Function
 
-        Public Function Get_ConfigValue1(ByVal Clave As String) As String
-            Return ConfigValue(Clave, "Valor1")
+        ''' <summary>A setting's first value, a switch (on: 1, true, si…).</summary>
+        Public Function Get_ConfigValue1(ByVal Clave As String) As Boolean
+            Return cUtilCadena.Str2Bool(ConfigValue(Clave, "Valor1"))
         End Function
 
         Public Function Get_ConfigValue2(ByVal Clave As String) As String

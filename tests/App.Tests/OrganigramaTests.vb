@@ -17,6 +17,7 @@ Public Class OrganigramaTests
     Public Sub SelectingAnAreaShowsItsFormAndItsGuardarStoresTheRecord()
         Using ana = Site.Client("ana")
             Dim page = Site.GetPage(ana, Url).Html
+            Assert.DoesNotContain("alert(", page)
             Assert.Contains("value=""Planta 1"" name=""DIVControlFormulario$Campo_ubicacion""", page)
             page = Arbol(ana, page, "sel|0_1_0")
             Assert.Contains("value=""Planta 3"" name=""DIVControlFormulario$Campo_ubicacion""", page)
