@@ -3,6 +3,7 @@
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server">
+    <script src="JsLibs/Paginas/JSArbolLateral.js"></script>
     <meta id="MiXUACOMPATIBLE" runat="server" />
     <link id="MyFavicon" runat="server" />
     <link id="MyStylesheet" runat="server" />

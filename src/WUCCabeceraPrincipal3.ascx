@@ -10,5 +10,6 @@
 </div>
 <div id="DivTitulo" runat="server" class="PWTituloContenido">
     <span id="SpanTitulo" runat="server" class="h4"></span>
-    <span id="ContenedorParaBotonesAdicionales" runat="server" class="PWBotonesAdicionales"></span>
+    <%-- Its buttons change from request to request (pages add them as they go): no view state. --%>
+    <span id="ContenedorParaBotonesAdicionales" runat="server" class="PWBotonesAdicionales" enableviewstate="false"></span>
 </div>

@@ -28,7 +28,9 @@ Public Class WUCCabeceraPrincipal3
         pCom = Com
         SpanAplicacion.InnerText = Com.GetWord(Com.Get_ConfigValue2("CONFIG_NOMBRE_DE_APLICACION"), Nothing)
         SpanUsuario.InnerText = Com.MiNombre
-        pTabs.Add({"Inicio", Com.GetWord("¬Inicio", Nothing), String.Empty, Page.ResolveUrl("~/WFInicioform.aspx")})
+        ' A page may start its header again (to change its title): the start tab and the menu are made once.
+        If Not pTabs.Exists(Function(T) T(0) = "Inicio") Then pTabs.Add({"Inicio", Com.GetWord("¬Inicio", Nothing), String.Empty, Page.ResolveUrl("~/WFInicioform.aspx")})
+        UlMenu.Controls.Clear()
         UlMenu.Visible = ConMenu
         If Not ConMenu Then Exit Sub
         AddMenu("¬Inicio", "~/WFInicioform.aspx")
@@ -38,6 +40,7 @@ Public Class WUCCabeceraPrincipal3
         AddMenu("¬Organigrama", "~/WFOrganigramaForm.aspx")
         For Each Rep As cRepositorio In Com.RepositoriosVisibles()
             If Rep.Tipo = cRepositorio.eTipo.InterfazEstructurasNet Then AddMenu(Rep.Nombre, "~/WFInicioform.aspx?id=" & HttpUtility.UrlEncode(Rep.Id))
+            If Rep.Tipo = cRepositorio.eTipo.TIPO_TABLA Or Rep.Tipo = cRepositorio.eTipo.TIPO_GRUPO Then AddMenu(Rep.Nombre, "~/WFEstructuraForm.aspx?Id=" & HttpUtility.UrlEncode(Rep.Id))
         Next
         If Com.DesarrolloActivo Then AddMenu("¬Diseño de formularios", "~/WFDisForm.aspx")
     End Sub
@@ -97,7 +100,10 @@ Public Class WUCCabeceraPrincipal3
         AniadirTitulo()
     End Sub
 
+    ''' <summary>The way to what the page shows (HTML), after its title.</summary>
+    Public MigasDePan As String = String.Empty
+
     Public Sub AniadirTitulo()
-        SpanTitulo.InnerHtml = TituloContenido
+        SpanTitulo.InnerHtml = TituloContenido & If(String.IsNullOrEmpty(MigasDePan), String.Empty, " <small class='PWMigasDePan'>" & MigasDePan & "</small>")
     End Sub
 End Class

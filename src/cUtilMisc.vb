@@ -120,6 +120,17 @@ Public Module cUtilMisc
         LogErrorYAlert(Control, ex.Message, Com, Origen, Pagina, IdBody)
     End Sub
 
+    ''' <summary>Runs a script once the page has loaded.</summary>
+    Public Sub AniadirScriptEnOnload(ByVal Pagina As Page, ByVal Script As String)
+        Pagina.ClientScript.RegisterStartupScript(GetType(cComunArea), Script, "$(function(){ " & Script.Replace("javascript:", String.Empty) & " });", True)
+    End Sub
+
+    ''' <summary>A tree node's text cut to a line's length (the rest as "...").</summary>
+    Public Function pAuxPreparaTextoArbol(ByVal Texto As String, ByVal MaximoPorLinea As Integer, ByVal Reservado As Boolean) As String
+        If Texto Is Nothing OrElse Texto.Length <= MaximoPorLinea Then Return Texto
+        Return Texto.Substring(0, MaximoPorLinea) & "..."
+    End Function
+
     ''' <summary>Logged errors of this request that are still to be shown.</summary>
     Public Sub MostrarAvisoErroresPagina(ByVal Com As cComunArea, ByVal Pagina As Page)
     End Sub

@@ -97,3 +97,22 @@ End Class
 Public Class cDynTabbuttonAccion
     Inherits Button
 End Class
+
+''' <summary>What a repository tree page keeps between requests: the repository, the tree as the user has it, the node and form shown.</summary>
+<Serializable()> Public Class cWFEstructuraFormAux2_
+    Inherits cAuxPage_
+    Public pIdRep As String
+    Public pInfoEd As cRepositorioInfoEdicion
+    Public pSelNode As cRespositorioNodo
+    Public PrimeraVez As Boolean = True
+    Public pHidden_IndicativoModal As String
+    Public pFalsoArbol As New cMemoriaNodoRepositorio(Nothing, True)
+    <NonSerialized()> Private pRep As cRepositorio
+
+    Public ReadOnly Property Rep As cRepositorio
+        Get
+            If pRep Is Nothing OrElse pRep.Id <> pIdRep Then pRep = pb_Com.RepositorioXId(pIdRep, Nothing)
+            Return pRep
+        End Get
+    End Property
+End Class

@@ -7,7 +7,7 @@ INSERT INTO Empleado (Id, Nombre, Apellidos, DNI, Login, eMail) VALUES
   (3, 'Luis', 'Pérez', '22222222J', 'luis', 'luis@intranet.local');
 INSERT INTO Contrato (Id, IdEmpleado, IdArea, IdPuesto, Activo, SuperAdministrador) VALUES (1, 1, 1, 1, 1, 1), (2, 2, 2, 2, 1, 0), (3, 3, 3, 3, 1, 0);
 INSERT INTO Configuracion (Clave, Valor1, Valor2) VALUES
-  ('CONFIG_NOMBRE_DE_APLICACION', NULL, '¬Agenda de trabajo'),
+  ('CONFIG_NOMBRE_DE_APLICACION', NULL, 'Agenda de trabajo'),
   ('CONFIG_PAGINA_DE_INICIO', NULL, './WFInicioform.aspx');
 INSERT INTO Opcion (Clave, Visible, Habilitado, Valor) VALUES
   ('PRIMERVISTAZO_NEW', 1, 1, NULL),

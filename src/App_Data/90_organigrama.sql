@@ -19,3 +19,18 @@ INSERT OR REPLACE INTO Opcion (Clave, Visible, Habilitado, Valor) VALUES
   ('PAGINA_ORGANIGRAMA', 1, 1, NULL),
   ('ORGANIGRAMA_DESPLEGAR_MI_AREA', 1, 1, NULL);
 INSERT OR REPLACE INTO Configuracion (Clave, Valor1, Valor2) VALUES ('ORGANIGRAMA_NIVELES_DESPLEGADOS', NULL, '2');
+-- Tree repositories: each level (element) lists its records with its query (the parents' record
+-- ids as @p0, @p1…) and edits them in its form (Edicion 1 read only, 2 with Guardar).
+ALTER TABLE Repositorio ADD COLUMN NivelExpandir INTEGER DEFAULT 1;
+CREATE TABLE RepositorioElemento (Id INTEGER PRIMARY KEY, IdRepositorio TEXT NOT NULL REFERENCES Repositorio(Id), IdPadre INTEGER REFERENCES RepositorioElemento(Id),
+  Nivel INTEGER NOT NULL DEFAULT 0, Nombre TEXT, Consulta TEXT NOT NULL, Formulario TEXT REFERENCES Formulario(Nombre), Edicion INTEGER DEFAULT 1);
+INSERT INTO Formulario (Nombre, Titulo) VALUES ('ficha.proyecto', '¬Proyecto');
+INSERT INTO FormularioCampo (Formulario, Orden, Nombre, Titulo, Tipo, Tabla, Columna) VALUES ('ficha.proyecto', 1, 'nombre', '¬Nombre', 1, 'Proyecto', 'Nombre');
+INSERT INTO Repositorio (Id, Nombre, TituloExtendido, Tipo, Oculto, Edicion, Refresh, NivelExpandir) VALUES
+  ('4', '¬Árbol de clientes', '¬Clientes por nombre', 1, 0, 2, 1, 1),
+  ('5', '¬Clientes y proyectos', NULL, 2, 1, 2, 1, 0);
+INSERT INTO RepositorioElemento (Id, IdRepositorio, IdPadre, Nivel, Nombre, Consulta, Formulario, Edicion) VALUES
+  (1, '4', NULL, 0, '¬Cliente', 'SELECT Id, Nombre AS Texto FROM Cliente ORDER BY Nombre', 'ficha.cliente', 2),
+  (2, '5', NULL, 0, '¬Cliente', 'SELECT Id, Nombre AS Texto FROM Cliente ORDER BY Nombre', 'ficha.cliente', 1),
+  (3, '5', 2, 1, '¬Proyecto', 'SELECT Id, Nombre AS Texto FROM Proyecto WHERE IdCliente = @p0 ORDER BY Nombre', 'ficha.proyecto', 2);
+INSERT OR REPLACE INTO Opcion (Clave, Visible, Habilitado, Valor) VALUES ('PAGINA_REPOSITORIO', 1, 1, NULL);

@@ -40,9 +40,16 @@ Namespace _Apunte
             Escribir(Com, Accion, "Organigrama", IdArea, Nombre, Nothing)
         End Sub
 
+        ''' <summary>The user selected a node of a repository's tree.</summary>
+        Public Sub LogAudit_RepositorioArbolNodeClick_(ByVal Rep As cRepositorio, ByVal Accion As eAuditoriaAccion, ByVal Nodo As cRespositorioNodo, ByVal InfoEd As cRepositorioInfoEdicion)
+            Escribir(Rep.MiCom, Accion, "Repositorio", Rep.Id, Nodo.clave & ": " & Nodo.Texto, If(InfoEd Is Nothing, Nothing, CObj(CInt(InfoEd.Edicion))))
+        End Sub
+
         ''' <summary>The user opened a repository; the level is its edit level when known.</summary>
 
         Public Sub LogAudit_Repositorio_(ByVal Rep As cRepositorio, ByVal Accion As eAuditoriaAccion, ByVal InfoEd As cRepositorioInfoEdicion)
+            ' A page left for an unknown repository (under Mono its redirect does not stop it) has none.
+            If Rep Is Nothing Then Exit Sub
             Escribir(Rep.MiCom, Accion, "Repositorio", Rep.Id, Rep.Nombre, If(InfoEd Is Nothing, Nothing, CObj(CInt(InfoEd.Edicion))))
         End Sub
     End Module

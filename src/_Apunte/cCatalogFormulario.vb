@@ -9,6 +9,10 @@ Namespace _Apunte
         Public Titulo As String = String.Empty
         ''' <summary>The record shown; empty for a new one.</summary>
         Public IdRegistroDatos As String = String.Empty
+        ''' <summary>The record the shown one hangs from (a tree repository's parent node).</summary>
+        Public IdRegistroDatosPadre As String = String.Empty
+        ''' <summary>The form is drawn read-only whatever its page asks.</summary>
+        Public Formulario_Renderizado_En_Solo_Lectura As Boolean
         ''' <summary>The fields in order (cCatalogProcesoCampo), keyed by name.</summary>
         Public CamposFormulario As New Collection
         Protected pCom As cComunArea
@@ -22,6 +26,7 @@ Namespace _Apunte
             CargadoSoloUnNodoXML = 3
             EstructuraFormularioCargada = 4
             EstaczioEditor = CabeceraCargada
+            formulario_cargado_desde_Base_de_Datos = InformacionCargada
             InfoFormulario = InformacionCargada
             EstructuraFormulario = EstructuraFormularioCargada
         End Enum

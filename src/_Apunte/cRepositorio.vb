@@ -1,8 +1,11 @@
 Namespace _Apunte
 
     ''' <summary>A repository: a named entry point to a form and its records, with its edit and access info.</summary>
-    <Serializable()> Public Class cRepositorio
+    <Serializable()> Partial Public Class cRepositorio
+        ''' <summary>The kind of repository: a tree over a table, a tree of groups and their items, or a form.</summary>
         Public Enum eTipo
+            TIPO_TABLA = 1
+            TIPO_GRUPO = 2
             InterfazEstructurasNet = 3
         End Enum
 
@@ -32,6 +35,7 @@ Namespace _Apunte
             pInfoEdicion.Edicion = CInt(s.CampoNumSiExiste("Edicion"))
             pInfoEdicion.Prohibido = s.CampoNumSiExiste("Prohibido") <> 0
             pInfoEdicion.Refresh = s.CampoNumSiExiste("Refresh") <> 0
+            Nivel2Expand = CInt(s.CampoNumSiExiste("NivelExpandir"))
             Return True
         End Function
 
@@ -67,6 +71,14 @@ Namespace _Apunte
         Public Prohibido As Boolean
         Public Edicion As eEdicion = eEdicion.SoloLectura
         Public Refresh As Boolean
+        ''' <summary>The page offers Guardar.</summary>
+        Public ConBotonDeGrabar As Boolean
+        Public Visible As Boolean = True
+
+        ''' <summary>A node whose form is not shown.</summary>
+        Public Shared Function Bloqueado() As cRepositorioInfoEdicion
+            Return New cRepositorioInfoEdicion With {.Visible = False}
+        End Function
     End Class
 
     ''' <summary>Who sees a repository: a hidden one is reached by its link only and opens in a tab of its own.</summary>

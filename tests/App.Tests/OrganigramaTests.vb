@@ -42,3 +42,40 @@ Public Class OrganigramaTests
         End Using
     End Sub
 End Class
+
+''' <summary>J22: a tree repository: its tree, a node's form and its Guardar, and who may open it.</summary>
+<Collection("site")>
+Public Class EstructuraTests
+    Private ReadOnly Site As SiteFixture
+
+    Public Sub New(fixture As SiteFixture)
+        Site = fixture
+    End Sub
+
+    <Fact>
+    Public Sub ANodeOfTheTreeOpensItsFormWithBreadcrumbsAndGuardarStoresItsRecord()
+        Const Url = "WFEstructuraForm.aspx?Id=5"
+        Using ana = Site.Client("ana")
+            Dim page = Site.GetPage(ana, Url).Html
+            Assert.Contains("RepositorioForm_SeleccionarNodo('3_1_1')", page)
+            Assert.Contains("name=""BarraPrincipal$salirHd""", page)
+            page = Site.PostBack(ana, Url, page, New Dictionary(Of String, String) From {{"HiddenSelected", "3_1_1"}}, "HiddenSelector").Html
+            Assert.Contains("Talleres Norte / Renovaci&#243;n de flota</small>", page)
+            Site.PostBack(ana, Url, page, New Dictionary(Of String, String) From {{"DIVControlFormulario$Campo_nombre", "Flota nueva"}}, "BarraPrincipal$guardar")
+            Assert.Equal("Flota nueva", CStr(Site.DbScalar("SELECT Nombre FROM Proyecto WHERE Id = 1")))
+            Site.DbScalar("UPDATE Proyecto SET Nombre = 'Renovación de flota' WHERE Id = 1")
+        End Using
+        Assert.True(CLng(Site.DbScalar("SELECT count(*) FROM Auditoria WHERE Objeto = 'Repositorio' AND IdObjeto = '5' AND Descripcion LIKE '3_1_1:%'")) > 0)
+    End Sub
+
+    <Fact>
+    Public Sub OnlyATreeRepositoryOpensOthersAndUnknownOnesGoBackWithTheMessage()
+        Using ana = Site.Client("ana")
+            For Each Id In {"1", "99"}
+                Dim r = Site.GetPage(ana, "WFEstructuraForm.aspx?Id=" & Id)
+                Assert.Equal(302, r.Status)
+                Assert.Contains("El recurso al que intenta acceder no se encuentra", Site.GetPage(ana, r.Location).Html)
+            Next
+        End Using
+    End Sub
+End Class
