@@ -116,3 +116,17 @@ End Class
         End Get
     End Property
 End Class
+
+''' <summary>What the form designer page keeps between requests: the repository it was opened for, the element and value to select.</summary>
+<Serializable()> Public Class cWFDisenoAux_
+    Inherits cAuxPage_
+    Public IdRep As String
+    Public ForzarSeleccionElemento As String = String.Empty
+    Public ForzarSeleccionValor As String = String.Empty
+
+    Public ReadOnly Property Rep As cRepositorio
+        Get
+            Return pb_Com.RepositorioXId(IdRep, Nothing)
+        End Get
+    End Property
+End Class

@@ -9,6 +9,8 @@ Namespace _Apunte
         Public Titulo As String = String.Empty
         ''' <summary>The record shown; empty for a new one.</summary>
         Public IdRegistroDatos As String = String.Empty
+        ''' <summary>The layout: "R" responsive (a row a field), "PA" positioned (each field at its X, Y).</summary>
+        Public Disposicion As String = "R"
         ''' <summary>The record the shown one hangs from (a tree repository's parent node).</summary>
         Public IdRegistroDatosPadre As String = String.Empty
         ''' <summary>The form is drawn read-only whatever its page asks.</summary>
@@ -61,9 +63,9 @@ Namespace _Apunte
             If cUtilCadena.IsNull(aNombre) Then Return False
             pEsquema = Esquema
             If Esquema Is Nothing Then
-                Dim s As New cSelect_(pCom.BaseDatos, "SELECT Nombre, Titulo FROM Formulario WHERE Nombre = @p0", aNombre)
+                Dim s As New cSelect_(pCom.BaseDatos, "SELECT Nombre, Titulo, Disposicion FROM Formulario WHERE Nombre = @p0", aNombre)
                 If s.EOF Then Return False
-                Nombre = s.Campo("Nombre") : Titulo = s.Campo("Titulo") & ""
+                Nombre = s.Campo("Nombre") : Titulo = s.Campo("Titulo") & "" : Disposicion = If(s.Campo("Disposicion") & "" = "PA", "PA", "R")
             Else
                 Dim Nodo As System.Xml.XmlElement = Esquema.Formulario(aNombre)
                 If Nodo Is Nothing Then Return False
@@ -82,12 +84,13 @@ Namespace _Apunte
             CamposFormulario = New Collection
             Dim Tabla As DataTable
             If Esquema Is Nothing Then
-                Tabla = pCom.BaseDatos.Tabla("SELECT Nombre, Titulo, Tipo, Tabla, Columna FROM FormularioCampo WHERE Formulario = @p0 ORDER BY Orden, Id", Nombre)
+                Tabla = pCom.BaseDatos.Tabla("SELECT Nombre, Titulo, Tipo, Tabla, Columna, X, Y, Ancho FROM FormularioCampo WHERE Formulario = @p0 ORDER BY Orden, Id", Nombre)
             Else
                 Tabla = Esquema.Campos(Nombre)
             End If
             For Each Fila As DataRow In Tabla.Rows
                 Dim Campo As New cCatalogProcesoCampo With {.Nombre = Fila("Nombre"), .Titulo = Fila("Titulo") & "", .Tipo = CInt(Fila("Tipo")), .Tabla = Fila("Tabla"), .Columna = Fila("Columna")}
+                If Tabla.Columns.Contains("X") Then Campo.X = Val(Fila("X") & "") : Campo.Y = Val(Fila("Y") & "") : Campo.Ancho = Val(Fila("Ancho") & "")
                 If MantenerValores AndAlso Anteriores.Contains(Campo.Nombre) Then Campo.Valor = CType(Anteriores(Campo.Nombre), cCatalogProcesoCampo).Valor
                 CamposFormulario.Add(Campo, Campo.Nombre)
             Next
@@ -203,6 +206,8 @@ Namespace _Apunte
         Public Tabla As String = String.Empty
         Public Columna As String = String.Empty
         Public Valor As String = String.Empty
+        ''' <summary>Where the field stands in a positioned (PA) layout, in pixels; Ancho 0 is the default width.</summary>
+        Public X, Y, Ancho As Integer
 
         Public ReadOnly Property IsNull As Boolean
             Get

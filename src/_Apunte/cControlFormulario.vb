@@ -40,6 +40,26 @@ Namespace _Apunte
             ' Plain elements: Mono indents what HtmlTable holds, which would put tabs in a textarea's value.
             Dim T As New HtmlGenericControl("table")
             T.Attributes("class") = "table table-condensed PWTable"
+            If pFormulario.Disposicion = "PA" Then
+                ' Positioned layout: each field (title and value) where the designer put it.
+                Dim Lienzo As New HtmlGenericControl("div")
+                Lienzo.Attributes("class") = "PWFormularioPA"
+                Lienzo.Style("position") = "relative"
+                Dim Alto As Integer = 0
+                For Each Campo As cCatalogProcesoCampo In pFormulario.CamposFormulario
+                    Dim Caja As New HtmlGenericControl("div")
+                    Caja.Style("position") = "absolute" : Caja.Style("left") = Campo.X & "px" : Caja.Style("top") = Campo.Y & "px"
+                    Caja.Style("width") = If(Campo.Ancho > 0, Campo.Ancho, 300) & "px"
+                    Caja.Controls.Add(New HtmlGenericControl("label") With {.InnerText = cUtilCaracteresEspeciales.Grupo_Icono_Idioma(Com, Campo.Titulo)})
+                    Caja.Controls.Add(ControlDelCampo(Campo))
+                    Lienzo.Controls.Add(Caja)
+                    Alto = Math.Max(Alto, Campo.Y + 80)
+                Next
+                Lienzo.Style("height") = Alto & "px"
+                Controls.Add(Lienzo)
+                BotonGuardarPropio(Com)
+                Exit Sub
+            End If
             For Each Campo As cCatalogProcesoCampo In pFormulario.CamposFormulario
                 Dim Fila As New HtmlGenericControl("tr")
                 Dim Etiqueta As New HtmlGenericControl("td") With {.InnerText = cUtilCaracteresEspeciales.Grupo_Icono_Idioma(Com, Campo.Titulo)}
@@ -51,11 +71,14 @@ Namespace _Apunte
                 T.Controls.Add(Fila)
             Next
             Controls.Add(T)
-            If ConBotonGuardar AndAlso Not SoloLectura Then
-                Dim Guardar As New Button With {.ID = "BotonGuardar", .Text = Com.GetWord("¬Guardar", Nothing), .CssClass = "btn btn-default PWButton"}
-                AddHandler Guardar.Click, Sub() VolcarDatosYGuardar_(String.Empty, String.Empty, True, False, False, True)
-                Controls.Add(Guardar)
-            End If
+            BotonGuardarPropio(Com)
+        End Sub
+
+        Private Sub BotonGuardarPropio(ByVal Com As cComunArea)
+            If Not ConBotonGuardar OrElse SoloLectura Then Exit Sub
+            Dim Guardar As New Button With {.ID = "BotonGuardar", .Text = Com.GetWord("¬Guardar", Nothing), .CssClass = "btn btn-default PWButton"}
+            AddHandler Guardar.Click, Sub() VolcarDatosYGuardar_(String.Empty, String.Empty, True, False, False, True)
+            Controls.Add(Guardar)
         End Sub
 
         Private Function ControlDelCampo(ByVal Campo As cCatalogProcesoCampo) As Control
