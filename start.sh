@@ -36,9 +36,16 @@ FASTCGI_PID=$!
 nginx -p "$RUN_DIR" -e "$RUN_DIR/error.log" -c "$RUN_DIR/nginx.conf" -g 'daemon off;' &
 NGINX_PID=$!
 
+# The directory the lookup page searches (stubs/ldap): Debian's slapd on LDAP_PORT, when it is
+# installed and nothing answers there yet.
+LDAP_PID=
+if command -v slapd >/dev/null && ! (exec 3<>"/dev/tcp/127.0.0.1/${LDAP_PORT:-3890}") 2>/dev/null; then
+    LDAP_PID=$(bash "$ROOT/stubs/ldap/slapd.sh" "$RUN_DIR/ldap" 2>>"$RUN_DIR/ldap.log" | tail -1) || true
+fi
+
 stop() {
     trap - EXIT INT TERM
-    kill "$NGINX_PID" "$FASTCGI_PID" 2>/dev/null || true
+    kill "$NGINX_PID" "$FASTCGI_PID" $LDAP_PID 2>/dev/null || true
     wait 2>/dev/null || true
 }
 trap stop EXIT

@@ -41,6 +41,7 @@ Public Class WUCCabeceraPrincipal3
         For Each Rep As cRepositorio In Com.RepositoriosVisibles()
             If Rep.Tipo = cRepositorio.eTipo.InterfazEstructurasNet Then AddMenu(Rep.Nombre, "~/WFInicioform.aspx?id=" & HttpUtility.UrlEncode(Rep.Id))
             If Rep.Tipo = cRepositorio.eTipo.TIPO_TABLA Or Rep.Tipo = cRepositorio.eTipo.TIPO_GRUPO Then AddMenu(Rep.Nombre, "~/WFEstructuraForm.aspx?Id=" & HttpUtility.UrlEncode(Rep.Id))
+            If Rep.Tipo = cRepositorio.eTipo.Estructura Then AddMenu(Rep.Nombre, "~/WFgesus.aspx?id=" & HttpUtility.UrlEncode(Rep.Id))
         Next
         If Com.DesarrolloActivo Then AddMenu("¬Diseño de formularios", "~/WFDisForm.aspx")
     End Sub

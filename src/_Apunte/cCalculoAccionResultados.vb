@@ -25,7 +25,11 @@ Namespace _Apunte
         End Sub
 
         Public Sub New(ByVal Bd As cbasedatos, ByVal Sql As String, ByVal ParamArray Valores() As Object)
-            Dim s As New cSelect_(Bd, Sql, Valores)
+            Me.New(Bd, New cSelect_(Bd, Sql, Valores))
+        End Sub
+
+        ''' <summary>The result functions in the rows of a query already run.</summary>
+        Public Sub New(ByVal Bd As cbasedatos, ByVal s As cSelect_)
             Do Until s.EOF
                 Resultados.Add(New cAccionResultadoCalculo With {.TiPoFuncion = CInt(s.CampoNumSiExiste("TipoFuncion")), .Valor = s.Campo("Valor") & ""})
                 s.MoveNext()

@@ -7,6 +7,8 @@ Namespace _Apunte
             TIPO_TABLA = 1
             TIPO_GRUPO = 2
             InterfazEstructurasNet = 3
+            ''' <summary>The directory lookup (WFgesus): people searched in the directory and added as employees.</summary>
+            Estructura = 4
         End Enum
 
         Public Id As String = String.Empty
