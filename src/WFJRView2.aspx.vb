@@ -136,7 +136,7 @@ Public Class WFJRView2
         pAux.pb_Com = cUtilMisc.PrepararPagina_(Me, PreferenciasDeUsuario, True, String.Empty, True, False, True, 0, True)
 
         If oReportInf Is Nothing Then
-            pRepJRv = CCom.RepositorioXId(IdRep, Nothing)
+            pRepJRv = TryCast(CCom.RepositorioXId(IdRep, Nothing), cRepositorioJRView)
 
             '''Cargar datos.
             If Not Es_Una_Estructura_Valida(pRepJRv) Then
@@ -292,7 +292,7 @@ Public Class WFJRView2
             jScriptValue = jScriptValue.Replace("[SUSTITUIRXAPP]", cUtilCadena.Str2JavascriptParametro(pAppName, "'"))
 
 
-            jScriptValue = jScriptValue.Replace("[SUSTITUIRXRESTSERVER]", cUtilCadena.Str2JavascriptParametro("http://203.0.113.10/utilidades/JasperVisualize4Plan3/jvp/", "'"))
+            jScriptValue = jScriptValue.Replace("[SUSTITUIRXRESTSERVER]", cUtilCadena.Str2JavascriptParametro(CCom.Get_ConfigValue2("CONFIG_JASPER_RESTSERVER"), "'"))
 
 
             jScriptValue = jScriptValue.Replace("[SUSTITUIRXIDENTITY]", cUtilCadena.Str2JavascriptParametro(pJsIdentity, "'"))

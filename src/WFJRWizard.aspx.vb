@@ -35,7 +35,7 @@ Partial Public Class WFJRWizard
         MyBody.Attributes.Item("onload") = String.Empty
         pAux.pb_Com = cUtilMisc.PrepararPagina_(Me, PreferenciasDeUsuario, True, "./JsLibs/jasper/jasperReportsIFRWizard.js", True, False, True, 0, True)
 
-        pRepJRv = CType(CCom.RepositorioXId(IdRep, Nothing), cRepositorioJRView)
+        pRepJRv = TryCast(CCom.RepositorioXId(IdRep, Nothing), cRepositorioJRView)
         ' A missing repository, or one that is not of the JasperReports type, empties the form and
         ' redirects with an error instead of building the wizard.
         If Not Es_Una_Estructura_Valida(pRepJRv) Then
@@ -182,7 +182,7 @@ Partial Public Class WFJRWizard
                 ' crear el UserName
                 Dim strApp As String = CCom.AppKey
                 Dim Identity As String = pRepJRv.Identity
-                baseOptions = baseOptions.Replace("[SUSTITUIRXRESTSERVER]", cUtilCadena.Str2JavascriptParametro("http://203.0.113.185/utilidades/JasperVisualize4Plan3/jvp/", "'"))
+                baseOptions = baseOptions.Replace("[SUSTITUIRXRESTSERVER]", cUtilCadena.Str2JavascriptParametro(CCom.Get_ConfigValue2("CONFIG_JASPER_RESTSERVER"), "'"))
                 baseOptions = baseOptions.Replace("[SUSTITUIRXAPP]", cUtilCadena.Str2JavascriptParametro(strApp, "'"))
                 baseOptions = baseOptions.Replace("[SUSTITUIRXIDENTITY]", cUtilCadena.Str2JavascriptParametro(Identity, "'"))
 

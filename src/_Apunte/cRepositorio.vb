@@ -9,6 +9,10 @@ Namespace _Apunte
             InterfazEstructurasNet = 3
             ''' <summary>The directory lookup (WFgesus): people searched in the directory and added as employees.</summary>
             Estructura = 4
+            ''' <summary>A report of the report server (a viewer, one report, a folder of reports): the three names the pages use.</summary>
+            ReportType_JRViewer = 5
+            JasperReport = 5
+            JasperReports = 5
         End Enum
 
         Public Id As String = String.Empty
