@@ -13,6 +13,17 @@ Public Module cUtilMisc
     Private Const SESION_PREFERENCIAS As String = "PreferenciasDeUsuario"
     Private Const SESION_MENSAJE As String = "UltimoMensaje"
 
+    ''' <summary>The user's context kept in the session (made from the intranet login on the first request), its connection open.</summary>
+    Public Function ContextoDeSesion(ByVal Contexto As HttpContext) As cComunArea
+        Dim Com As cComunArea = TryCast(Contexto.Session(cComunArea.SESION), cComunArea)
+        If Com Is Nothing Then
+            Com = New cComunArea(Contexto.Request.ServerVariables("REMOTE_USER"))
+            Contexto.Session(cComunArea.SESION) = Com
+        End If
+        Com.BaseDatos.ReAbrir()
+        Return Com
+    End Function
+
     ''' <summary>
     ''' Prepares a page: the user's context from the session (made from the intranet login on the
     ''' first request), the preferences, the head's standard controls and the page's script.
@@ -21,12 +32,7 @@ Public Module cUtilMisc
     Public Function PrepararPagina_(ByVal Pagina As Page, ByRef Preferencias As cPreferenciasDeUsuario, ByVal ConCabecera As Boolean, ByVal FicheroJS As String,
                                     ByVal Navegar As Boolean, ByVal ModoExcel As Boolean, ByVal ConModales As Boolean, ByVal Reservado As Integer, ByVal ConUsuarioObligatorio As Boolean) As cComunArea
         Dim Sesion As HttpSessionState = Pagina.Session
-        Dim Com As cComunArea = TryCast(Sesion(cComunArea.SESION), cComunArea)
-        If Com Is Nothing Then
-            Com = New cComunArea(Pagina.Request.ServerVariables("REMOTE_USER"))
-            Sesion(cComunArea.SESION) = Com
-        End If
-        Com.BaseDatos.ReAbrir()
+        Dim Com As cComunArea = ContextoDeSesion(HttpContext.Current)
         If ConUsuarioObligatorio AndAlso Not Com.ConUsuario Then
             Sesion.Remove(cComunArea.SESION)
             Pagina.Response.StatusCode = 403

@@ -28,14 +28,16 @@ Namespace _Apunte
 
         Public ReadOnly Property OrigenDeDatosTitulo As String
             Get
-                Return If(OrigenDeDatos Is Nothing, String.Empty, OrigenDeDatos.Titulo)
+                Dim Origen As cReglaOrigenDatos = OrigenDeDatos
+                Return If(Origen Is Nothing, String.Empty, Origen.Titulo)
             End Get
         End Property
 
         Public ReadOnly Property OrigenDeDatosTipo As String
             Get
-                If OrigenDeDatos Is Nothing Then Return String.Empty
-                Return pCom.GetWord(If(OrigenDeDatos.Tipo = cReglaOrigenDatos.eTipo.Unico, "¬Único", "¬Múltiple"), Nothing)
+                Dim Origen As cReglaOrigenDatos = OrigenDeDatos
+                If Origen Is Nothing Then Return String.Empty
+                Return pCom.GetWord(If(Origen.Tipo = cReglaOrigenDatos.eTipo.Unico, "¬Único", "¬Múltiple"), Nothing)
             End Get
         End Property
 

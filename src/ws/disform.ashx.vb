@@ -17,9 +17,7 @@ Public Class disform
 
     Public Sub ProcessRequest(ByVal Contexto As HttpContext) Implements IHttpHandler.ProcessRequest
         Dim Json As New System.Web.Script.Serialization.JavaScriptSerializer With {.MaxJsonLength = Integer.MaxValue}
-        Dim Com As cComunArea = TryCast(Contexto.Session(cComunArea.SESION), cComunArea)
-        If Com Is Nothing Then Com = New cComunArea(Contexto.Request.ServerVariables("REMOTE_USER")) : Contexto.Session(cComunArea.SESION) = Com
-        Com.BaseDatos.ReAbrir()
+        Dim Com As cComunArea = cUtilMisc.ContextoDeSesion(Contexto)
         Try
             If Not Com.ConUsuario OrElse Not Com.DesarrolloActivo Then Contexto.Response.StatusCode = 403 : Exit Sub
             Dim Datos As Dictionary(Of String, Object) = Json.Deserialize(Of Dictionary(Of String, Object))(New IO.StreamReader(Contexto.Request.InputStream).ReadToEnd)
