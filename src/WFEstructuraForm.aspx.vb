@@ -189,6 +189,8 @@ Partial Public Class WFEstructuraForm
 				If leerdefault Then
 					'lanzar como Seleccion Normal
 					Me.Button_Seleccionar_Click(HiddenSelector, New EventArgs)
+					' Drawn again now that a node is selected, so the way to it shows open.
+					Me.CargarArbolEstructura()
 					' Runs again because the selection just changed pInfoEd, and that decides the
 					' refresh and save buttons. The container is cleared first, so buttons are not
 					' duplicated.

@@ -55,7 +55,7 @@ Public Class WUCCabeceraPrincipal3
 
     ''' <summary>Adds a tab for an open process or hidden repository.</summary>
     Public Sub AddProceso_(ByVal Id As String, ByVal Titulo As String, ByVal Tooltip As String, Optional ByVal Script As String = "", Optional ByVal Url As String = "")
-        pTabs.Add({Id, Titulo, Tooltip, If(String.IsNullOrEmpty(Url), Script, Url)})
+        If Not pTabs.Exists(Function(T) T(0) = Id) Then pTabs.Add({Id, Titulo, Tooltip, If(String.IsNullOrEmpty(Url), Script, Url)})
     End Sub
 
     ''' <summary>Tabs for the processes open in the session: entries "id|title|script".</summary>

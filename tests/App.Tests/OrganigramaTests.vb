@@ -78,4 +78,19 @@ Public Class EstructuraTests
             Next
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ATreeOpenedAtAStartElementShowsWithItsStartNodeSelected()
+        Using ana = Site.Client("ana")
+            Dim page = Site.GetPage(ana, "WFEstructuraForm.aspx?Id=5&eli=3&p1=3").Html
+            Assert.Contains("<ul class='PWArbolRepositorio'><li><a href='#' class='PWArbolSeleccionado'", page)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheHiddenRepositoryHasOneTab()
+        Using ana = Site.Client("ana")
+            Assert.Single(Regex.Matches(Site.GetPage(ana, "WFEstructuraForm.aspx?Id=5").Html, "data-tab=""5\|"""))
+        End Using
+    End Sub
 End Class
