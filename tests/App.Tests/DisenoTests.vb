@@ -55,4 +55,12 @@ Public Class DisenoTests
             Assert.Equal(0L, CLng(Site.DbScalar("SELECT count(*) FROM Formulario WHERE Nombre = 'prueba.copia2'")))
         End Using
     End Sub
+
+    ''' <summary>The move buttons float over a check box's Bootstrap .checkbox (position:relative): their z-index lets them take the click.</summary>
+    <Fact>
+    Public Sub TheMoveButtonsLieAboveTheFieldsPreview()
+        Using admin = Site.Client("admin")
+            Assert.Contains("$('<span class=""DisOrden btn-group btn-group-xs"" style=""z-index:1"">')", Site.GetPage(admin, "JsLibs/Paginas/JSDisenoForm.js").Html)
+        End Using
+    End Sub
 End Class

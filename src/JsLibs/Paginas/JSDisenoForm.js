@@ -147,7 +147,7 @@ function DisPintarDiseno() {
                 }
             });
         } else {
-            var orden = $('<span class="DisOrden btn-group btn-group-xs">');
+            var orden = $('<span class="DisOrden btn-group btn-group-xs" style="z-index:1">');
             if (i > 0) orden.append($('<button type="button" class="btn btn-default" title="Subir">&#9650;</button>').on('click', function (e) { e.stopPropagation(); DisMoverCampo(i, -1); }));
             if (i < f.campos.length - 1) orden.append($('<button type="button" class="btn btn-default" title="Bajar">&#9660;</button>').on('click', function (e) { e.stopPropagation(); DisMoverCampo(i, 1); }));
             caja.prepend(orden);
