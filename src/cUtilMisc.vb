@@ -142,18 +142,16 @@ Public Module cUtilMisc
     End Sub
 
     ''' <summary>
-    ''' Keeps a message for the next page and redirects there: the page named, when the site has
-    ''' it, else the start page, which shows the message.
+    ''' Keeps a message for the next page and redirects to the start page, which shows it. The
+    ''' callers pass their own page's name, or none, as PaginaOrigen: it is no destination.
     ''' </summary>
-    Public Sub MensajeRedirect(ByVal Mensaje As String, ByVal Response As HttpResponse, ByVal Sesion As HttpSessionState, Optional ByVal PaginaDestino As String = "",
+    Public Sub MensajeRedirect(ByVal Mensaje As String, ByVal Response As HttpResponse, ByVal Sesion As HttpSessionState, Optional ByVal PaginaOrigen As String = "",
                                Optional ByVal TerminarRespuesta As Boolean = True, Optional ByVal Reservado As Integer = 0, Optional ByVal Reservado2 As Boolean = False)
         ' Under Mono the page may run on after Response.End when a Catch swallows its abort: the
         ' first redirect of a response keeps its destination and message.
         If Response.IsRequestBeingRedirected Then Exit Sub
         Sesion(SESION_MENSAJE) = " alert('" & Cadena2Alert(Mensaje) & "');"
-        Dim Destino As String = "WFInicioform.aspx"
-        If cUtilCadena.IsNotNull(PaginaDestino) AndAlso PaginaDestino.EndsWith(".aspx", StringComparison.OrdinalIgnoreCase) AndAlso IO.File.Exists(HttpContext.Current.Server.MapPath("~/" & PaginaDestino)) Then Destino = PaginaDestino
-        Response.Redirect("~/" & Destino, TerminarRespuesta)
+        Response.Redirect("~/WFInicioform.aspx", TerminarRespuesta)
     End Sub
 
     ''' <summary>Shows the message the previous page left for this one.</summary>

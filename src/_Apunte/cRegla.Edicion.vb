@@ -249,7 +249,7 @@ Namespace _Apunte
 
         Private Function LeerCondiciones(ByVal IdPadre As Object) As Collection
             Dim Lista As New Collection
-            Dim s As New cSelect_(pCom.BaseDatos, "SELECT * FROM REGLA_CONDICION WHERE IdVersion = @p0 AND COALESCE(IdPadre, 0) = COALESCE(@p1, 0) ORDER BY Orden, Id", Id, IdPadre)
+            Dim s As New cSelect_(pCom.BaseDatos, "SELECT * FROM REGLA_CONDICION WHERE IdVersion = @p0 AND COALESCE(IdPadre, 0) = COALESCE(CAST(@p1 AS INTEGER), 0) ORDER BY Orden, Id", Id, IdPadre)
             Do Until s.EOF
                 Dim C As cReglaCondicion = cReglaCondicion.DesdeFila(s)
                 C.MiVersion = Me

@@ -117,7 +117,7 @@ Namespace _Apunte
 
         ''' <summary>The first condition that holds at a level, descending into its conditions; Nothing when none holds.</summary>
         Public Shared Function Evaluar(ByVal Com As cComunArea, ByVal IdVersion As String, ByVal IdPadre As Object, ByVal Fila As DataRow) As cReglaCondicion
-            Dim s As New cSelect_(Com.BaseDatos, "SELECT * FROM REGLA_CONDICION WHERE IdVersion = @p0 AND COALESCE(IdPadre, 0) = COALESCE(@p1, 0) ORDER BY Orden, Id", IdVersion, IdPadre)
+            Dim s As New cSelect_(Com.BaseDatos, "SELECT * FROM REGLA_CONDICION WHERE IdVersion = @p0 AND COALESCE(IdPadre, 0) = COALESCE(CAST(@p1 AS INTEGER), 0) ORDER BY Orden, Id", IdVersion, IdPadre)
             Do Until s.EOF
                 Dim C As cReglaCondicion = DesdeFila(s)
                 If C.Cumple(Fila) Then
