@@ -166,6 +166,8 @@ Partial Public Class WFProceso
             ' a choice left from an earlier selector is not read back by the Contraer_ handlers.
             pAuxDatoEmpleado = ("PROCESO_" & pAux.pAgenda.IdAgenda & "_" & "INTERCAMBIO")
             Session.Add(pAuxDatoEmpleado, Nothing)
+            ' Kept for the selectable role's pick: a new item's advance clears its ids when it stops here.
+            ViewState("DatoEmpleado") = pAuxDatoEmpleado
 
             Dim pIDControlASimularBotonEnSuperior As String
             Dim pURL_WFSelectorEmpleados As String = "./WFSelectorEmpleados.aspx"
@@ -462,7 +464,7 @@ Partial Public Class WFProceso
 
             'Recuperamos el empleado asignado.
             Dim pAuxDatoEmpleado As String
-            pAuxDatoEmpleado = Session("PROCESO_" & pAux.pAgenda.IdAgenda & "_" & "INTERCAMBIO")
+            pAuxDatoEmpleado = Session(CStr(ViewState("DatoEmpleado")))
 
             Dim pEmpleado As New cEmpleado(cCom)
             If pEmpleado.LoadXContrato(pAuxDatoEmpleado) Then

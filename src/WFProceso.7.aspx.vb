@@ -291,6 +291,8 @@ Partial Class WFProceso
                 ' contract.
                 SqlCond &= IIf(Me.pAux.pAgenda.Proyecto.Privado And Not Me.cCom.SUPERADMINISTRADOR, " AND CONTRATO=" & Me.cCom.MiContratoId.ToString, "")
             End If
+            ' The view has a row per participant: each item once, the user's own row where the user takes part.
+            SqlCond &= " AND CONTRATO = (SELECT t.ContratoId FROM AgendaTrabajo t WHERE t.IdAgenda = Vw_Tarea_Trabajo_Corta.ID ORDER BY t.ContratoId <> [@MiContratoId], t.ContratoId LIMIT 1)"
             Dim mPrimerVIstazoDoc As New _Apunte.cPrimerVistazoAtributo(Me.cCom, Nothing)
             With mPrimerVIstazoDoc
                 .SqlCond = SqlCond

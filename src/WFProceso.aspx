@@ -185,7 +185,8 @@
                             <button type="button" class="close" data-dismiss="modal">&times;</button>
                             <h4 id="MdlActMdPart_Tit" class="modal-title" data-partmode=""></h4>
                         </div>
-                        <div class="modal-body">
+                        <%-- ui-front: the autocomplete's suggestions open inside the dialog, over it. --%>
+                        <div class="modal-body ui-front">
                             <div id="Group_NuevoComoParticipante" runat="server" class="form-group">
                                 <label id="TitleNuevoComoParticipante" runat="server" for="TxtNuevoComoParticipante"></label>
                                 <input type="text" id="TxtNuevoComoParticipante" runat="server" class="form-control PWTextBox" autocomplete="off" />

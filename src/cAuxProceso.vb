@@ -57,20 +57,43 @@ Public Class cAuxProceso
     ''' <summary>The item's participants: name, how they take part, and whether they have read it.</summary>
     Public Shared Sub CargarListaParticipantes(ByVal Com As cComunArea, ByVal Agenda As cAgenda, ByVal Contenedor As Control, ByVal Modo As eModoPresentacionProceso, ByVal Mail As Boolean, ByVal Sesion As String)
         Dim Filas As New List(Of String())
+        Dim Contratos As New List(Of String)
         For Each P As Object In Agenda.Participantes(False)
             Dim T As cAgendaTrabajo = TryCast(P, cAgendaTrabajo)
             If T Is Nothing Then Continue For
+            Contratos.Add(T.ContratoId)
             Dim E As New cEmpleado(Com)
             E.LoadXContrato(T.ContratoId)
             Filas.Add({E.NombreCompleto, Com.GetWord(If(T.Modo = eModoAgenda.ModoParticipanteNotificado, "¬Notificado", "¬Participante"), Nothing),
                        Com.GetWord(If(T.Visto, "¬Leído", "¬No leído"), Nothing)})
         Next
         Contenedor.Controls.Clear()
-        Contenedor.Controls.Add(Tabla({Com.GetWord("¬Nombre", Nothing), Com.GetWord("¬Modo", Nothing), Com.GetWord("¬Estado", Nothing)}, Filas))
+        Dim Lista As HtmlGenericControl = Tabla({Com.GetWord("¬Nombre", Nothing), Com.GetWord("¬Modo", Nothing), Com.GetWord("¬Estado", Nothing)}, Filas)
+        ' Each row is TRParticipante_<contract>, the row the page highlights once it adds someone.
+        For i As Integer = 0 To Contratos.Count - 1
+            CType(Lista.Controls(i + 1), HtmlGenericControl).Attributes("id") = "TRParticipante_" & Contratos(i)
+        Next
+        Contenedor.Controls.Add(Lista)
     End Sub
 
-    ''' <summary>The participants' schedule around the item's day (AGENDA_PARTICIPANTES_HORARIO).</summary>
+    ''' <summary>
+    ''' The participants' schedule (AGENDA_PARTICIPANTES_HORARIO): each one's items in the activity
+    ''' list's view from the day before the item's day to the day after, below their list.
+    ''' </summary>
     Public Shared Sub CargarHorarioParticipantes_(ByVal Com As cComunArea, ByVal Agenda As cAgenda, ByVal Contenedor As Control, ByVal Pagina As Page, ByVal Fecha As cCIBFecha)
+        Dim Filas As New List(Of String())
+        For Each P As Object In Agenda.Participantes(False)
+            Dim T As cAgendaTrabajo = TryCast(P, cAgendaTrabajo)
+            If T Is Nothing Then Continue For
+            Dim E As New cEmpleado(Com)
+            E.LoadXContrato(T.ContratoId)
+            Dim s As New cSelect_(Com.BaseDatos, "SELECT FECHA, HORA, ASUNTO FROM Vw_Tarea_Trabajo_Corta WHERE CONTRATO = @p0 AND FECHA BETWEEN CAST(strftime('%Y%m%d', @p1, '-1 day') AS INTEGER) AND CAST(strftime('%Y%m%d', @p1, '+1 day') AS INTEGER) ORDER BY FECHA, HORA", T.ContratoId, Fecha.ToSql)
+            Do Until s.EOF
+                Filas.Add({E.NombreCompleto, Date.ParseExact(CStr(s.Campo("FECHA")), "yyyyMMdd", Nothing).ToString(Com.FormatoFecha), s.Campo("HORA") & "", s.Campo("ASUNTO") & ""})
+                s.MoveNext()
+            Loop
+        Next
+        Contenedor.Controls.Add(Tabla({Com.GetWord("¬Participante", Nothing), Com.GetWord("¬Fecha", Nothing), Com.GetWord("¬Hora", Nothing), Com.GetWord("¬Asunto", Nothing)}, Filas))
     End Sub
 
     ''' <summary>

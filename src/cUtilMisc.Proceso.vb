@@ -51,7 +51,7 @@ Partial Public Module cUtilMisc
     Public Sub LogExcepcionYRedirect(ByVal Control As Control, ByVal ex As Exception, ByVal Com As cComunArea, ByVal Origen As String, ByVal Pagina As Page)
         If TypeOf ex Is Threading.ThreadAbortException Then Exit Sub
         If Com IsNot Nothing Then Com.Log(ex.Message, "ERROR", Nothing, Origen)
-        MensajeRedirect(ex.Message, Pagina.Response, Pagina.Session, String.Empty, False)
+        MensajeRedirect(ex.Message, Pagina.Response, Pagina.Session, String.Empty)
     End Sub
 
     ''' <summary>Logs an exception and shows it; with Mostrar False it is only logged.</summary>

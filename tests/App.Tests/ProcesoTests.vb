@@ -773,4 +773,74 @@ Public Class ProcesoTests
         End Try
     End Sub
 #End Region
+#Region "J8, J11, J13: a missing item, a new item's selectable role, participants and follow-up"
+    <Fact>
+    Public Sub AMissingItemSendsToTheStartPageWithItsOwnMessage()
+        Using ana = Site.Client("ana")
+            Assert.Equal(302, Site.GetPage(ana, "WFProceso.aspx?Id=99999&navigate=1").Status)
+            Dim inicio = Site.GetPage(ana, "WFInicioform.aspx").Html
+            Assert.Contains("no se encuentra o está deshabilitado [99999]", inicio)
+            Assert.DoesNotContain("Object reference", inicio)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ASelectableRolePickedOnANeverSavedItemStoresItInThePhaseHeldByThePersonPicked()
+        Const Url = "WFProceso.aspx?Id=0&TA=5&TP=2&navigate=1"
+        Using ana = Site.Client("ana")
+            Dim page = Site.GetPage(ana, Url)
+            ElegirProyecto(ana, "WFProceso0", "1")
+            Dim r = Site.PostBack(ana, Url, page.Html, New Dictionary(Of String, String) From {{"INFO_BIFURCACION_ID", "3"}, {"TAsunto", "Alta sin guardar"}, {"CF_cliente_datos$Campo_cif", "B11223344"}}, "TabButtonGuardar_pButton")
+            Dim sel = Selector(r.Html)
+            Site.PostBack(ana, sel, Site.GetPage(ana, sel).Html, New Dictionary(Of String, String) From {{"HiddenIdSeleccionado", "3"}}, "BotonSeleccionar")
+            Dim guardado = Site.PostBack(ana, Url, r.Html, Nothing, "ButtonResultadoRollEmpleadoSeleccionable")
+            Assert.Equal(302, guardado.Status)
+            Assert.Equal(5L, Fase(guardado.Location))
+            Assert.Equal("Alta sin guardar|3", CStr(Site.DbScalar("SELECT a.Asunto || '|' || c.ContratoId FROM Agenda a JOIN ProcesoContrato c ON c.IdAgenda = a.Id WHERE a.Id = " & Id(guardado.Location))))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheParticipantSuggestionsOpenInsideTheDialogAndTheOneAddedIsHighlighted()
+        Using ana = Site.Client("ana")
+            Dim url = Crear(ana, "WFProceso.aspx?Id=0&TA=2&navigate=1", New Dictionary(Of String, String) From {{"TAsunto", "Con resaltado"}})
+            Dim page = Site.GetPage(ana, url).Html
+            ' jQuery UI appends the suggestions to the input's closest .ui-front: inside the modal, over it.
+            Assert.Matches("<div id=""MdlActMdPart"" class=""modal fade""(?:(?!</form>).)*<div class=""modal-body ui-front"">\s*<div id=""Group_NuevoComoParticipante""[^>]*>\s*<label[^>]*>[^<]*</label>\s*<input name=""TxtNuevoComoParticipante""", page.Replace(vbLf, " "))
+            Assert.Contains("$('#TxtNuevoComoParticipante').autocomplete({", page)
+            http_Post(ana, "WFProceso_autocompletePartUiSelected", "{""identif"":""WFProceso" & Id(url) & """,""value"":""3"",""modo"":""0""}")
+            Dim lista = Site.PostBack(ana, url, page, Nothing, "ButtonResultadoAniadirParticipante").Html
+            Assert.Contains("<tr id=""TRParticipante_3""><td>Luis P&#233;rez</td>", lista)
+            Assert.Contains("$('#TRParticipante_3').addClass(", lista)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnActivitysParticipantsTabShowsEachParticipantsItemsAroundItsDay()
+        Using ana = Site.Client("ana")
+            Dim page = Site.GetPage(ana, "WFProceso.aspx?Id=1002&navigate=1").Html
+            Dim horario = Regex.Match(page, "<tr><th>Participante</th><th>Fecha</th><th>Hora</th><th>Asunto</th></tr>.*?</table>").Value
+            Assert.Contains("<td>Luis P&#233;rez</td><td>05/03/2024</td><td>10:00</td><td>Llamada a proveedor</td>", horario)
+            Assert.Contains("<td>Ana Garc&#237;a</td><td>06/03/2024</td><td>12:00</td><td>Vacaciones de verano</td>", horario)
+            Assert.DoesNotContain("Actualizar fichas de clientes", horario)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheFollowUpListShowsEachItemOnceWithTheUsersOwnMarks()
+        Site.DbScalar("INSERT INTO AgendaTrabajo (IdAgenda, ContratoId, Visto) VALUES (1001, 3, 1)")
+        Site.DbScalar("UPDATE AgendaTrabajo SET Marca = (ContratoId = 3) WHERE IdAgenda = 1002")
+        Try
+            Using luis = Site.Client("luis")
+                Dim page = Site.GetPage(luis, "WFProceso.aspx?Id=1001&navigate=1").Html
+                Dim lista = Site.GetPage(luis, HttpUtility.HtmlDecode(Regex.Match(page, "id=""INFO_URL_TDVistaProcSeg""[^>]*value=""([^""]*)""").Groups(1).Value)).Html
+                Assert.Equal(1, Regex.Matches(lista, ">Reuni&#243;n de seguimiento de flota<").Count)
+                Assert.Matches("name=""CHKSELECTEDROW_1002""[^\n]*Con marca de seguimiento", lista)
+            End Using
+        Finally
+            Site.DbScalar("UPDATE AgendaTrabajo SET Marca = 0 WHERE IdAgenda = 1002")
+            Site.DbScalar("DELETE FROM AgendaTrabajo WHERE IdAgenda = 1001 AND ContratoId = 3")
+        End Try
+    End Sub
+#End Region
 End Class
