@@ -15,11 +15,13 @@ if [ "$SKIP_BUILD" != 1 ]; then
 fi
 
 # Client libraries from the npm registry, copied under src/JsLibs (not committed).
-if [ ! -f "$ROOT/src/JsLibs/jquery/jquery.min.js" ] || [ ! -d "$ROOT/src/JsLibs/bootstrap/css" ] || [ ! -f "$ROOT/src/JsLibs/knob/jquery.knob.js" ]; then
+if [ ! -f "$ROOT/src/JsLibs/jquery/jquery.min.js" ] || [ ! -d "$ROOT/src/JsLibs/bootstrap/css" ] || [ ! -f "$ROOT/src/JsLibs/knob/jquery.knob.js" ] \
+    || [ ! -d "$ROOT/src/JsLibs/jquery-ui/images" ]; then
     (cd "$ROOT" && npm install --no-audit --no-fund)
-    mkdir -p "$ROOT/src/JsLibs/jquery" "$ROOT/src/JsLibs/bootstrap" "$ROOT/src/JsLibs/jquery-ui" "$ROOT/src/JsLibs/jquery-mask"
+    mkdir -p "$ROOT/src/JsLibs/jquery" "$ROOT/src/JsLibs/bootstrap" "$ROOT/src/JsLibs/jquery-ui/images" "$ROOT/src/JsLibs/jquery-mask"
     cp "$ROOT/node_modules/jquery/dist/jquery.min.js" "$ROOT/src/JsLibs/jquery/"
     cp "$ROOT/node_modules/jquery-ui/dist/jquery-ui.min.js" "$ROOT/node_modules/jquery-ui/dist/themes/base/jquery-ui.min.css" "$ROOT/src/JsLibs/jquery-ui/"
+    cp "$ROOT/node_modules/jquery-ui/dist/themes/base/images/"* "$ROOT/src/JsLibs/jquery-ui/images/"
     cp "$ROOT/node_modules/jquery-mask-plugin/dist/jquery.mask.min.js" "$ROOT/src/JsLibs/jquery-mask/"
     cp "$ROOT/node_modules/jquery-knob/dist/jquery.knob.min.js" "$ROOT/src/JsLibs/knob/jquery.knob.js"
     cp -r "$ROOT/node_modules/bootstrap/dist/css" "$ROOT/node_modules/bootstrap/dist/js" \

@@ -215,20 +215,24 @@ Partial Class WFProceso
                 End If
                 If Not cUtilCadena.IsNull(WUCResponderActividad.Respuesta) Then
                     pAux.pAgenda.AddRespuesta(WUCResponderActividad.Respuesta)
+                    pAux.pAgenda.CambiarANoVistoRestoDeParticipantes(True, False)
                     pAux.YaHayRespuestasEnEstaFase = True
                 End If
                 If WUCResponderajx IsNot Nothing AndAlso cUtilCadena.IsNotNull(WUCResponderajx.Value) Then
                     pAux.pAgenda.AddRespuesta(WUCResponderajx.Value)
+                    pAux.pAgenda.CambiarANoVistoRestoDeParticipantes(pAux.RespuestaTodos, pAux.RespuestaCreador)
                     pAux.YaHayRespuestasEnEstaFase = True
                 End If
 
             Else
                 If Not cUtilCadena.IsNull(WUCResponderActividad.Respuesta) Then
                     pAux.pAgenda.AddRespuesta(WUCResponderActividad.Respuesta)
+                    pAux.pAgenda.CambiarANoVistoRestoDeParticipantes(True, False)
                     pAux.YaHayRespuestasEnEstaFase = True
                 End If
                 If WUCResponderajx IsNot Nothing AndAlso cUtilCadena.IsNotNull(WUCResponderajx.Value) Then
                     pAux.pAgenda.AddRespuesta(WUCResponderajx.Value)
+                    pAux.pAgenda.CambiarANoVistoRestoDeParticipantes(pAux.RespuestaTodos, pAux.RespuestaCreador)
                     pAux.YaHayRespuestasEnEstaFase = True
                 End If
                 If Me.pAux.pAgenda.EsModificacionConcurrente Then

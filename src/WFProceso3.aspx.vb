@@ -344,10 +344,7 @@ Partial Public Class WFProceso
     Protected Sub DynTabbuton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             Dim ElIDBotonCliq As String
-            Dim ElBotonSeccion As cCatalogProcesoBoton
             Dim ElFormulario As cCatalogFormulario
-            Dim Resul As cEjecutorDeFuncionesResultado_ParaUsarEnFormularios
-            Dim LCalculo As cCalculo_Botones
             Dim ElError As String
 
             ' The sender's ID is the key into pDynamicTabButtons. An ID not found there is ignored
@@ -357,41 +354,15 @@ Partial Public Class WFProceso
             'Miramos si ese ID está en la lista de botones:
 
             If pDynamicTabButtons.Contains(ElIDBotonCliq) Then
-                'Confirmamos su seguridad y acceso:    
-                ElError = String.Empty
-                ElBotonSeccion = pDynamicTabButtons.Item(ElIDBotonCliq)
-
-                ' The selection is audited before validation, so rejected attempts are also
-                ' recorded.
-                Call cAuditoria.LogAudit_Proceso_(Me.cCom, Me.Proceso, cAuditoria.eAuditoriaAccion.Selaacionaunaopcion, Nothing, Me.pAux.Formulario, ElBotonSeccion.IdTipo, Nothing)
-
                 ElFormulario = Nothing
                 If Not pControlFormulario Is Nothing Then ElFormulario = pControlFormulario.pFormulario
-                ' On a failed validation a second audit entry records the reason, the error is
-                ' shown, and nothing runs.
-                If Not ElBotonSeccion.ValidarAccion(Me.pAux.pAgenda, ElFormulario, ElError) Then
-                    Call cAuditoria.LogAudit_Proceso_(Me.cCom, Me.Proceso, cAuditoria.eAuditoriaAccion.Selaacionaunaopcion, Nothing, ElFormulario, ElBotonSeccion.IdTipo, "Accion rechazada:" & ElError)
-                    cUtilMisc.LogErrorYAlert(sender, ElError, Me.cCom, "DynTabbuton_Click", Me, Me.MyBody.ID)
-                    Exit Sub
-                End If
-
-
-                'Si la Accion la puede ejecutar un Calculo de botones ahora si se ejecuta..
-                'Y puede leer tb bbdds, ligarse al control...
-                LCalculo = ElBotonSeccion.EvaluarYEjecutaraccion(pAux.pAgenda, ElFormulario, ElError)
-                ' Nothing means the action was not evaluated. ElError then holds the message.
-                If LCalculo Is Nothing Then
-                    cUtilMisc.LogErrorYAlert(sender, ElError, Me.cCom, "DynTabbuton_Click", Me, Me.MyBody.ID)
-                    Exit Sub
-                End If
-
-                'Ejecutamos sus funciones resultado
-                Resul = New cEjecutorDeFuncionesResultado_ParaUsarEnFormularios(pControlFormulario, Me)
-                Call Resul.EjecutarFuncionesResultado(LCalculo.FuncionesResultadoCalculo, ElError)
-                ' Errors from the result functions are shown but do not undo what already ran.
+                ElError = EjecutarBotonPersonalizado(pAux, pDynamicTabButtons.Item(ElIDBotonCliq), ElFormulario, New cEjecutorDeFuncionesResultado_ParaUsarEnFormularios(pControlFormulario, Me))
                 If Not cUtilCadena.IsNull(ElError) Then
                     cUtilMisc.LogErrorYAlert(sender, ElError, Me.cCom, "DynTabbuton_Click", Me, Me.MyBody.ID)
                 End If
+                ' The header was drawn before this click: it shows the state the action stored.
+                SelDatosActiv_Estado.Value = cCom.GetWord(cAgenda.strXEstadoActividad(Agenda.EstadoActividad), Nothing)
+                SelDatosActiv_Estado.Style("background-image") = cAppIco.CSSUrlIcoXId_html(cAgenda.IcoXEstadoActividad(Agenda.EstadoActividad), cCom)
             End If
 
         Catch x As Exception
@@ -399,6 +370,40 @@ Partial Public Class WFProceso
             cUtilMisc.LogExcepcionYAlert(Me, x, Me.cCom, "DynTabbuton_Click", Me, Me.MyBody.ID)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Runs a custom button's action on the item and form given: for its click here and, without a
+    ''' postback, for ws/ajxproceso.ashx (cfdbuttonOnClickAsincrono). Resul runs its result
+    ''' functions. Answers the error to show, empty when none.
+    ''' </summary>
+    Friend Shared Function EjecutarBotonPersonalizado(ByVal Aux As cWFProcesoAux_, ByVal ElBotonSeccion As cCatalogProcesoBoton, ByVal ElFormulario As cCatalogFormulario, ByVal Resul As cEjecutorDeFuncionesResultado_ParaUsarEnFormularios) As String
+        Dim LCalculo As cCalculo_Botones
+        'Confirmamos su seguridad y acceso:
+        Dim ElError As String = String.Empty
+
+        ' The selection is audited before validation, so rejected attempts are also
+        ' recorded.
+        Call cAuditoria.LogAudit_Proceso_(Aux.pb_Com, Aux.pAgenda.Proceso, cAuditoria.eAuditoriaAccion.Selaacionaunaopcion, Nothing, Aux.Formulario, ElBotonSeccion.IdTipo, Nothing)
+
+        ' On a failed validation a second audit entry records the reason, the error is
+        ' shown, and nothing runs.
+        If Not ElBotonSeccion.ValidarAccion(Aux.pAgenda, ElFormulario, ElError) Then
+            Call cAuditoria.LogAudit_Proceso_(Aux.pb_Com, Aux.pAgenda.Proceso, cAuditoria.eAuditoriaAccion.Selaacionaunaopcion, Nothing, ElFormulario, ElBotonSeccion.IdTipo, "Accion rechazada:" & ElError)
+            Return ElError
+        End If
+
+
+        'Si la Accion la puede ejecutar un Calculo de botones ahora si se ejecuta..
+        'Y puede leer tb bbdds, ligarse al control...
+        LCalculo = ElBotonSeccion.EvaluarYEjecutaraccion(Aux.pAgenda, ElFormulario, ElError)
+        ' Nothing means the action was not evaluated. ElError then holds the message.
+        If LCalculo Is Nothing Then Return ElError
+
+        'Ejecutamos sus funciones resultado
+        Call Resul.EjecutarFuncionesResultado(LCalculo.FuncionesResultadoCalculo, ElError)
+        ' Errors from the result functions are shown but do not undo what already ran.
+        Return ElError
+    End Function
 
 
 #End Region

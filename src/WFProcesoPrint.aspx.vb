@@ -1150,9 +1150,9 @@ Partial Public Class WFProcesoPrint
 
     Private Sub Btn_AceptarRespuesta_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            ' The reply is stored first. The content is then cleared and rebuilt so the new reply
-            ' appears in this same response.
-            Me.aAgenda.AddRespuesta(Me.TBRespuesta.InnerText)
+            ' The reply is stored first, unread for the other participants. The content is then
+            ' cleared and rebuilt so the new reply appears in this same response.
+            If Me.aAgenda.AddRespuesta(Me.TBRespuesta.InnerText) Then Me.aAgenda.CambiarANoVistoRestoDeParticipantes(True, False)
             Me.TBRespuesta.InnerText = String.Empty
             Me.PWProcesoPrintContenido.Controls.Clear()
             ' Without clearing this collection, the Contains check in Agenda2Html would treat the

@@ -143,7 +143,8 @@ Partial Public Class WFProceso
             Dim Aux_ScriptFunctionLlamadaRepond As String
             ' This script body is shared by all three accept buttons. When the hidden field
             ' WUCResponderajx exists, the dialog closes and the text goes to AsncRespuestas with
-            ' no server call. Otherwise it posts synchronously, with async:false and a 10 s
+            ' its t / c choice, both kept for the save. Otherwise it posts synchronously, with
+            ' async:false and a 10 s
             ' timeout, to agendaRespuestaResponder. On success, a non-empty first element of the
             ' Resd result is shown as an alert and the dialog stays open. Because the call is
             ' synchronous, the tinymce.remove that follows runs only after the reply has been
@@ -151,7 +152,7 @@ Partial Public Class WFProceso
             Aux_ScriptFunctionLlamadaRepond = "  " & vbCrLf & _
                 IIf(HTML = True, " if(tinymce) { if(tinyMCE.get('WUCResponder_respuesta')) { $('#WUCResponder_respuesta').val(tinyMCE.get('WUCResponder_respuesta').getContent());}}" _
                 , String.Empty) & vbCrLf & _
-                " if($('#WUCResponderajx').length>0){$('#MdlActMd').modal('hide'); AsncRespuestas(" & cUtilCadena.Str2JavascriptParametro(vSesionName, "'") & ",$('#WUCResponder_respuesta').val()); return;} " & vbCrLf & _
+                " if($('#WUCResponderajx').length>0){$('#MdlActMd').modal('hide'); AsncRespuestas(" & cUtilCadena.Str2JavascriptParametro(vSesionName, "'") & ",$('#WUCResponder_respuesta').val(),[SUSTITUIRXT],[SUSTITUIRXC]); return;} " & vbCrLf & _
                 " $.ajax({type:'POST',url:cUtilUrlPathName+'/ws/ajxtool.asmx/agendaRespuestaResponder',contentType:'application/json; charset=utf-8',dataType:'json'," & _
                 " data:JSON.stringify({identif:" & cUtilCadena.Str2JavascriptParametro(vSesionName, "'") & ",t:[SUSTITUIRXT],c:[SUSTITUIRXC],r:$('#WUCResponder_respuesta').val()}), " & _
                 " success:function(r) { r=Resd(r); if(r[0]) {alert(r[0]); return; }" & vbCrLf & _

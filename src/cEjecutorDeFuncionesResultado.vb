@@ -13,14 +13,22 @@ Public Class cEjecutorDeFuncionesResultado_En_WFProceso_Al_AvanzarFase
     End Function
 End Class
 
-''' <summary>Result functions run on a page with a form: messages are shown, a redirect is followed.</summary>
+''' <summary>
+''' Result functions run on a page with a form: messages are shown, a redirect is followed.
+''' Without a page (a call with no postback) the messages are only kept in Mensajes.
+''' </summary>
 Public Class cEjecutorDeFuncionesResultado_ParaUsarEnFormularios
     Inherits cEjecutorDeFuncionesResultado
     Private pPagina As Page
+    Public Mensajes As String = String.Empty
 
     Public Sub New(ByVal Control As Control, ByVal Pagina As Page)
         MyBase.New(CType(Pagina.Session(cComunArea.SESION), cComunArea))
         pPagina = Pagina
+    End Sub
+
+    Public Sub New(ByVal Com As cComunArea)
+        MyBase.New(Com)
     End Sub
 
     ''' <summary>Runs the results in order until one stops them; Err collects the failures.</summary>
@@ -30,10 +38,11 @@ Public Class cEjecutorDeFuncionesResultado_ParaUsarEnFormularios
             Dim Valor As String = String.Empty
             EjecutarFuncionResultado(R, True, Valor)
             If cUtilCadena.IsNotNull(Valor) Then Err = (Err & " " & Valor).Trim
-            If cUtilCadena.IsNotNull(MensajeDeInformacionAlUsuario) Then cUtilMisc.sMensajeAlert(MensajeDeInformacionAlUsuario, String.Empty, cApunteGen.eTiposDeAlert.Information, pPagina, "MyBody")
+            Mensajes = (Mensajes & " " & MensajeDeInformacionAlUsuario).Trim
+            If cUtilCadena.IsNotNull(MensajeDeInformacionAlUsuario) AndAlso pPagina IsNot Nothing Then cUtilMisc.sMensajeAlert(MensajeDeInformacionAlUsuario, String.Empty, cApunteGen.eTiposDeAlert.Information, pPagina, "MyBody")
             If cUtilCadena.IsNotNull(URL2Redirect) Then Url = URL2Redirect
             If Not Continuar Then Exit For
         Next
-        If cUtilCadena.IsNotNull(Url) Then cUtilMisc.fAux_Script(pPagina, "location.href=" & cUtilCadena.Str2JavascriptParametro(Url, "'") & ";")
+        If cUtilCadena.IsNotNull(Url) AndAlso pPagina IsNot Nothing Then cUtilMisc.fAux_Script(pPagina, "location.href=" & cUtilCadena.Str2JavascriptParametro(Url, "'") & ";")
     End Sub
 End Class

@@ -19,6 +19,12 @@
     Public pEsperandoRespuesta As Boolean = False
     Public YaHayRespuestasEnEstaFase As Boolean = False
     Public AuxGuardarYSalir As Boolean = False
+    ''' <summary>
+    ''' Whom the answer kept for the save (WUCResponderajx) marks unread, as the dialog's reply /
+    ''' notify choice said: everyone else (Todos) or else the creator.
+    ''' </summary>
+    Public RespuestaTodos As Boolean = True
+    Public RespuestaCreador As Boolean = True
     ''' <summary>The employee picked for a selectable role while advancing.</summary>
     Public pEmpleado_RolSelecionable As cEmpleado
     ''' <summary>A file being added (not stored yet).</summary>

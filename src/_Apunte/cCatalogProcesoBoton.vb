@@ -115,10 +115,15 @@ Namespace _Apunte
             Return True
         End Function
 
-        ''' <summary>Runs the custom action; Nothing (with Err) when it fails.</summary>
+        ''' <summary>
+        ''' Runs the custom action, then gives the item the state it stored (so the page shows it
+        ''' and the next save keeps it); Nothing (with Err) when it fails.
+        ''' </summary>
         Public Function EvaluarYEjecutaraccion(ByVal Agenda As cAgenda, ByVal Formulario As cCatalogFormulario, ByRef Err As String) As cCalculo_Botones
             Try
-                Return New cCalculo_Botones With {.FuncionesResultadoCalculo = New cCalculoAccionResultados(pCom.BaseDatos, Accion, Agenda.IdAgenda)}
+                Dim Calculo As New cCalculo_Botones With {.FuncionesResultadoCalculo = New cCalculoAccionResultados(pCom.BaseDatos, Accion, Agenda.IdAgenda)}
+                Agenda.EstadoActividad = CInt(pCom.BaseDatos.Escalar("SELECT COALESCE(EstadoActividad, 0) FROM Agenda WHERE Id = @p0", Agenda.IdAgenda))
+                Return Calculo
             Catch ex As Exception
                 Err = ex.Message
                 Return Nothing

@@ -100,6 +100,22 @@ Namespace _Apunte
             Return Caja
         End Function
 
+        ''' <summary>
+        ''' Draws the form, then its GetForm&lt;NombreControl&gt;(): the fields' values by name, as an
+        ''' asynchronous button sends them (none when read-only, as Web2Form takes none).
+        ''' </summary>
+        Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
+            MyBase.Render(writer)
+            Dim Valores As New List(Of String)
+            If Not SoloLectura Then
+                For Each Campo As cCatalogProcesoCampo In pFormulario.CamposFormulario
+                    Dim C As Control = FindControl(IdCampo(Campo))
+                    Valores.Add(cUtilCadena.Str2JavascriptParametro(Campo.Nombre) & ":" & If(TypeOf C Is CheckBox, "($('#" & C.ClientID & "').prop('checked')?'1':'0')", "$('#" & C.ClientID & "').val()"))
+                Next
+            End If
+            writer.Write("<script type=""text/javascript"">function GetForm" & ID & "(){return {" & String.Join(",", Valores) & "};}</script>")
+        End Sub
+
         ''' <summary>Takes the posted values into the form's fields (nothing to take when read-only).</summary>
         Public Function Web2Form(Optional ByRef Mensaje As String = Nothing, Optional ByVal Reservado As Boolean = False) As Boolean
             If SoloLectura Then Return True

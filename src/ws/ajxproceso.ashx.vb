@@ -39,9 +39,14 @@ Public Class ajxproceso
                     Resultado = String.Empty
                 Case "AsncRespuestas"
                     ' A text not stored yet (kept for the save) is not stored here: the list is what is stored.
+                    ' Its reply / notify choice, when given, is kept for the save.
+                    If Datos.ContainsKey("t") Then Aux.RespuestaTodos = CBool(Datos("t")) : Aux.RespuestaCreador = CBool(Datos("c"))
                     Resultado = cAuxProceso.HtmlRespuestas(Aux.pb_Com, Aux.pAgenda, Aux.Fecha_AnteriorAcceso)
                 Case "NuevaActividadSiguiente"
                     Resultado = NuevaActividadSiguiente(Aux, Datos)
+                Case "cfdbuttonOnClickAsincrono"
+                    Dim Valores As Dictionary(Of String, Object) = If(cUtilCadena.IsNull(Datos("formulario")), Nothing, Json.Deserialize(Of Dictionary(Of String, Object))(CStr(Datos("formulario"))))
+                    Resultado = BotonAsincrono(Aux, CStr(Datos("boton")), Valores)
                 Case "autocompleteProyecto_Select"
                     Dim P As cProyecto = cProyecto.LoadXId(Aux.pb_Com, CStr(Datos("value")))
                     If P Is Nothing Then
@@ -63,14 +68,16 @@ Public Class ajxproceso
     ''' <summary>
     ''' Creates the item that follows the page's one (IdAnterior), with the date, time, duration,
     ''' kind (and process), subject and project given, its creator as participant and, when asked,
-    ''' the current item's participants; answers the address that opens it.
+    ''' the current item's participants; answers the address that opens it, or the message of a
+    ''' date that is not valid (nothing created).
     ''' </summary>
     Private Shared Function NuevaActividadSiguiente(ByVal Aux As cWFProcesoAux_, ByVal Datos As Dictionary(Of String, Object)) As String
         Dim Com As cComunArea = Aux.pb_Com
         Dim Anterior As cAgenda = Aux.pAgenda
         Dim Nueva As New cAgenda(Com) With {.Tipo = CInt(Datos("tipo")), .Creador = Com.MiEmpleadoObject, .Asunto = CStr(Datos("asunto")), .IdAnterior = Anterior.IdAgenda,
                                             .IdProyecto = Anterior.IdProyecto, .IdCliente = Anterior.IdCliente}
-        Dim Dia As Date = Date.ParseExact(CStr(Datos("fecha")), Com.FormatoFecha, Com.Cultura)
+        Dim Dia As Date
+        If Not Date.TryParseExact(CStr(Datos("fecha")), Com.FormatoFecha, Com.Cultura, Globalization.DateTimeStyles.None, Dia) Then Return Com.GetWord("¬Error: La fecha no es válida", Nothing)
         Dim Hora As Date
         If Not cControlCampoFechaBase.MyTyparse_Hora(Com, CStr(Datos("hora")), Hora) Then Hora = Dia
         Dim EnSistema As cCIBFechaHora = cUtilMisc.TimeZoneUsuario_A_TimezoneSistema(New cCIBFechaHora(Dia.Year, Dia.Month, Dia.Day, Hora.Hour, Hora.Minute), Com)
@@ -86,6 +93,31 @@ Public Class ajxproceso
         Dim Err As String = String.Empty
         If Not Nueva.Save(Err) Then Throw New Exception(Err)
         Return Com.CrearCredencial("./WFProceso.aspx?Id=" & Nueva.IdAgenda, String.Empty)
+    End Function
+
+    ''' <summary>
+    ''' Runs the page's custom button whose hidden button is IdBoton (cabctrlcustom&lt;type&gt;,
+    ''' bifctrlcustom&lt;type&gt;) as its click does (WFProceso.EjecutarBotonPersonalizado), on the
+    ''' page's form with the values its GetForm&lt;control&gt;() sent (field name: value); answers
+    ''' the messages to show.
+    ''' </summary>
+    Private Shared Function BotonAsincrono(ByVal Aux As cWFProcesoAux_, ByVal IdBoton As String, ByVal Valores As Dictionary(Of String, Object)) As String
+        If Aux.Formulario IsNot Nothing AndAlso Valores IsNot Nothing Then
+            For Each Campo As cCatalogProcesoCampo In Aux.Formulario.CamposFormulario
+                If Valores.ContainsKey(Campo.Nombre) Then Campo.Valor = CStr(Valores(Campo.Nombre))
+            Next
+        End If
+        For Each Grupo As SortedList In Aux.SListBotones.Values
+            For Each Orden As ArrayList In Grupo.Values
+                For Each B As cCatalogProcesoBoton In Orden
+                    If B.EsbotonPredefinido OrElse Not IdBoton.EndsWith("ctrlcustom" & CInt(B.IdTipo)) Then Continue For
+                    Dim Resul As New cEjecutorDeFuncionesResultado_ParaUsarEnFormularios(Aux.pb_Com)
+                    Dim Err As String = WFProceso.EjecutarBotonPersonalizado(Aux, B, Aux.Formulario, Resul)
+                    Return (Resul.Mensajes & " " & Err).Trim
+                Next
+            Next
+        Next
+        Return String.Empty
     End Function
 
     ''' <summary>The projects whose name or client's name contains the text, as the autocomplete lists them.</summary>

@@ -236,18 +236,20 @@ function ReloadParticipantes(sesion) {
 }
 
 // Answers tab: a reply written while replies are kept until the page is saved goes to the hidden
-// WUCResponderajx; the list of answers is asked to the page.
-function AsncRespuestas(sesion, texto) {
+// WUCResponderajx, and its reply / notify choice (t, c, given with it) to the page, for the save;
+// the list of answers is asked to the page.
+function AsncRespuestas(sesion, texto, t, c) {
     if (texto && $('#WUCResponderajx').length > 0) {
         $('#WUCResponderajx').val(texto);
         ElControlHaSidoTocado('INFO_Tocado');
     }
-    WFProceso_MetodoPagina('AsncRespuestas', { identif: sesion, r: texto || '' }, '', function (html) {
+    WFProceso_MetodoPagina('AsncRespuestas', { identif: sesion, r: texto || '', t: t, c: c }, '', function (html) {
         if (html) $('#DivVistaProcResp_respuestas').html(html);
     });
 }
 
-// "Add next activity" modal: the page creates it and answers with the address to open.
+// "Add next activity" modal: the page creates it and answers with the address to open (or the
+// message of what it refused).
 function NuevaActividadSiguiente(sesion, nuevaVentana) {
     var r = WFProceso_MetodoPagina('NuevaActividadSiguiente', {
         identif: sesion,
@@ -261,6 +263,7 @@ function NuevaActividadSiguiente(sesion, nuevaVentana) {
     }, '');
     if (r.error) { TrataErrAjax('NuevaActividadSiguiente', r.error); return; }
     if (!r.value) return;
+    if (r.value.indexOf('./') !== 0) { alert(r.value); return; }
     $('#MdlActMdNewA').modal('hide');
     if (nuevaVentana) AbrirVentanaTruncada(r.value, '');
     else window.location.href = r.value + '&navigate=1';
