@@ -655,12 +655,19 @@ Public Class ProcesoTests
     Private Const Editor = "WFReglaEdicionForm.aspx"
 
     ''' <summary>Makes a rule in the editor as admin does: its process and data source, its result field, moment and order, a branch and one condition; returns its id.</summary>
-    Private Function NuevaRegla(admin As HttpClient, nombre As String, orden As String, bifurcacion As String, campo As String, operador As String, valor As String, resultado As String) As String
+    Private Function NuevaRegla(admin As HttpClient, nombre As String, orden As String, bifurcacion As String, campo As String, operador As String, valor As String, resultado As String, Optional hija As String() = Nothing) As String
         Dim page = Site.PostBack(admin, Editor, Site.GetPage(admin, Editor).Html, New Dictionary(Of String, String) From {{"ReglaNombre", nombre}, {"ReglaProceso", "1"}}, "ReglaProceso").Html
         page = Site.PostBack(admin, Editor, page, New Dictionary(Of String, String) From {{"ReglaOrigenDeDatos", "vacaciones"}}, "ReglaOrigenDeDatos").Html
         page = Site.PostBack(admin, Editor, page, New Dictionary(Of String, String) From {{"ReglaResultado", "conforme"}, {"ReglaTipoEjec", "1"}, {"ReglaOrden", orden}, {"Aplic" & bifurcacion, "on"}}, "Button_Guardar").Html
         page = Site.PostBack(admin, Editor, page, Nothing, "Button_AniadirCondicion").Html
-        Site.PostBack(admin, Editor, page, New Dictionary(Of String, String) From {{"CndCampoN1", campo}, {"CndOperN1", operador}, {"CndValorN1", valor}, {"CndResN1", resultado}}, "Button_Guardar")
+        Dim condicion As New Dictionary(Of String, String) From {{"CndCampoN1", campo}, {"CndOperN1", operador}, {"CndValorN1", valor}, {"CndResN1", resultado}}
+        ' With a child condition (field, operator, value), the first leads to it and the child gives the result.
+        If hija IsNot Nothing Then
+            condicion.Remove("CndResN1")
+            page = Site.PostBack(admin, Editor, page, condicion, "AddSigCndN1").Html
+            condicion = New Dictionary(Of String, String) From {{"CndCampoN2", hija(0)}, {"CndOperN2", hija(1)}, {"CndValorN2", hija(2)}, {"CndResN2", resultado}}
+        End If
+        Site.PostBack(admin, Editor, page, condicion, "Button_Guardar")
         Return CStr(Site.DbScalar("SELECT max(ID) FROM REGLA WHERE Nombre = '" & nombre & "'"))
     End Function
 
@@ -744,6 +751,27 @@ Public Class ProcesoTests
                 Assert.Equal(2L, Fase(ocho))
             Finally
                 Site.DbScalar("DELETE FROM REGLA_APLICACION WHERE IdRegla = " & id)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AChildConditionIsStoredReloadedUnderItsParentAndDecidesTheAdvance()
+        Using admin = Site.Client("admin"), ana = Site.Client("ana")
+            Dim regla = NuevaRegla(admin, "Puentes", "5", "1", "Dias", ">", "0", "", {"Motivo", "contiene", "puente"})
+            Dim hija = "SELECT count(*) FROM REGLA_CONDICION WHERE IdPadre IS NOT NULL AND Campo = 'Motivo' AND IdVersion IN (SELECT Id FROM REGLA_VERSION WHERE IdRegla = " & regla & ")"
+            Try
+                Dim url = Editor & "?id=" & regla
+                Dim page = Site.GetPage(admin, url).Html
+                Assert.Matches("id=""CndCampo\d+""[^>]*>.*id=""CndCampo\d+""", page.Replace(vbLf, " "))
+                Site.PostBack(admin, url, page, Nothing, "Button_Guardar")
+                Assert.Equal(1L, CLng(Site.DbScalar(hija)))
+
+                Dim puente = Crear(ana, "WFProceso.aspx?Id=0&TA=5&TP=1&navigate=1", New Dictionary(Of String, String) From {{"TAsunto", "Puente"}, {"CF_vacaciones_peticion$Campo_dias", "3"}, {"CF_vacaciones_peticion$Campo_motivo", "puente de mayo"}})
+                Assert.Contains("No se pueden pedir más de 15 días seguidos", Avanzar(ana, puente, "1").Html)
+                Assert.Equal(1L, Fase(puente))
+            Finally
+                Site.DbScalar("DELETE FROM REGLA_APLICACION WHERE IdRegla = " & regla)
             End Try
         End Using
     End Sub
@@ -841,6 +869,90 @@ Public Class ProcesoTests
             Site.DbScalar("UPDATE AgendaTrabajo SET Marca = 0 WHERE IdAgenda = 1002")
             Site.DbScalar("DELETE FROM AgendaTrabajo WHERE IdAgenda = 1001 AND ContratoId = 3")
         End Try
+    End Sub
+#End Region
+#Region "J16, J17, J19: custom buttons, answers stored on save, the next-activity dialog, unread answers and jQuery UI's images"
+    <Fact>
+    Public Sub ACustomButtonsStateShowsInTheHeaderAndTheNextSaveKeepsIt()
+        Using ana = Site.Client("ana")
+            Dim item = NuevaActividad(ana, "Extras")
+            Dim url = "WFProceso.aspx?Id=" & item & "&navigate=1"
+            Dim r = Site.PostBack(ana, url, Site.GetPage(ana, url).Html, Nothing, "cabctrlcustom1000")
+            Assert.Matches("id=""SelDatosActiv_Estado""[^>]*value=""En curso""", r.Html)
+            Assert.Equal(302, Site.PostBack(ana, url, r.Html, Nothing, "guardar").Status)
+            Assert.Equal(1L, CLng(Site.DbScalar("SELECT EstadoActividad FROM Agenda WHERE Id = " & item)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnAsynchronousCustomButtonRunsThroughTheHandlerWithTheFormsValues()
+        Site.DbScalar("UPDATE CatalogBoton SET Asincrono = 1 WHERE IdTipo = 1000")
+        Site.DbScalar("INSERT INTO Opcion (Clave, Visible, Habilitado) VALUES ('CONFIG_FORM_BOTONES_ASINCRONOS', 1, 1)")
+        Try
+            Using ana = Site.Client("ana")
+                Dim item = Id(NuevaPeticion(ana, "3"))
+                Dim page = Site.GetPage(ana, "WFProceso.aspx?Id=" & item & "&navigate=1").Html
+                Assert.Contains("cfdbuttonOnClickAsincrono(&#39;cabctrlcustom1000&#39;,GetFormCF_vacaciones_peticion); return false;", page)
+                Assert.Contains("function GetFormCF_vacaciones_peticion(){return {'desde':$('#CF_vacaciones_peticion_Campo_desde').val(),", page)
+                Assert.Equal("{""d"":""La actividad está en curso""}", Regex.Unescape(http_Post(ana, "cfdbuttonOnClickAsincrono", "{""identif"":""WFProceso" & item & """,""boton"":""cabctrlcustom1000"",""formulario"":""{\""dias\"":\""3\""}""}")))
+                Assert.Equal(1L, CLng(Site.DbScalar("SELECT EstadoActividad FROM Agenda WHERE Id = " & item)))
+            End Using
+        Finally
+            Site.DbScalar("UPDATE CatalogBoton SET Asincrono = 0 WHERE IdTipo = 1000")
+            Site.DbScalar("DELETE FROM Opcion WHERE Clave = 'CONFIG_FORM_BOTONES_ASINCRONOS'")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnAnswerStoredByTheSaveOrFromThePrintViewReachesTheOthersAsUnread()
+        Using ana = Site.Client("ana"), luis = Site.Client("luis")
+            Dim item = NuevaActividad(ana, "Extras")
+            Dim url = "WFProceso.aspx?Id=" & item & "&navigate=1"
+            Site.DbScalar("INSERT INTO AgendaTrabajo (IdAgenda, ContratoId, Visto) VALUES (" & item & ", 3, 1), (" & item & ", 1, 1)")
+            Dim vistos = "SELECT group_concat(ContratoId || ':' || Visto) FROM (SELECT * FROM AgendaTrabajo WHERE IdAgenda = " & item & " ORDER BY ContratoId)"
+            Site.DbScalar("UPDATE Opcion SET Habilitado = 0 WHERE Clave = 'CONFIG_AGENDA_GUARDAR_RESPUESTAS_AL_INCORPORAR'")
+            Try
+                ' luis replies to the creator: the dialog hands the text and its choice to the page, the save stores it.
+                Dim page = Site.GetPage(luis, url).Html
+                Assert.Contains("AsncRespuestas('WFProceso" & item & "',$('#WUCResponder_respuesta').val(),false,true); return;", page)
+                http_Post(luis, "AsncRespuestas", "{""identif"":""WFProceso" & item & """,""r"":""Al creador"",""t"":false,""c"":true}")
+                Site.PostBack(luis, url, page, New Dictionary(Of String, String) From {{"WUCResponderajx", "Al creador"}}, "guardar")
+                Assert.Equal("1:1,2:0,3:1", CStr(Site.DbScalar(vistos)))
+            Finally
+                Site.DbScalar("UPDATE Opcion SET Habilitado = 1 WHERE Clave = 'CONFIG_AGENDA_GUARDAR_RESPUESTAS_AL_INCORPORAR'")
+            End Try
+            Site.DbScalar("UPDATE AgendaTrabajo SET Visto = 1 WHERE IdAgenda = " & item)
+            Dim print = "WFProcesoPrint.aspx?id=" & item
+            Site.PostBack(luis, print, Site.GetPage(luis, print).Html, New Dictionary(Of String, String) From {{"WFProcesoPrintRespuesta", "Desde la impresión"}}, "ProcesoPrint_BtnResponder")
+            Assert.Equal("1:0,2:0,3:1", CStr(Site.DbScalar(vistos)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnInvalidDateForTheNextActivityGetsThePagesDateMessageAndCreatesNothing()
+        Using ana = Site.Client("ana")
+            Dim item = NuevaActividad(ana, "Extras")
+            Site.GetPage(ana, "WFProceso.aspx?Id=" & item & "&navigate=1")
+            Dim antes = CLng(Site.DbScalar("SELECT count(*) FROM Agenda"))
+            Assert.Equal("{""d"":""Error: La fecha no es válida""}", Regex.Unescape(http_Post(ana, "NuevaActividadSiguiente", "{""identif"":""WFProceso" & item & """,""fecha"":""32/13/2026"",""hora"":""10:00"",""duracion"":""01:00"",""tipo"":""1"",""tipoProceso"":"""",""asunto"":""Mala fecha"",""copiarParticipantes"":true}")))
+            Assert.Equal(antes, CLng(Site.DbScalar("SELECT count(*) FROM Agenda")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UnreadAnswersHaveARuleInTheSitesStylesheet()
+        Using ana = Site.Client("ana")
+            Assert.Matches("\.sinleer\s*\{[^}]+\}", Site.GetPage(ana, "Estilos/Estilos.css").Html)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub JQueryUIsIconsAreServedBesideItsStylesheet()
+        Using ana = Site.Client("ana")
+            Dim r = ana.GetAsync("JsLibs/jquery-ui/images/ui-icons_444444_256x240.png").Result
+            Assert.Equal(200, CInt(r.StatusCode))
+            Assert.Equal("image/png", r.Content.Headers.ContentType.MediaType)
+        End Using
     End Sub
 #End Region
 End Class
