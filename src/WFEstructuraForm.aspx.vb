@@ -389,9 +389,10 @@ Partial Public Class WFEstructuraForm
 					If Elementos.Length > 1 Then
 						CadenaElemeinicio = Elementos(1)
 					End If
+					If Elementos.Length > 3 Then CadenaElemeinicio &= cUtilMisc.ParametrosDeRepositorio(Elementos(3))
 					If Not _Comunes.cUtilCadena.IsNull(CadenaEstructura) And Not (CadenaEstructura = Me.MiRepositorio.Id) Then
-						' Drops the page state of other repositories. The key must keep the same
-						' prefix layout that AuxVsession builds.
+						' Drops the page state of other repositories, under the key AuxVsession builds
+						' (with the p1..p10 values of the entry's URL).
 						Me.Session.Remove("WFEstructuraForm" & CadenaEstructura & "E" & CadenaElemeinicio)
 					End If
 				Next

@@ -275,6 +275,8 @@ Public Class WFInicioform
                             IdRegistroRepositorioclaveEliminarReport = PartesDeClave(1)
 
                         End If
+                        ' The repository page's key also ends in the p1..p10 values of its URL.
+                        If PartesDeClave.Length > 3 Then IdRegistroRepositorioclaveEliminarReport &= ParametrosDeRepositorio(PartesDeClave(3))
                         If cUtilCadena.IsNull(IdRepositorioclaveEliminarReport) = False And Not IdRepositorioclaveEliminarReport = IdRep Then
                             ' For each old entry whose repository differs from the current one,
                             ' this drops that form's session state. Entry "5|3|..." removes key

@@ -207,9 +207,9 @@ Partial Class WFListaActividades
             TipoRecargaPagina = EnumTipoRecargaPagina.BuscarEnSesion
             ' Only on a first GET is the reload type decided. Postbacks always keep
             ' BuscarEnSesion. pAux.pUrl has already been set from Request.Url in Page_Load before
-            ' this call, so the comparison uses the current request.
+            ' this call, so the current request is compared with the one the state was kept for.
             If Not IsPostBack Then
-                If pAux.pUrl.Trim.ToLower = Request.RawUrl.Trim.ToLower Then
+                If pAux.pUrl.Trim.ToLower = aux.pUrl.Trim.ToLower Then
                     TipoRecargaPagina = EnumTipoRecargaPagina.ReCargarDesdeHistory
                 Else
                     TipoRecargaPagina = EnumTipoRecargaPagina.ReCargarDesdeCero
@@ -386,7 +386,7 @@ Partial Class WFListaActividades
                 pModofuncionamiento = cAuxListaActividades.eModoFuncionamiento.OrigenPorDefecto
                 Dim aArbol = DirectCast(Session("paux.ArbolCollection" & pIdRep), Collection)
                 ' A node Id without the tree in session is not found: the status is set to 404
-                ' but processing continues. The Id lookup below still uses aArbol.
+                ' and the Id lookup below is skipped.
                 If aArbol Is Nothing And IsNotNull(Id) Then
                     Response.StatusCode = 404
                 End If
@@ -395,7 +395,7 @@ Partial Class WFListaActividades
                     CargaActividades(pAux.m_FiltroFecha, pAux.m_FiltroFechaModo)
                 Else
                     'Buscaremos la Id (si el aArbol está restrigido, no lo encontraremos)
-                    If aArbol.Contains(Id) Then
+                    If aArbol IsNot Nothing AndAlso aArbol.Contains(Id) Then
                         CargaActividades(CType(aArbol(Id), _Apunte.cPrimerVistazoAtributo))
                     End If
                 End If

@@ -148,8 +148,8 @@ Public Class WFNuevoSeleccion
 
     ''' <summary>
     ''' Each option's span id is "TR" plus its key, and ctrid carries that id back. The five agenda
-    ''' ids map to fixed types; any other value is a process, whose id is the value with "TR"
-    ''' removed.
+    ''' ids map to fixed types; any other value offered in the process list is a process, whose id
+    ''' is the value with "TR" removed. A value that was not offered does nothing.
     ''' </summary>
     Protected Sub Element_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Select Case ctrid.Value
@@ -159,6 +159,7 @@ Public Class WFNuevoSeleccion
             Case "TRLlamada" : CrearAgenda(_Apunte.eCatalogAgenda.Llamada, Nothing)
             Case "TRVisita" : CrearAgenda(_Apunte.eCatalogAgenda.Visita, Nothing)
             Case Else
+                If Not Me.CListaProcesos.Controls.Cast(Of Control).Any(Function(c) String.Equals(c.ID, ctrid.Value)) Then Exit Sub
                 Dim Tipo As String = ctrid.Value.Replace("TR", String.Empty) : CrearAgenda(_Apunte.eCatalogAgenda.Proceso, Tipo)
         End Select
     End Sub

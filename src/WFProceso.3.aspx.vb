@@ -417,6 +417,28 @@ Partial Public Class WFProceso
 
         End Get
     End Property
+    ''' <summary>
+    ''' Runs before rendering, so the restored visibility and the startup script reach the output.
+    ''' </summary>
+    Protected Sub Page_PreRenderComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRenderComplete
+        '   22/04/2019: "Flickering" del DivDatosActividad:
+        If INFO_DivDatosActividad_Visible.Value <> String.Empty Then
+            WFProceso_DivDatosActividad.Style("display") = INFO_DivDatosActividad_Visible.Value
+        End If
+
+        If INFO_DivToolBar_Visible.Value <> String.Empty Then
+            DivToolBar.Style("display") = INFO_DivToolBar_Visible.Value
+        End If
+
+        Dim script As String
+        ' On an asynchronous postback the page is not reloaded, so the wait overlay must be hidden
+        ' by a startup script.
+        If cUtilMisc.IsAsyncronusPostback(Page) Then
+            script = "<script languaje='javascript' type='text/javascript'> HidePantallaEnEspera();</script>"
+            System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType, "CapaOpaca", script, False)
+        End If
+    End Sub
+
     Protected Sub Page_Unload(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Unload
         ' With no agenda loaded nothing is stored, so the next postback finds no session state.
         If pAux.pAgenda Is Nothing Then Exit Sub    '//debe de ser una excepción
@@ -437,26 +459,9 @@ Partial Public Class WFProceso
             Session(sNewIdAgenda) = GuardarDatosParaPostback()
         End If
 
-        '   22/04/2019: "Flickering" del DivDatosActividad:
-        If INFO_DivDatosActividad_Visible.Value <> String.Empty Then
-            WFProceso_DivDatosActividad.Style("display") = INFO_DivDatosActividad_Visible.Value
-        End If
-
         Session("VariablesGlobales") = pAux.pb_Com
 
-        If INFO_DivToolBar_Visible.Value <> String.Empty Then
-            DivToolBar.Style("display") = INFO_DivToolBar_Visible.Value
-        End If
-
         cUtilMisc.SalirDeLaPagina(pAux.pb_Com, Me.Session)
-
-        Dim script As String
-        ' On an asynchronous postback the page is not reloaded, so the wait overlay must be hidden
-        ' by a startup script.
-        If cUtilMisc.IsAsyncronusPostback(Page) Then
-            script = "<script languaje='javascript' type='text/javascript'> HidePantallaEnEspera();</script>"
-            System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType, "CapaOpaca", script, False)
-        End If
 
         '//Eliminar objetos y liberar memoria
         Dim iGCCollect As Int32

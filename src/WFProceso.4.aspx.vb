@@ -374,9 +374,10 @@ Partial Public Class WFProceso
 
         Catch ex As Exception
 
-            ' Exceptions here are swallowed with no log and no alert. Buttons added before the
-            ' failure stay on the page.
+            ' Exceptions here are logged and alerted. Buttons added before the failure stay on the
+            ' page.
             Dim vDad As Integer = 0
+            cUtilMisc.LogExcepcionYAlert(Me, ex, cCom, "CargarBotonesDinamicos2014_Acciones_EnBifurcaciones", Me, Me.MyBody.ID)
 
         End Try
 

@@ -66,6 +66,15 @@ Partial Class WFProceso
                 Dim SPANBTN As New System.Web.UI.HtmlControls.HtmlGenericControl("span")
                 Dim TipoBoton As cCatalogProcesoBoton.eBotonSeccion = Me.TipoBotonSeccion(B)
                 Dim NuevaPestaña As String = IIf(formcon.DynaFormSoloLectura, "1", "0")
+                ' Forms not yet loaded are loaded by name, before their title is read. A form that
+                ' fails to load gets no button.
+                If F.EstadoDecarga <= 0 Then
+                    Try
+                        F.LoadXNombre(F.Nombre, Nothing)
+                    Catch ex As Exception
+                        Continue For
+                    End Try
+                End If
                 Dim IdDivEnDiallogUI As String = F.Nombre & "_" & pAux.pAgenda.IdAgenda
                 Dim tituloenformulario As String = cCom.CatalogAgenda.Nombre(pAux.pAgenda.Tipo) & "-" & pAux.pAgenda.IdAgenda & " : " & F.Titulo
                 ' The title goes into the query string unencoded, so an "&" would start a new
@@ -78,15 +87,6 @@ Partial Class WFProceso
                 ' reuses that window.
                 BB.Attributes("OnClick") = "window.open('" & u & "','" & IdDivEnDiallogUI.Replace(".", "_") & "',);"
                 B.IdTipo = cCatalogProcesoBoton.eBotonPredefinido.ConsultarFormulario_
-                ' Forms not yet loaded are loaded by name. A form that fails to load gets no
-                ' button.
-                If F.EstadoDecarga <= 0 Then
-                    Try
-                        F.LoadXNombre(F.Nombre, Nothing)
-                    Catch ex As Exception
-                        Continue For
-                    End Try
-                End If
                 B.Titulo = cCom.GetWord(F.Titulo)
                 If cUtilCadena.IsNull(cCom.GetWord(B.Titulo)) Then
                     ' Without a translated title, the text after the first dot is used, so
@@ -211,7 +211,7 @@ Partial Class WFProceso
 
             If Me.EsNuevo Then
                 If Not pAux.pAgenda.Save(strMSGRET) Then
-                    Return Me.Error_Al_GuardarDatos_O_AvanzarDeFase(String.Empty, False, ConTransacciones, True)
+                    Return Me.Error_Al_GuardarDatos_O_AvanzarDeFase(strMSGRET, TMP_Era_Nuevo, ConTransacciones, True)
                 End If
                 If Not cUtilCadena.IsNull(WUCResponderActividad.Respuesta) Then
                     pAux.pAgenda.AddRespuesta(WUCResponderActividad.Respuesta)
@@ -510,9 +510,9 @@ Partial Class WFProceso
                     Me.INFO_BIFURCACION_ID.Value = String.Empty
                 End If
 
-                ' Only CerrarTransaccionDespuesDeAccion reaches this commit, since
-                ' EjecutoResultados is True only for CerrarTransaccionEnResultados.
-                If (EsTransaccionCerrada And (ModoTransaccionCerrada) And EjecutoResultados = False) Then
+                ' CerrarTransaccionDespuesDeAccion commits here, and so does
+                ' CerrarTransaccionEnResultados when the action gives no results to run.
+                If (EsTransaccionCerrada And (ModoTransaccionCerrada) And (EjecutoResultados = False Or ArrResultados Is Nothing)) Then
                     'ESte IF me aseguran que se ha ejecutado el bloque de código en donde se ejecuta la accion predeterminada
                     cBD.CommitTransaction()
                     cCom.Log("Avanzando Fase (Despues de Acción)[Agenda=" & pAux.pAgenda.IdAgenda & "]-->Commit Transaction", "TRAZA")

@@ -210,7 +210,8 @@ Partial Public Class WFProceso
                 Agenda2Web()
             End If
 
-            pAux.pAgenda.ParticipanteActual.Visto = True  'Me lo he leido, queda como visto
+            ' A user who is not a participant, and was not added above, has no row to mark.
+            If pAux.pAgenda.ParticipanteActual IsNot Nothing Then pAux.pAgenda.ParticipanteActual.Visto = True  'Me lo he leido, queda como visto
             cAuxProceso.MarcarcomoVisto(pAux.pAgenda, Me, True)
 
         Catch ex As System.Exception

@@ -137,12 +137,12 @@ Partial Public Class WFProcesoPrint
             ' "5, 7,9" splits into "5", " 7" and "9". Each piece is trimmed inside the loop.
             pIdsDeAgenda = Id.Split(",".ToCharArray)
 
+            If pIdsDeAgenda.Length > 1 Then Modo = cAuxProceso.eModoPresentacionProceso.Impresion
+
             If Me.Impresion Or Me.VistaDesdePlanCliente Then
                 'Control Vertical
                 Me.content.Style.Remove("overflow")
             End If
-
-            If pIdsDeAgenda.Length > 1 Then Modo = cAuxProceso.eModoPresentacionProceso.Impresion
 
             Dim Id_ As String
             For i As Integer = 0 To pIdsDeAgenda.Length - 1
@@ -750,7 +750,7 @@ Partial Public Class WFProcesoPrint
 
     ''' <summary>
     ''' Cont is read for the flag and read-state buttons. Those buttons therefore need a current
-    ''' participant, and they are built only outside print mode.
+    ''' participant, and they are built only for one and outside print mode.
     ''' </summary>
     Protected Sub CrearBotonera(ByVal Td As HtmlTableCell)
         Dim Parte As HtmlGenericControl = New HtmlGenericControl("span")
@@ -790,7 +790,7 @@ Partial Public Class WFProcesoPrint
 
         If Not Impresion Then
             'MarcarSeguimiento
-            If cCom.EsVisible("LISTAACTIVIDADES_MARCASEGUIMIENTO") Then
+            If cCom.EsVisible("LISTAACTIVIDADES_MARCASEGUIMIENTO") AndAlso Cont IsNot Nothing Then
                 Dim MarcaBtn_ As Button = New Button
                 MarcaBtn_.ID = "ProcesoPrint_BtnMarcar"
                 MarcaBtn_.Style("display") = "none"
@@ -806,7 +806,7 @@ Partial Public Class WFProcesoPrint
             End If
 
             'MarcarLeido
-            If cCom.EsVisible("LISTAACTIVIDADES_MARCARCOMOLEIDO") Or cCom.EsVisible("LISTAACTIVIDADES_MARCARCOMONOLEIDO") Then
+            If (cCom.EsVisible("LISTAACTIVIDADES_MARCARCOMOLEIDO") Or cCom.EsVisible("LISTAACTIVIDADES_MARCARCOMONOLEIDO")) AndAlso Cont IsNot Nothing Then
                 Dim VistoBtn_ As Button = New Button
                 VistoBtn_.ID = "ProcesoPrint_BtnVisto"
                 VistoBtn_.Style("display") = "none"
@@ -1286,11 +1286,11 @@ Partial Public Class WFProcesoPrint
                     ' In print mode, or when the field is empty, a file field shows as text.
                     ' Otherwise a download button is added next to it.
                     If Impresion Or aCampos.IsNull Then
-                        AuxNewCell(Tr, aCampos.ToString.Replace(Chr(13) & Chr(10), "<br/>"), True)
+                        AuxNewCell(Tr, HttpUtility.HtmlEncode(aCampos.ToString).Replace(Chr(13) & Chr(10), "<br/>"), True)
                     Else
                         Dim tdc As HtmlTableCell = AuxNewCell(Tr, String.Empty, False)
                         Dim ltr As Literal = New Literal
-                        ltr.Text = aCampos.ToString
+                        ltr.Text = HttpUtility.HtmlEncode(aCampos.ToString)
 
                         Dim BAbrir As ImageButton = New ImageButton
 
@@ -1306,7 +1306,7 @@ Partial Public Class WFProcesoPrint
                         tdc.Controls.Add(BAbrir)
                     End If
                 Else
-                    AuxNewCell(Tr, aCampos.ToString.Replace(Chr(13) & Chr(10), "<br/>"), True)
+                    AuxNewCell(Tr, HttpUtility.HtmlEncode(aCampos.ToString).Replace(Chr(13) & Chr(10), "<br/>"), True)
                 End If
 
             Catch ex As Exception
@@ -1454,7 +1454,7 @@ Partial Public Class WFProcesoPrint
                 TableCampoForm.Rows.Add(TR)
                 index = index + 1
                 CsmRowsCursor.MoveNext()
-                If index > numFormFields Then Exit While
+                If index >= numFormFields Then Exit While
             End While
             ' Only the mail version gets the mail table styling applied here.
             If Me.Mail Then
@@ -1549,7 +1549,7 @@ Partial Public Class WFProcesoPrint
             Dim Partes As String() = Clases.Split(" "c)
             For Each Cls_ As String In Partes
                 If cUtilCadena.IsNull(Cls_) Then Continue For
-                If Not Cls.Contains(Cls_) Then Cls.Add(Cls_)
+                If Not Cls.Contains(Cls_) Then Cls.Add(Cls_, Cls_)
             Next
             C.Attributes.Remove("class")
         End If
@@ -1565,7 +1565,7 @@ Partial Public Class WFProcesoPrint
             Dim Partes As String() = C.CssClass.Split(" "c)
             For Each Cls_ As String In Partes
                 If cUtilCadena.IsNull(Cls_) Then Continue For
-                If Not Cls.Contains(Cls_) Then Cls.Add(Cls_)
+                If Not Cls.Contains(Cls_) Then Cls.Add(Cls_, Cls_)
             Next
             C.CssClass = String.Empty
         End If

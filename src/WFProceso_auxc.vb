@@ -81,7 +81,7 @@ Partial Class WFProceso
 
         MdlActMdNewA_Body.Controls.Add(cUtilMisc.fAux_Script(cUtilMisc.Script_Para_ActivarDatepicker(cCom, TextFecha.ID)))
         cUtilMisc.faux_AddMaskLibrary(Me)
-        MdlActMdNewA_Body.Controls.Add(cUtilMisc.fAux_Script(" $('#" & THoraHM.ID & "').mask('00:00');"))
+        MdlActMdNewA_Body.Controls.Add(cUtilMisc.fAux_Script(" $('#THoraHMNA').mask('00:00');"))
 
         'duración
 
@@ -459,10 +459,10 @@ Partial Class WFProceso
             Try
                 If C.ID = "IFRAMESELECTOREMPLEADOS" Then
                     If C.Style("height") = "100%" Then
-                        Me.DivCapaModal.Style("height") = C.Style("80%")
+                        Me.DivCapaModal.Style("height") = "80%"
                     End If
                     If C.Style("width") = "100%" Then
-                        Me.DivCapaModal.Style("width") = C.Style("80%")
+                        Me.DivCapaModal.Style("width") = "80%"
                     End If
                 Else
                     ' The control is moved out of its parent into DivCapaModal, and the layer's
@@ -498,10 +498,10 @@ Partial Class WFProceso
                             C.Style("height") = "100%"
                         Else
                             If C.Style("height") = "100%" Then
-                                Me.DivCapaModal.Style("height") = C.Style("80%")
+                                Me.DivCapaModal.Style("height") = "80%"
                             End If
                             If C.Style("width") = "100%" Then
-                                Me.DivCapaModal.Style("width") = C.Style("80%")
+                                Me.DivCapaModal.Style("width") = "80%"
                             End If
                         End If
                     End If

@@ -521,7 +521,7 @@ Partial Public Class WFReglaEdicionForm
         DivControlVersiones_LabelFdesde.InnerText = pAux.pb_Com.GetWord("¬Válido desde", Nothing)
         DivControlVersiones_LabelFHasta.InnerText = pAux.pb_Com.GetWord("¬Válido hasta", Nothing)
 
-        If RecargandoVersionesPorCambio Then
+        If RecargandoVersionesPorCambio AndAlso Not VersionEnEdicion Is Nothing Then
             DivControlVersiones_NombreVersion.Text = VersionEnEdicion.NombreVersion
         End If
 
@@ -694,7 +694,7 @@ Partial Public Class WFReglaEdicionForm
             End If
         Next
 
-        If cUtilCadena.IsNull(DivControlVersiones_DDVersion.Value) Then
+        If cUtilCadena.IsNull(DivControlVersiones_DDVersion.Value) AndAlso Not MiRegla.VersionActual Is Nothing Then
             DivControlVersiones_DDVersion.Value = MiRegla.VersionActual.Id
         End If
 
@@ -967,6 +967,7 @@ Partial Public Class WFReglaEdicionForm
                 End If
             Catch ex As Exception
                 ''ErrCNT: Parar Añadir las reglas de las condiciones a lapagina
+                LogExcepcionYAlert(Me, ex, MiCom, "Cargar_CondicionesRec", Me, "MyBody")
             End Try
         Next
 
@@ -1052,9 +1053,8 @@ Partial Public Class WFReglaEdicionForm
             NuevaVersion.FechaIniVersion = New cCIBFecha()
             NuevaVersion.FechaFinVersion = New cCIBFecha()
             Dim ErrMsg As String = String.Empty
-            ' A failed Save is logged, but the version is still added to the list and selected
-            ' below.
-            If Not NuevaVersion.Save(ErrMsg) Then LogErrorYAlert(Me, ErrMsg, MiCom, "pCrearNuevaVersion", Me, "MyBody")
+            ' A failed Save is logged and the version is neither added to the list nor selected.
+            If Not NuevaVersion.Save(ErrMsg) Then LogErrorYAlert(Me, ErrMsg, MiCom, "pCrearNuevaVersion", Me, "MyBody") : Exit Sub
             MiRegla.TodasLasVersiones.Add(NuevaVersion, NuevaVersion.Id)
             MiRegla.ReordenarVersiones(True)
 
@@ -1114,7 +1114,7 @@ Partial Public Class WFReglaEdicionForm
         End Try
     End Sub
 
-    Protected Sub Button_NuevaRegla_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button_NuevaRegla.Click
+    Protected Sub Button_NuevaRegla_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             If EsNuevaRegla Then
                 ' Page_Unload writes pAux back into this key at the end of the request, so the
@@ -1135,7 +1135,7 @@ Partial Public Class WFReglaEdicionForm
         '
         'En caso de que efectivamente si que cambiara, obligamos a elegir de nuevo dictamen y resultado
         '
-        Dim AuxSolucionAhoraMismoAlaBBDD As String = ReglaResultado.SelectedValue
+        Dim AuxSolucionAhoraMismoAlaBBDD As String = MiRegla.OrigenDeDatosNB
         Dim AuxSolucionDesdeElformulario As String = CType(sender, System.Web.UI.WebControls.DropDownList).SelectedValue
 
         INFO_TOCADO.Value = 1

@@ -38,6 +38,8 @@ Partial Class WFSelectorEmpleados
         Public pEmpleadoSeleccionado As cEmpleado
         Public pUltimaListaEmpleados As Collection
         Public pListaUsuariosPermitidos As String
+        ' False once a restricted mode (role, area, group, allowed list) hid the org chart.
+        Public pSelectorVerOrganigrama As Boolean = True
         Public Sub New()
             MyBase.New()
             Me.pEmpleadoSeleccionado = Nothing
@@ -202,6 +204,8 @@ Partial Class WFSelectorEmpleados
         Me.pAux = pAuxAux_
         Me.pAux.ReabrirBD_()
         Me.pAux.vSesionName = Me.pIdentif 'Si no saldrá al salir de la página
+        ' A restricted mode decided on the first request keeps the org chart hidden.
+        Me.pSelectorVerOrganigrama = Me.pSelectorVerOrganigrama And Me.pAux.pSelectorVerOrganigrama
         Me.pAux.pb_Com.Traducir = Request.QueryString("traducir")
         Session.Remove(Me.pIdentif)
     End Sub
@@ -625,6 +629,7 @@ Partial Class WFSelectorEmpleados
                 pAux.pUltimaListaEmpleados = New Collection
             End If
         End If
+        Me.pAux.pSelectorVerOrganigrama = Me.pSelectorVerOrganigrama
     End Sub
 
     ''' <summary>

@@ -324,7 +324,7 @@ Public Class WFgesus
 
                 '-- Seleccionar para editar el id cuyo resultado se ha mostrado....
                 perfilcell.Attributes("onclick") = "javascript:" & _
-                            "document.getElementById('ElementoSeleccionado').value='" & aClave & "'; " & _
+                            "document.getElementById('ElementoSeleccionado').value='" & HttpUtility.JavaScriptStringEncode(aClave) & "'; " & _
                             "document.getElementById('ButtonSeleccionar').click();"
 
                 Dim imgDoc As New HtmlControls.HtmlImage
@@ -390,7 +390,7 @@ Public Class WFgesus
             If Not IsNull(ErrorDesc) Then
                 '-- Ha habido errores
                 MiCom.Log("ButtonBuscar_Click:" & ErrorDesc, "ERROR", MiCom.MiDNI.ToString, MiCom.MiEmpleadoObject.Nombre)
-                If Not IsNull(Toptraza) Or Toptraza = "0" Then
+                If Not IsNull(Toptraza) And Toptraza <> "0" Then
                     ' The trace is split on '^', and only the items after the first are logged and
                     ' appended.
                     Dim aTraza As String() = Traza.Split("^"c)

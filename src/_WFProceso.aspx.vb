@@ -468,7 +468,7 @@ Partial Public Class WFProceso
         If Me.PosicionMenu = _Apunte.cSysConfiguracionWeb.PosicionSecciones.ePosicionSecciones.Lateral_1 Then
             spnColumnaDer = New HtmlControls.HtmlGenericControl("div")
             spnColumnaDer.Controls.Add(pContenedorAccionesParticipantesLateral)
-            pContenedorAccionesRespuestaLateral.ID = "menu_proceso_secciones__participantes"
+            pContenedorAccionesParticipantesLateral.ID = "menu_proceso_secciones__participantes"
         End If
         ' The same rule applies here: both counters are read from pAux, and both are passed as 0
         ' when AGENDA_CONTADOR_PARTICIPANTES is hidden.

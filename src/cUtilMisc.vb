@@ -95,6 +95,16 @@ Public Module cUtilMisc
         Return "./" & IO.Path.GetFileName(Request.Url.AbsolutePath) & Request.Url.Query
     End Function
 
+    ''' <summary>The p1..p10 values of a repository page's URL, joined as its session key appends them.</summary>
+    Public Function ParametrosDeRepositorio(ByVal Url As String) As String
+        Dim Parametros As Specialized.NameValueCollection = HttpUtility.ParseQueryString(Url.Substring(Url.IndexOf("?") + 1))
+        Dim Resultado As String = String.Empty
+        For i As Integer = 1 To 10
+            Resultado &= Parametros("p" & i.ToString)
+        Next
+        Return Resultado
+    End Function
+
 #Region "Mensajes"
     ''' <summary>The text as the body of a JavaScript string in single quotes.</summary>
     Public Function Cadena2Alert(ByVal Texto As String) As String

@@ -32,6 +32,8 @@ Public Class DirectorioTests
             Assert.Contains(">jgarrido<", page)
             Assert.DoesNotContain(">plopez<", page)
             Assert.Contains("Error al buscar en el directorio", Buscar(admin, " "))
+            ' A key with an apostrophe is written into the row's click script as a string of its own.
+            Assert.Contains("getElementById('ElementoSeleccionado').value='r.o\u0027neill';", HttpUtility.HtmlDecode(Buscar(admin, "O")))
             Assert.Equal(302, Site.GetPage(admin, "WFgesus.aspx?id=1").Status)
         End Using
     End Sub

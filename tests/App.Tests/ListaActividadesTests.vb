@@ -62,6 +62,8 @@ Public Class ListaActividadesTests
             Dim asuntos = Regex.Matches(html, "id=""SELROW_\d+""[^>]*>([^<]*)<").Cast(Of Match).Select(Function(m) HttpUtility.HtmlDecode(m.Groups(1).Value)).ToList()
             Assert.Equal(10, asuntos.Count)
             Assert.Equal(asuntos.OrderBy(Function(s) s, StringComparer.Ordinal), asuntos)
+            ' Coming back to the same address shows the list as it was left.
+            Assert.Equal(Ids(html), Ids(Lista(ana, Url)))
 
             Dim pagina2 = Site.PostBack(ana, Url, html, Nothing, "LINKBUTTON_PAGINACION_2").Html
             Assert.Equal(6, Ids(pagina2).Count)

@@ -37,6 +37,11 @@ Public Class NuevoSeleccionTests
         Dim antes = CLng(Site.DbScalar("SELECT count(*) FROM Agenda"))
         Assert.EndsWith("WFProceso.aspx?Id=0&TA=2&navigate=1", Elegir("ana", "TREnvio"))
         Assert.EndsWith("WFProceso.aspx?Id=0&TA=5&TP=1&navigate=1", Elegir("ana", "TR1"))
+        ' A process that is not offered to the user opens nothing.
+        Using http = Site.Client("luis")
+            Dim page = Site.GetPage(http, "WFNuevoSeleccion.aspx")
+            Assert.Equal(200, Site.PostBack(http, "WFNuevoSeleccion.aspx", page.Html, New Dictionary(Of String, String) From {{"ctrid", "TR3"}}, "ev").Status)
+        End Using
         Assert.Equal(antes, CLng(Site.DbScalar("SELECT count(*) FROM Agenda")))
     End Sub
 End Class

@@ -96,6 +96,14 @@ Public Class ProcesoTests
                 Site.DbScalar("UPDATE Configuracion SET Valor2 = 'never' WHERE Clave = 'CONFIG_AGENDA_INCORPORAR_A_AGENDA'")
             End Try
             Assert.Equal(1L, CLng(Site.DbScalar("SELECT count(*) FROM AgendaTrabajo WHERE IdAgenda = 1005 AND ContratoId = 3")))
+            ' Unset: nobody is added, and the item loads without an error before the refusal.
+            Site.DbScalar("UPDATE Configuracion SET Valor2 = NULL WHERE Clave = 'CONFIG_AGENDA_INCORPORAR_A_AGENDA'")
+            Try
+                Assert.Equal(302, Site.GetPage(luis, "WFProceso.aspx?Id=1006&navigate=1").Status)
+                Assert.Equal(0L, CLng(Site.DbScalar("SELECT count(*) FROM Log WHERE Tipo = 'ERROR' AND Origen LIKE 'CargarAgenda(1006)%'")))
+            Finally
+                Site.DbScalar("UPDATE Configuracion SET Valor2 = 'never' WHERE Clave = 'CONFIG_AGENDA_INCORPORAR_A_AGENDA'")
+            End Try
         End Using
         Site.DbScalar("DELETE FROM AgendaTrabajo WHERE IdAgenda = 1005 AND ContratoId = 3")
     End Sub
@@ -120,6 +128,18 @@ Public Class ProcesoTests
             Dim abierto = Site.GetPage(http, r.Location)
             Assert.Equal("Envío de muestras", Campo(abierto.Html, "TAsunto"))
             Assert.Contains("Se han guardado los datos", abierto.Html)
+        End Using
+        ' A first save that fails says why, and the next one stores the item.
+        Site.DbScalar("CREATE TRIGGER FallaAlGuardar BEFORE INSERT ON AgendaTrabajo WHEN (SELECT Asunto FROM Agenda WHERE Id = NEW.IdAgenda) = 'Envío fallido' BEGIN SELECT RAISE(ABORT, 'Participantes no disponibles'); END")
+        Using http = Site.Client("ana")
+            Dim url = "WFProceso.aspx?Id=0&TA=2&navigate=1"
+            Dim page = Site.GetPage(http, url)
+            ElegirProyecto(http, "WFProceso0", "2")
+            Dim fallido = Guardar(http, url, page.Html, New Dictionary(Of String, String) From {{"TAsunto", "Envío fallido"}})
+            Site.DbScalar("DROP TRIGGER FallaAlGuardar")
+            Assert.Contains("Participantes no disponibles", fallido.Html)
+            Assert.Equal(302, Guardar(http, url, fallido.Html, Nothing).Status)
+            Assert.Equal(1L, CLng(Site.DbScalar("SELECT count(*) FROM AgendaTrabajo t JOIN Agenda a ON a.Id = t.IdAgenda WHERE a.Asunto = 'Envío fallido'")))
         End Using
     End Sub
 
@@ -244,6 +264,15 @@ Public Class ProcesoTests
             Dim deAdmin = Site.GetPage(admin, url)
             Assert.Contains("name=""CF_vacaciones_aprobacion$Campo_observaciones""", deAdmin.Html)
             Assert.Contains("WFFormulario.aspx?form=vacaciones.peticion&amp;id=" & id, deAdmin.Html)
+            ' A branch that closes its transaction with the action's results keeps an advance whose action gives none.
+            Site.DbScalar("UPDATE CatalogBifurcacion SET ModoTransaccion = 1 WHERE Id = 1")
+            Try
+                Dim otra = NuevaPeticion(ana, "3")
+                Assert.Equal(302, Avanzar(ana, otra, "1").Status)
+                Assert.Equal(2L, Fase(otra))
+            Finally
+                Site.DbScalar("UPDATE CatalogBifurcacion SET ModoTransaccion = 0 WHERE Id = 1")
+            End Try
         End Using
     End Sub
 
@@ -272,6 +301,10 @@ Public Class ProcesoTests
             ' The selector offers the role's people; the one picked gets the new phase.
             Dim lista = Site.GetPage(ana, selector).Html
             Assert.Equal({"TR1", "TR3"}, Regex.Matches(lista, "id=""(TR\d+)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray)
+            ' The role's list has no way out to the user's area, on a postback either.
+            Assert.DoesNotContain("name=""TabButtonMiArea""", lista)
+            lista = Site.PostBack(ana, selector, lista, Nothing, "TabButtonBuscar").Html
+            Assert.DoesNotContain("name=""TabButtonMiArea""", lista)
             Site.PostBack(ana, selector, lista, New Dictionary(Of String, String) From {{"HiddenIdSeleccionado", "3"}}, "BotonSeleccionar")
             Assert.Equal(302, Site.PostBack(ana, url, r.Html, Nothing, "ButtonResultadoRollEmpleadoSeleccionable").Status)
             Assert.Equal(5L, Fase(url))
@@ -360,6 +393,7 @@ Public Class ProcesoTests
             Dim abierta = Site.PostBack(ana, url, Site.GetPage(ana, url).Html, Nothing, "LinkButtonNuevoNotificado")
             Dim sel = Selector(abierta.Html)
             Assert.StartsWith("WFSelectorEmpleados.aspx?modo=8&", sel)
+            Assert.Matches("id=""DivCapaModal""[^>]*style=""[^""]*height:80%;width:80%", abierta.Html)
             Dim encontrados = Buscar(ana, sel, "Pérez")
             Assert.Equal({"TR3"}, Regex.Matches(encontrados.Html, "id=""(TR\d+)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray)
             Dim elegido = Site.PostBack(ana, sel, encontrados.Html, New Dictionary(Of String, String) From {{"HiddenIdSeleccionado", "3"}}, "BotonSeleccionar")
@@ -599,6 +633,12 @@ Public Class ProcesoTests
             Assert.Equal(1L, CLng(Site.DbScalar("SELECT Marca FROM AgendaTrabajo WHERE IdAgenda = " & item)))
             Dim clave = Regex.Match(HttpUtility.HtmlDecode(page), "\$\('#ButtonDFicheroH'\)\.val\('([^']*)'\)").Groups(1).Value
             Assert.Equal("acta", Site.PostBack(ana, url, page, New Dictionary(Of String, String) From {{"ButtonDFicheroH", clave}}, "ButtonDFichero").Html)
+            ' A form field's value is shown as the text typed.
+            Dim peticion = Id(NuevaPeticion(ana, "2"))
+            Site.DbScalar("UPDATE ProcesoDatos SET Motivo = 'Boda <b>Ana</b>' WHERE Id = " & peticion)
+            Dim vista = Site.GetPage(ana, "WFProcesoPrint.aspx?id=" & peticion).Html
+            Assert.Contains("Boda &lt;b&gt;Ana&lt;/b&gt;", vista)
+            Assert.DoesNotContain("<b>Ana</b>", vista)
         End Using
     End Sub
 
@@ -645,6 +685,13 @@ Public Class ProcesoTests
             Try
                 Assert.Contains("Ajena", Site.GetPage(luis, url).Html)
                 Assert.Equal(1L, CLng(Site.DbScalar("SELECT count(*) FROM AgendaTrabajo WHERE ContratoId = 3 AND IdAgenda = " & Id(url))))
+                ' Unset: the user sees the whole item without being added.
+                Site.DbScalar("UPDATE Configuracion SET Valor2 = NULL WHERE Clave = 'CONFIG_AGENDA_INCORPORAR_A_AGENDA'")
+                Dim otra = "WFProcesoPrint.aspx?id=" & NuevaActividad(ana, "Sin incorporar")
+                Dim page = Site.GetPage(luis, otra).Html
+                Assert.Contains("Sin incorporar", page)
+                Assert.DoesNotContain("alert('Error", page)
+                Assert.Equal(0L, CLng(Site.DbScalar("SELECT count(*) FROM AgendaTrabajo WHERE ContratoId = 3 AND IdAgenda = " & Id(otra))))
             Finally
                 Site.DbScalar("UPDATE Configuracion SET Valor2 = 'never' WHERE Clave = 'CONFIG_AGENDA_INCORPORAR_A_AGENDA'")
             End Try
@@ -784,6 +831,12 @@ Public Class ProcesoTests
         Site.DbScalar("UPDATE Empleado SET TimeZone = 'America/Mexico_City' WHERE Id = 1")
         Try
             Using admin = Site.Client("admin")
+                ' A rule kept without versions opens, and its first version is made there.
+                Dim sinVersiones = Regla("INSERT INTO REGLA (Nombre, IdCatalogProceso, OrigenDeDatosNB) VALUES ('Sin versiones', 1, 'vacaciones')")
+                Dim abierta = Site.GetPage(admin, Editor & "?id=" & sinVersiones).Html
+                Assert.DoesNotContain("alert('Error", abierta)
+                Site.PostBack(admin, Editor & "?id=" & sinVersiones, abierta, Nothing, "DivControlVersiones_CrearNuevaVersion")
+                Assert.Equal(1L, CLng(Site.DbScalar("SELECT count(*) FROM REGLA_VERSION WHERE IdRegla = " & sinVersiones)))
                 Dim url = Editor & "?id=" & id
                 Dim page = Site.PostBack(admin, url, Site.GetPage(admin, url).Html, Nothing, "ButtonBorrarVersion").Html
                 Assert.Equal(1L, CLng(Site.DbScalar(versiones)))
