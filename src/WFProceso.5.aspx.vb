@@ -285,7 +285,7 @@ Partial Public Class WFProceso
     ''' </summary>
     Public Sub ConstruirBotonDelegar(ByVal B As cCatalogProcesoBoton)
         If pComprobarSiConstruirBotonDeDelegar(B) = False Then Exit Sub
-        B.Msjconfirm = "¬¿Desea asumir el control de la fase?"
+        B.Msjconfirm = "¬¿Desea delegar el control de la fase?"
         Dim c As New System.Web.UI.HtmlControls.HtmlGenericControl("span")
         Dim BotonDelegar As New Button
 
