@@ -49,8 +49,8 @@ Partial Public Class PWJRView
         ' This must run before anything reads CCom, because CCom returns pAux.pb_Com.
         pAux.pb_Com = cUtilMisc.PrepararPagina_(Me, Me.PreferenciasDeUsuario, True, "./JsLibs/paginas/JSCalendario.js", True, False, True, 0, True)
 
-        pRepJRv = CType(CCom.RepositorioXTipo(_Apunte.cRepositorio.eTipo.ReportType_JRViewer, Nothing), _Apunte.cRepositorioJRView)
-        ' A repository is valid only when it exists and its Tipo is ReportType_JRViewer. The id
+        pRepJRv = CType(CCom.RepositorioXTipo(_Apunte.cRepositorio.eTipo.JasperReports, Nothing), _Apunte.cRepositorioJRView)
+        ' A repository is valid only when it exists and its Tipo is JasperReports. The id
         ' argument plays no part in the check.
         If Not Es_Una_Estructura_Valida(If(pRepJRv Is Nothing, String.Empty, pRepJRv.Id), pRepJRv) Then
             ' The form is emptied before the redirect so no report markup is rendered.
@@ -66,7 +66,7 @@ Partial Public Class PWJRView
     End Sub
 
     Protected Function Es_Una_Estructura_Valida(ByVal aIdRep As String, ByVal aRep As _Apunte.cRepositorio) As Boolean
-        Return (aRep IsNot Nothing AndAlso aRep.Tipo = _Apunte.cRepositorio.eTipo.ReportType_JRViewer)
+        Return (aRep IsNot Nothing AndAlso aRep.Tipo = _Apunte.cRepositorio.eTipo.JasperReports)
     End Function
 
     Protected Sub CargarCabeceraInfo()

@@ -267,7 +267,7 @@ Partial Class WFDisForm
         BotonNuevoForm.ID = "btnNuevoForm"
 
 
-        cUtilMisc.faux_set_tooltip(Me, BotonNuevoForm, cCom.GetWord("¬Nuevo Formulario", Nothing), cUtilMisc.TooltipPosition.Derecha, BarraPrincipal.ID)
+        cUtilMisc.faux_set_tooltip(Me, BotonNuevoForm, cCom.GetWord("¬Nuevo Formulario", Nothing), cUtilMisc.TooltipPosition.Right, BarraPrincipal.ID)
 
         BotonNuevoForm.Attributes("class") = " btn btn-plan navbar-btn  PWDBtnCabDesigner "
         BotonNuevoForm.Style("background") = "url('" & _Apunte.cAppIco.UrlIcoXNombre("add.png", cCom) & "') no-repeat scroll center center; "
@@ -283,7 +283,7 @@ Partial Class WFDisForm
 
         BotonRefrescarV.ID = "refrescarV"
 
-        cUtilMisc.faux_set_tooltip(Me, BotonRefrescarV, cCom.GetWord("¬Refrescar", Nothing), cUtilMisc.TooltipPosition.Derecha, BarraPrincipal.ID)
+        cUtilMisc.faux_set_tooltip(Me, BotonRefrescarV, cCom.GetWord("¬Refrescar", Nothing), cUtilMisc.TooltipPosition.Right, BarraPrincipal.ID)
 
         BotonRefrescarV.Attributes("class") = " btn btn-plan navbar-btn "
         ' The CSS selector depends on the client id being BarraPrincipal's ID, an underscore, then
@@ -318,7 +318,7 @@ Partial Class WFDisForm
         BotonXML = New HtmlGenericControl("span")
         BotonXML.ID = "ActualizarXML"
 
-        cUtilMisc.faux_set_tooltip(Me, BotonXML, cCom.GetWord("¬Actualizar esquema XML", Nothing), cUtilMisc.TooltipPosition.Derecha, BarraPrincipal.ID)
+        cUtilMisc.faux_set_tooltip(Me, BotonXML, cCom.GetWord("¬Actualizar esquema XML", Nothing), cUtilMisc.TooltipPosition.Right, BarraPrincipal.ID)
 
         BotonXML.Attributes("class") = " btn btn-plan navbar-btn  PWDBtnCabDesigner "
         BotonXML.Style("background") = "url('" & _Apunte.cAppIco.UrlIcoXNombre("actualizar_esquemaXML_b_hover.png", cCom) & "') no-repeat scroll center center; "
@@ -349,7 +349,7 @@ Partial Class WFDisForm
         BotonVerXML = New HtmlGenericControl("span")
         BotonVerXML.ID = "VerXML"
 
-        cUtilMisc.faux_set_tooltip(Me, BotonVerXML, cCom.GetWord("¬Ver Esquema XML", Nothing), cUtilMisc.TooltipPosition.Derecha, BarraPrincipal.ID)
+        cUtilMisc.faux_set_tooltip(Me, BotonVerXML, cCom.GetWord("¬Ver Esquema XML", Nothing), cUtilMisc.TooltipPosition.Right, BarraPrincipal.ID)
 
         BotonVerXML.Attributes("class") = " btn btn-plan navbar-btn  PWDBtnCabDesigner "
         BotonVerXML.Style("background") = "url('" & _Apunte.cAppIco.UrlIcoXNombre("code-24.png", cCom) & "') no-repeat scroll center center; "
@@ -365,7 +365,7 @@ Partial Class WFDisForm
         BotonConvertPA2Resp = New HtmlGenericControl("span")
         BotonConvertPA2Resp.ID = "btnConvertResponsive"
 
-        cUtilMisc.faux_set_tooltip(Me, BotonConvertPA2Resp, cCom.GetWord("¬Convertir un formulario en proporciones absolutas a responsive", Nothing), cUtilMisc.TooltipPosition.Derecha, BarraPrincipal.ID)
+        cUtilMisc.faux_set_tooltip(Me, BotonConvertPA2Resp, cCom.GetWord("¬Convertir un formulario en proporciones absolutas a responsive", Nothing), cUtilMisc.TooltipPosition.Right, BarraPrincipal.ID)
 
         BotonConvertPA2Resp.Attributes("class") = " btn btn-plan navbar-btn  PWDBtnCabDesigner "
         BotonConvertPA2Resp.Style("background") = "url('" & _Apunte.cAppIco.UrlIcoXNombre("transition-24.png", cCom) & "') no-repeat scroll center center; "
@@ -384,7 +384,7 @@ Partial Class WFDisForm
         BotonResp2PA = New HtmlGenericControl("span")
         BotonResp2PA.ID = "btnResponsive2PA"
 
-        cUtilMisc.faux_set_tooltip(Me, BotonResp2PA, (cCom.GetWord("¬Volver a propiedades absolutas", Nothing)), cUtilMisc.TooltipPosition.Derecha, BarraPrincipal.ID)
+        cUtilMisc.faux_set_tooltip(Me, BotonResp2PA, (cCom.GetWord("¬Volver a propiedades absolutas", Nothing)), cUtilMisc.TooltipPosition.Right, BarraPrincipal.ID)
 
         BotonResp2PA.Attributes("class") = " btn btn-plan navbar-btn  PWDBtnCabDesigner "
         BotonResp2PA.Style("background") = "url('" & _Apunte.cAppIco.UrlIcoXNombre("undo-24-b.png", cCom) & "') no-repeat scroll center center; "
@@ -400,7 +400,7 @@ Partial Class WFDisForm
         BotonPA2Resp = New HtmlGenericControl("span")
         BotonPA2Resp.ID = "btnPA2Responsive"
 
-        cUtilMisc.faux_set_tooltip(Me, BotonPA2Resp, (cCom.GetWord("¬Volver a responsive", Nothing)), cUtilMisc.TooltipPosition.Derecha, BarraPrincipal.ID)
+        cUtilMisc.faux_set_tooltip(Me, BotonPA2Resp, (cCom.GetWord("¬Volver a responsive", Nothing)), cUtilMisc.TooltipPosition.Right, BarraPrincipal.ID)
 
         BotonPA2Resp.Attributes("class") = " btn btn-plan navbar-btn  PWDBtnCabDesigner "
         BotonPA2Resp.Style("background") = "url('" & _Apunte.cAppIco.UrlIcoXNombre("redo-24-b.png", cCom) & "') no-repeat scroll center center; "
@@ -417,7 +417,7 @@ Partial Class WFDisForm
         BotonPropiedadesForm.ID = "btnPropForm"
 
 
-        cUtilMisc.faux_set_tooltip(Me, BotonPropiedadesForm, cCom.GetWord("¬Propiedades Formulario", Nothing), cUtilMisc.TooltipPosition.Derecha, BarraPrincipal.ID)
+        cUtilMisc.faux_set_tooltip(Me, BotonPropiedadesForm, cCom.GetWord("¬Propiedades Formulario", Nothing), cUtilMisc.TooltipPosition.Right, BarraPrincipal.ID)
 
 
         BotonPropiedadesForm.Attributes("class") = " btn btn-plan navbar-btn  PWDBtnCabDesigner "
@@ -431,7 +431,7 @@ Partial Class WFDisForm
         BotonCopiarForm = New HtmlGenericControl("span")
         BotonCopiarForm.ID = "btnCopyForm"
 
-        cUtilMisc.faux_set_tooltip(Me, BotonCopiarForm, cCom.GetWord("Copiar formulario desde...", Nothing), cUtilMisc.TooltipPosition.Derecha, BarraPrincipal.ID)
+        cUtilMisc.faux_set_tooltip(Me, BotonCopiarForm, cCom.GetWord("Copiar formulario desde...", Nothing), cUtilMisc.TooltipPosition.Right, BarraPrincipal.ID)
 
         BotonCopiarForm.Attributes("class") = " btn btn-plan navbar-btn  PWDBtnCabDesigner "
         BotonCopiarForm.Style("background") = "url('" & _Apunte.cAppIco.UrlIcoXNombre("copy-24.png", cCom) & "') no-repeat scroll center center; "
@@ -445,7 +445,7 @@ Partial Class WFDisForm
         BotonBuscadorForm = New HtmlGenericControl("span")
 
         BotonBuscadorForm.ID = "btnBuscarForm"
-        cUtilMisc.faux_set_tooltip(Me, BotonBuscadorForm, cCom.GetWord("¬Buscar Formulario", Nothing), cUtilMisc.TooltipPosition.Derecha, BarraPrincipal.ID)
+        cUtilMisc.faux_set_tooltip(Me, BotonBuscadorForm, cCom.GetWord("¬Buscar Formulario", Nothing), cUtilMisc.TooltipPosition.Right, BarraPrincipal.ID)
 
         BotonBuscadorForm.Attributes("class") = " btn btn-plan navbar-btn  PWDBtnCabDesigner "
         BotonBuscadorForm.Style("background") = "url('" & _Apunte.cAppIco.UrlIcoXNombre("cplanzador_b_hover.png", cCom) & "') no-repeat scroll center center; "
@@ -461,7 +461,7 @@ Partial Class WFDisForm
         BotonBorrarForm.ID = "btnBorrarForm"
 
 
-        cUtilMisc.faux_set_tooltip(Me, BotonBorrarForm, cCom.GetWord("¬Borrar Formulario", Nothing), cUtilMisc.TooltipPosition.Derecha, BarraPrincipal.ID)
+        cUtilMisc.faux_set_tooltip(Me, BotonBorrarForm, cCom.GetWord("¬Borrar Formulario", Nothing), cUtilMisc.TooltipPosition.Right, BarraPrincipal.ID)
 
         BotonBorrarForm.Attributes("class") = " btn btn-plan navbar-btn  PWDBtnCabDesigner "
         BotonBorrarForm.Style("background") = "url('" & _Apunte.cAppIco.UrlIcoXNombre("erase.png", cCom) & "') no-repeat scroll center center; "
@@ -478,7 +478,7 @@ Partial Class WFDisForm
         BotonDisenarform = New HtmlGenericControl("span")
         BotonDisenarform.ID = "btnDisenarForm"
 
-        cUtilMisc.faux_set_tooltip(Me, BotonDisenarform, cCom.GetWord("¬Diseñar este formulario", Nothing), cUtilMisc.TooltipPosition.Derecha, BarraPrincipal.ID)
+        cUtilMisc.faux_set_tooltip(Me, BotonDisenarform, cCom.GetWord("¬Diseñar este formulario", Nothing), cUtilMisc.TooltipPosition.Right, BarraPrincipal.ID)
 
 
         BotonDisenarform.Attributes("class") = " btn btn-plan navbar-btn  PWDBtnCabDesigner "
@@ -493,7 +493,7 @@ Partial Class WFDisForm
 
         BotonListaform = New HtmlGenericControl("span")
         BotonListaform.ID = "btnListaForm"
-        cUtilMisc.faux_set_tooltip(Me, BotonListaform, cCom.GetWord("¬Lista de controles", Nothing), cUtilMisc.TooltipPosition.Derecha, BarraPrincipal.ID)
+        cUtilMisc.faux_set_tooltip(Me, BotonListaform, cCom.GetWord("¬Lista de controles", Nothing), cUtilMisc.TooltipPosition.Right, BarraPrincipal.ID)
 
         BotonListaform.Attributes("class") = " btn btn-plan navbar-btn  PWDBtnCabDesigner "
         BotonListaform.Style("background") = "url('" & _Apunte.cAppIco.UrlIcoXNombre("list-24.png", cCom) & "') no-repeat scroll center center; "
@@ -508,7 +508,7 @@ Partial Class WFDisForm
         BotonRefrescarForm.ID = "btnRefreshform"
 
 
-        cUtilMisc.faux_set_tooltip(Me, BotonRefrescarForm, cCom.GetWord("¬Refrescar", Nothing), cUtilMisc.TooltipPosition.Derecha, BarraPrincipal.ID)
+        cUtilMisc.faux_set_tooltip(Me, BotonRefrescarForm, cCom.GetWord("¬Refrescar", Nothing), cUtilMisc.TooltipPosition.Right, BarraPrincipal.ID)
 
         BotonRefrescarForm.Attributes("class") = " btn btn-plan navbar-btn  PWDBtnCabDesigner "
         BotonRefrescarForm.Style("background") = "url('" & _Apunte.cAppIco.UrlIcoXNombre("cabecera_boton_refrescar.png", cCom) & "') no-repeat scroll center center; "

@@ -113,7 +113,7 @@ Partial Public Class WFEstructuraForm
 				Me.pCForm = cUtilForm.CrearControlFormulario_(Me.pAux.Formulario _
 						 , Me.DivFormulario _
 						 , Me _
-						 , IIf(Me.pAux.pInfoEd.Edicion = _Apunte.cRepositorioInfoEdicion.eFormEdModes.Consulta, True, False) _
+						 , IIf(Me.pAux.pInfoEd.Edicion = _Apunte.eEdicion.SoloLectura, True, False) _
 						 , "DIVControlFormulario" _
 						 , Me.INFO_Tocado _
 						 , False, False, False, False, Nothing, Nothing)
@@ -279,7 +279,7 @@ Partial Public Class WFEstructuraForm
 				Return False
 			ElseIf Not Me.pAux.pInfoEd.ConBotonDeGrabar Then
 				Return False
-			ElseIf Me.pAux.pInfoEd.Edicion = _Apunte.cRepositorioInfoEdicion.eFormEdModes.Consulta Then
+			ElseIf Me.pAux.pInfoEd.Edicion = _Apunte.eEdicion.SoloLectura Then
 				Return False
 			ElseIf Me.pAux.Formulario Is Nothing Then
 				Return False
@@ -468,7 +468,7 @@ Partial Public Class WFEstructuraForm
 		cUtilMisc.faux_set_tooltip(Me _
 			, Me.BotonRefrescarV _
 			, Me.cCom.GetWord("¬Refrescar", Nothing) _
-			, cUtilMisc.TooltipPosition.bottom_ _
+			, cUtilMisc.TooltipPosition.Bottom _
 			, Me.BarraPrincipal.ID)
 
 		Me.BotonRefrescarV.Attributes("class") = " btn btn-plan navbar-btn "
@@ -528,7 +528,7 @@ Partial Public Class WFEstructuraForm
 		cUtilMisc.faux_set_tooltip(Me _
 				, Me.BotonSalirV _
 				, Me.cCom.GetWord("¬Salir", Nothing) _
-				, cUtilMisc.TooltipPosition.bottom_ _
+				, cUtilMisc.TooltipPosition.Bottom _
 				, Me.BarraPrincipal.ID)
 
 		Me.BotonSalirV.Attributes("class") = " btn btn-plan navbar-btn "
@@ -793,7 +793,7 @@ Partial Public Class WFEstructuraForm
 
 
 					If Me.pAux.Formulario.LoadXNombre(NomFormCargar.Trim, efXML, False, False, String.Empty, String.Empty, True) Then
-						Me.pAux.Formulario.EstadoDecarga = _Apunte.cCatalogFormulario.eEstadoDeCargaDelFormulario.formulario_cargado_desde_Base_de_Datos
+						Me.pAux.Formulario.EstadoDecarga = _Apunte.cCatalogFormulario.eEstadoDeCargaDelFormulario.InformacionCargada
 						Me.pAux.Formulario.IdRegistroDatos = Me.pAux.pSelNode.Id
 
 						Me.pAux.Formulario.CargarEstructuraFormulario(False, Nothing)
@@ -820,7 +820,7 @@ Partial Public Class WFEstructuraForm
 				Me.pCForm = cUtilForm.CrearControlFormulario_(Me.pAux.Formulario _
 								 , Me.DivFormulario _
 								 , Me _
-								 , IIf(Me.pAux.pInfoEd.Edicion = _Apunte.cRepositorioInfoEdicion.eFormEdModes.Consulta, True, False) _
+								 , IIf(Me.pAux.pInfoEd.Edicion = _Apunte.eEdicion.SoloLectura, True, False) _
 								 , "DIVControlFormulario" _
 								 , Me.INFO_Tocado _
 								 , False, False, False, False, Nothing, Nothing)

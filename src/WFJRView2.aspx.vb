@@ -161,7 +161,7 @@ Public Class WFJRView2
     End Sub
 
     ''' <summary>
-    ''' A Nothing repository is not valid, and only repositories of type JasperReport are accepted.
+    ''' A Nothing repository is not valid, and only repositories of type JasperReports are accepted.
     ''' </summary>
     Protected Function Es_Una_Estructura_Valida(ByVal aRep As cRepositorio) As Boolean
 
@@ -170,7 +170,7 @@ Public Class WFJRView2
             Exit Function
         End If
 
-        Es_Una_Estructura_Valida = (aRep.Tipo = cRepositorio.eTipo.JasperReport)
+        Es_Una_Estructura_Valida = (aRep.Tipo = cRepositorio.eTipo.JasperReports)
 
     End Function
 

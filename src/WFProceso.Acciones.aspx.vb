@@ -206,13 +206,13 @@ Partial Public Class WFProceso
                 Return False
             End If
 
-            ' Keep this order: rules are initialised with the bifurcation, then run AlResponder,
-            ' then the answer is validated, then DespuesDeValidarFormulario, then
-            ' AntesDeMandar_eMail_Avance_de_estado. Formulas in later moments see values set by
+            ' Keep this order: rules are initialised with the bifurcation, then run Antes,
+            ' then the answer is validated, then Validar, then
+            ' Destino. Formulas in later moments see values set by
             ' earlier ones.
             Me.Proceso.InicializaEjecucionDeReglas_(BifurcacionSeleccionada)
 
-            Me.Proceso.EjecutarReglasXMomento(cRegla.eMomentoDeEjecucion.AlResponder)
+            Me.Proceso.EjecutarReglasXMomento(cRegla.eMomentoDeEjecucion.Antes)
             'Ejecutamos la Reglas de DESPUES DE validar respuesta:
             'Usadas para setear valores - Formulas. Estas reglas no pueden ejecutarse si no son formulas
             Dim f As cCatalogFormulario = Nothing
@@ -230,12 +230,12 @@ Partial Public Class WFProceso
                 cCom.Log(predecirTrazaError & "Validacion de respuesta OK", "TRAZA")
             End If
 
-            Me.Proceso.EjecutarReglasXMomento(cRegla.eMomentoDeEjecucion.DespuesDeValidarFormulario)
+            Me.Proceso.EjecutarReglasXMomento(cRegla.eMomentoDeEjecucion.Validar)
 
             Dim ProximaFaseDelProceso As cCatalogProcesoFase
             ProximaFaseDelProceso = BifurcacionSeleccionada.CatalogFaseDestino(True)
 
-            Me.Proceso.EjecutarReglasXMomento(cRegla.eMomentoDeEjecucion.AntesDeMandar_eMail_Avance_de_estado)
+            Me.Proceso.EjecutarReglasXMomento(cRegla.eMomentoDeEjecucion.Destino)
 
             ' These three role types need a person to be picked before the phase can change. The
             ' first call opens the employee selector and returns False. A later call, once

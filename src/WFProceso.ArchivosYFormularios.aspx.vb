@@ -262,7 +262,7 @@ Partial Public Class WFProceso
                     If Proceso.Formularios.Contains(mNombreForm) Then
                         Dim mFormulario As cCatalogFormulario = Proceso.Formularios(mNombreForm)
                         ' Loads the form only when it is not yet loaded to at least title level.
-                        If mFormulario.EstadoDecarga < eEstadoDeCarga.SoloTitulo Then
+                        If mFormulario.EstadoDecarga < cCatalogFormulario.eEstadoDeCargaDelFormulario.InformacionCargada Then
                             mFormulario.LoadXNombre(mNombreForm, Nothing, True, True, pAux.pAgenda.IdAgenda, String.Empty, True)
                         End If
 

@@ -126,19 +126,19 @@ Partial Public Class WFProceso
         Dim xcssUrlico As String = String.Empty
 
         Select Case Agenda.Tipo
-            Case eCatalogAgenda.eAgenda_TipoEnvio
+            Case eCatalogAgenda.Envio
                 xcssUrlico = _Apunte.cAppIco.CSSUrlIcoXNombre("listaactiv_tipo_envio.gif", cCom)
 
-            Case eCatalogAgenda.eAgenda_TipoLlamada
+            Case eCatalogAgenda.Llamada
                 xcssUrlico = _Apunte.cAppIco.CSSUrlIcoXNombre("listaactiv_tipo_llamada.gif", cCom)
 
-            Case eCatalogAgenda.eAgenda_TipoProceso
+            Case eCatalogAgenda.Proceso
                 xcssUrlico = _Apunte.cAppIco.CSSUrlIcoXNombre("listaactiv_tipo_proceso.gif", cCom)
 
-            Case eCatalogAgenda.eAgenda_TipoReunion
+            Case eCatalogAgenda.Reunion
                 xcssUrlico = _Apunte.cAppIco.CSSUrlIcoXNombre("listaactiv_tipo_reunion.gif", cCom)
 
-            Case eCatalogAgenda.eAgenda_TipoVisita
+            Case eCatalogAgenda.Visita
                 xcssUrlico = _Apunte.cAppIco.CSSUrlIcoXNombre("listaactiv_tipo_visita.gif", cCom)
             Case Else
                 xcssUrlico = _Apunte.cAppIco.CSSUrlIcoXNombre("listaactiv_tipo_actividad.gif", cCom)

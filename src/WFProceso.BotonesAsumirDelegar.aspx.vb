@@ -78,28 +78,6 @@ Partial Public Class WFProceso
         End Get
     End Property
 
-    ' The parts ask for a button's place under these names: each is the resolver above.
-    Protected Function TipoBotonSeccion(ByVal B As cCatalogProcesoBoton, Optional ByVal DefSection As cCatalogProcesoBoton.eBotonSeccion = cCatalogProcesoBoton.eBotonSeccion.ZonaDeFormularios_) As cCatalogProcesoBoton.eBotonSeccion
-        Return Acciones_Donde_XXX_TePongo(B, DefSection)
-    End Function
-
-    Protected Function eBotonSeccion(ByVal B As cCatalogProcesoBoton, ByVal DefSection As cCatalogProcesoBoton.eBotonSeccion) As cCatalogProcesoBoton.eBotonSeccion
-        Return Acciones_Donde_XXX_TePongo(B, DefSection)
-    End Function
-
-    Protected Function Botones(ByVal B As cCatalogProcesoBoton, ByVal DefSection As cCatalogProcesoBoton.eBotonSeccion) As cCatalogProcesoBoton.eBotonSeccion
-        Return Acciones_Donde_XXX_TePongo(B, DefSection)
-    End Function
-
-    Protected Function Extrae_Posicioncampo(ByVal B As cCatalogProcesoBoton, ByVal DefSection As cCatalogProcesoBoton.eBotonSeccion) As cCatalogProcesoBoton.eBotonSeccion
-        Return Acciones_Donde_XXX_TePongo(B, DefSection)
-    End Function
-
-    Protected Function BotonBaseXSeccion(ByVal B As cCatalogProcesoBoton, ByVal DefSection As cCatalogProcesoBoton.eBotonSeccion) As cCatalogProcesoBoton.eBotonSeccion
-        Return Acciones_Donde_XXX_TePongo(B, DefSection)
-    End Function
-
-
     Public Sub Chincheta()
         '{{ Init Chincheta
 

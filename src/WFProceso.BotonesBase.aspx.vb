@@ -63,7 +63,7 @@ Partial Public Class WFProceso
         ElTextoTooltip_Bis_Descripcion = IIf(cUtilCadena.IsNull(ElTextoTooltip_Bis_Descripcion), ElTooltip, ElTextoTooltip_Bis_Descripcion)
 
         ' The tooltip opens to the right in a new window and below otherwise.
-        ElPos = IIf(pAbiertoEnNuevaVentana, cUtilMisc.TooltipPosition.Right, cUtilMisc.TooltipPosition.Botton)
+        ElPos = IIf(pAbiertoEnNuevaVentana, cUtilMisc.TooltipPosition.Right, cUtilMisc.TooltipPosition.Bottom)
 
         If cUtilCadena.IsNull(ElIcono) Then
             If Not cUtilCadena.IsNull(NobreIcono) Then
@@ -210,7 +210,7 @@ Partial Public Class WFProceso
         ' The tooltip is skipped when it equals the visible text, ignoring case and outer spaces.
         If Not cUtilCadena.IsNull(ElTooltip) Then
             'Meterle el tooltip solo si es distinto del texto---
-            If Not ElTooltip.ToLower.Trim = ElTexto.ToLower.Trim Then cUtilMisc.faux_set_tooltip(Me, LCC, ElTooltip, cUtilMisc.TooltipPosition.Botton, "")
+            If Not ElTooltip.ToLower.Trim = ElTexto.ToLower.Trim Then cUtilMisc.faux_set_tooltip(Me, LCC, ElTooltip, cUtilMisc.TooltipPosition.Bottom, "")
         End If
 
         Return True
@@ -244,7 +244,7 @@ Partial Public Class WFProceso
 
         If Not cUtilCadena.IsNull(ElTooltip) Then
             'Meterle el tooltip solo si es distinto del texto---
-            If Not ElTooltip.ToLower.Trim = ElTexto.ToLower.Trim Then cUtilMisc.faux_set_tooltip(Me.Page, LCC, ElTooltip, cUtilMisc.TooltipPosition.Botton, "")
+            If Not ElTooltip.ToLower.Trim = ElTexto.ToLower.Trim Then cUtilMisc.faux_set_tooltip(Me.Page, LCC, ElTooltip, cUtilMisc.TooltipPosition.Bottom, "")
         End If
 
         'Si la accion va asociada a un Button Recien creado....
@@ -447,9 +447,9 @@ Partial Public Class WFProceso
         Dim Button As System.Web.UI.WebControls.Button, Div As System.Web.UI.HtmlControls.HtmlGenericControl, LCC As System.Web.UI.HtmlControls.HtmlGenericControl
         Div = New System.Web.UI.HtmlControls.HtmlGenericControl("span")
         Button = New System.Web.UI.WebControls.Button
-        ' If the position resolves to InBotonesInferiores, the button goes to the header bar. Any
+        ' If the position resolves to Workflow, the button goes to the header bar. Any
         ' other position puts it in the side list.
-        If Me.Extrae_Posicioncampo(B, cCatalogProcesoBoton.eBotonSeccion.InBotonesInferiores) = cCatalogProcesoBoton.eBotonSeccion.InBotonesInferiores Then
+        If Me.Acciones_Donde_XXX_TePongo(B, cCatalogProcesoBoton.eBotonSeccion.Workflow) = cCatalogProcesoBoton.eBotonSeccion.Workflow Then
             If Not ConstruirBotonBase(B, Div, Button, "guardarSalir", "cabecera_boton_guardar_salir.png", "cabecera_boton_guardar_salir_hover.png") Then Exit Sub
         Else
             LCC = ConstruirBotonBase_Lateral(B, Div, Button, "guardarSalir")
@@ -468,7 +468,7 @@ Partial Public Class WFProceso
         Dim Button As System.Web.UI.WebControls.Button, Div As System.Web.UI.HtmlControls.HtmlGenericControl, LCC As System.Web.UI.HtmlControls.HtmlGenericControl
         Button = New System.Web.UI.WebControls.Button
         Div = New System.Web.UI.HtmlControls.HtmlGenericControl("span")
-        If Me.Extrae_Posicioncampo(B, cCatalogProcesoBoton.eBotonSeccion.InBotonesLaterales) = cCatalogProcesoBoton.eBotonSeccion.InBotonesInferiores Then
+        If Me.Acciones_Donde_XXX_TePongo(B, cCatalogProcesoBoton.eBotonSeccion.Acciones) = cCatalogProcesoBoton.eBotonSeccion.Workflow Then
             If Not ConstruirBotonBase(B, Div, Button, "guardar", "cabecera_boton_guardar.png", "cabecera_boton_guardar_hover.png") Then Exit Sub
         Else
             LCC = ConstruirBotonBase_Lateral(B, Div, Button, "guardar")
@@ -489,7 +489,7 @@ Partial Public Class WFProceso
         ' Refresh always asks for confirmation, overriding any message configured on B.
         B.Msjconfirm = "¬Al refrescar los cambios que no ha guardado se perderán"
 
-        If Me.Extrae_Posicioncampo(B, cCatalogProcesoBoton.eBotonSeccion.InBotonesInferiores) = cCatalogProcesoBoton.eBotonSeccion.InBotonesInferiores Then
+        If Me.Acciones_Donde_XXX_TePongo(B, cCatalogProcesoBoton.eBotonSeccion.Workflow) = cCatalogProcesoBoton.eBotonSeccion.Workflow Then
             'Si es en la cabecera----
             If Not ConstruirBotonBase(B, Div, Button, "refrescar", "cabecera_boton_refrescar.png", "cabecera_boton_refrescar_hover.png") Then Exit Sub
         Else
@@ -518,7 +518,7 @@ Partial Public Class WFProceso
             Marca = "desmarcarseguimiento.gif" : MarcaHover = String.Empty
         End If
         comandojs = String.Empty
-        If Me.Extrae_Posicioncampo(B, cCatalogProcesoBoton.eBotonSeccion.InBotonesInferiores) = cCatalogProcesoBoton.eBotonSeccion.InBotonesInferiores Then
+        If Me.Acciones_Donde_XXX_TePongo(B, cCatalogProcesoBoton.eBotonSeccion.Workflow) = cCatalogProcesoBoton.eBotonSeccion.Workflow Then
             If Not ConstruirBotonBase(B, DivInputRefrescarVis, ButtonRefrescarVisible_, "marca", Marca, MarcaHover) Then Exit Sub
             ' In the header the visible span's client id is built as BarraPrincipal.ID & "_" & its
             ' ID, the same id the "#BarraPrincipal_" icon rules target. r[1] becomes its
@@ -556,7 +556,7 @@ Partial Public Class WFProceso
         Button = New System.Web.UI.WebControls.Button
         ' Delete always asks for confirmation, overriding any configured message.
         B.Msjconfirm = "¬Se va a eliminar la actividad. Esta operación no podra deshacerse"
-        If Me.Extrae_Posicioncampo(B, cCatalogProcesoBoton.eBotonSeccion.InBotonesLaterales) = cCatalogProcesoBoton.eBotonSeccion.InBotonesInferiores Then
+        If Me.Acciones_Donde_XXX_TePongo(B, cCatalogProcesoBoton.eBotonSeccion.Acciones) = cCatalogProcesoBoton.eBotonSeccion.Workflow Then
             If Not ConstruirBotonBase(B, Div, Button, "suprimir", "cabecera_boton_eliminar.png", "cabecera_boton_eliminar_hover.png") Then Exit Sub
         Else
             Button.ID = "BotonSuprimir"

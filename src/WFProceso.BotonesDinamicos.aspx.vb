@@ -325,7 +325,7 @@ Partial Public Class WFProceso
                                 ConstruirBotonBifurcacionAsumir(vBotonItem)
                             Case cCatalogProcesoBoton.eBotonPredefinido.BifDelegar
                                 ConstruirBotonBifurcacionDelegar(vBotonItem)
-                            Case cCatalogProcesoBoton.eBotonPredefinido.Btn_a_adir_delegado
+                            Case cCatalogProcesoBoton.eBotonPredefinido.Btn_aniadir_delegado
                                 ConstruirBotonBifurcacionAniadirDelegado(vBotonItem)
                         End Select
                     Else
@@ -420,10 +420,10 @@ Partial Public Class WFProceso
                             ConstruirBotonImprimir(vBotonItem)
                         Case cCatalogProcesoBoton.eBotonPredefinido.Responder
                             ConstruirBotonResponder(vBotonItem, cCatalogProcesoBoton.eBotonPredefinido.Responder)
-                        Case cCatalogProcesoBoton.eBotonPredefinido.ResponderRetorno
-                            ConstruirBotonResponder(vBotonItem, cCatalogProcesoBoton.eBotonPredefinido.ResponderRetorno)
-                        Case cCatalogProcesoBoton.eBotonPredefinido.ResponderDerivar
-                            ConstruirBotonResponder(vBotonItem, cCatalogProcesoBoton.eBotonPredefinido.ResponderDerivar)
+                        Case cCatalogProcesoBoton.eBotonPredefinido.ResponderAlCreador
+                            ConstruirBotonResponder(vBotonItem, cCatalogProcesoBoton.eBotonPredefinido.ResponderAlCreador)
+                        Case cCatalogProcesoBoton.eBotonPredefinido.ResponderATodos
+                            ConstruirBotonResponder(vBotonItem, cCatalogProcesoBoton.eBotonPredefinido.ResponderATodos)
                         Case cCatalogProcesoBoton.eBotonPredefinido.anterior
                             ConstruirBotonAnterior(vBotonItem)
                         Case cCatalogProcesoBoton.eBotonPredefinido.siguiente
@@ -434,12 +434,12 @@ Partial Public Class WFProceso
                             ConstruirBotonAsumir(vBotonItem)
                         Case cCatalogProcesoBoton.eBotonPredefinido.BifDelegar
                             ConstruirBotonDelegar(vBotonItem)
-                        Case cCatalogProcesoBoton.eBotonPredefinido.Btn_a_adir_delegado
+                        Case cCatalogProcesoBoton.eBotonPredefinido.Btn_aniadir_delegado
                             ConstruirBotonAniadirDelegado(vBotonItem)
-                        Case cCatalogProcesoBoton.eBotonPredefinido.add_participante_responder
-                            ConstruirBotonAniadirParticipante(vBotonItem, cCatalogProcesoBoton.eBotonPredefinido.add_participante_responder)
-                        Case cCatalogProcesoBoton.eBotonPredefinido.add_participante_responder_mail
-                            ConstruirBotonAniadirParticipante(vBotonItem, cCatalogProcesoBoton.eBotonPredefinido.add_participante_responder_mail)
+                        Case cCatalogProcesoBoton.eBotonPredefinido.AniadirParticipante
+                            ConstruirBotonAniadirParticipante(vBotonItem, cCatalogProcesoBoton.eBotonPredefinido.AniadirParticipante)
+                        Case cCatalogProcesoBoton.eBotonPredefinido.NotificarParticipante
+                            ConstruirBotonAniadirParticipante(vBotonItem, cCatalogProcesoBoton.eBotonPredefinido.NotificarParticipante)
                         Case cCatalogProcesoBoton.eBotonPredefinido.marca_posit
                             ConstruirBotonMarca(vBotonItem)
                         Case cCatalogProcesoBoton.eBotonPredefinido.Add_Document_Res
@@ -478,7 +478,7 @@ Partial Public Class WFProceso
     End Sub
 
     ''' <summary>
-    ''' The section is taken from the button, with SinSeccion as the default. Buttons without a
+    ''' The section is taken from the button, with Workflow as the default. Buttons without a
     ''' section go through ConstruirBotonBase. All others are built for the side panel and placed in
     ''' the container for their section; any other section goes to the process container.
     ''' </summary>
@@ -489,13 +489,13 @@ Partial Public Class WFProceso
                          Optional ByVal NobreIcono As String = "", _
                          Optional ByVal NombreIconoHover As String = "") As Boolean
 
-        ' Returns True only on the SinSeccion path when the button is built. The side-panel path
+        ' Returns True only on the Workflow path when the button is built. The side-panel path
         ' returns False even after it adds the button.
-        Dim vSeccion As cCatalogProcesoBoton.eBotonSeccion = Me.BotonBaseXSeccion(B, cCatalogProcesoBoton.eBotonSeccion.SinSeccion)
+        Dim vSeccion As cCatalogProcesoBoton.eBotonSeccion = Me.Acciones_Donde_XXX_TePongo(B, cCatalogProcesoBoton.eBotonSeccion.Workflow)
         Dim vBotonAdicionalVisible As HtmlControls.HtmlGenericControl
 
         Select Case vSeccion
-            Case cCatalogProcesoBoton.eBotonSeccion.SinSeccion
+            Case cCatalogProcesoBoton.eBotonSeccion.Workflow
                 If ConstruirBotonBase(B, aBotonVisible, aBotonHidden, IdParaBoton, NobreIcono, NombreIconoHover) Then
                     ' The registration key is the hidden button's ID as it stands after
                     ' construction. An ID already present keeps its first entry.

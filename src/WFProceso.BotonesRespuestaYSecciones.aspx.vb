@@ -35,27 +35,27 @@ Partial Public Class WFProceso
         '              
         If Not cCom.EsVisible("AGENDA_RESPUESTAS") Then Exit Sub
         ' Exactly one family of reply buttons is built. Without AGENDA_RESPUESTAS_NOTIFICAR only
-        ' rResponder is built. With it, rResponder is skipped and the create and notify-all
+        ' Responder is built. With it, Responder is skipped and the create and notify-all
         ' variants are built.
         If Not cCom.EsVisible("AGENDA_RESPUESTAS_NOTIFICAR") Then
-            If TipoRespuesta <> cCatalogProcesoBoton.eBotonPredefinido.rResponder Then Exit Sub
+            If TipoRespuesta <> cCatalogProcesoBoton.eBotonPredefinido.Responder Then Exit Sub
         Else
-            If TipoRespuesta = cCatalogProcesoBoton.eBotonPredefinido.rResponder Then Exit Sub
+            If TipoRespuesta = cCatalogProcesoBoton.eBotonPredefinido.Responder Then Exit Sub
         End If
         '
         oControl = New HtmlControls.HtmlInputButton
         oControlSpan = New HtmlControls.HtmlGenericControl("span")
         '
         HTML = (cCom.EsVisible("AGENDA_RESPUESTAS_HTML"))
-        ' Example: rResponder_Crear gives "responderCRE", rResponder_Todos gives "responderALL",
-        ' and rResponder stays "responder".
+        ' Example: ResponderAlCreador gives "responderCRE", ResponderATodos gives "responderALL",
+        ' and Responder stays "responder".
         NombreSrcIcono = "responder"
-        If TipoRespuesta = cCatalogProcesoBoton.eBotonPredefinido.rResponder_Crear Then NombreSrcIcono &= "CRE"
-        If TipoRespuesta = cCatalogProcesoBoton.eBotonPredefinido.rResponder_Todos Then NombreSrcIcono &= "ALL"
+        If TipoRespuesta = cCatalogProcesoBoton.eBotonPredefinido.ResponderAlCreador Then NombreSrcIcono &= "CRE"
+        If TipoRespuesta = cCatalogProcesoBoton.eBotonPredefinido.ResponderATodos Then NombreSrcIcono &= "ALL"
         '
-        SeccionBoton = Me(B, cCatalogProcesoBoton.eBotonSeccion.SeccionAgenda)
+        SeccionBoton = Me(B, cCatalogProcesoBoton.eBotonSeccion.Respuestas)
         Select Case SeccionBoton
-            Case cCatalogProcesoBoton.eBotonSeccion.SeccionAcciones 'Uidentifier="br", que indica que es un BOTON DE CABECERA
+            Case cCatalogProcesoBoton.eBotonSeccion.Workflow 'Uidentifier="br", que indica que es un BOTON DE CABECERA
                 ' When a header button is not built, the method exits before the dialog and
                 ' scripts are wired.
                 If Not ConstruirBotonBase(B, oControlSpan, oControl, NombreSrcIcono, "cabecera_boton_responder.png", "cabecera_boton_responder_hover.png") Then Exit Sub
@@ -64,9 +64,9 @@ Partial Public Class WFProceso
                 If oncColumnaDer Is Nothing Then Exit Sub 'El botón tiene unas condiciones de visibilidad y no cumple las condiciones
                 Select Case SeccionBoton
                     ' A section not listed here falls through to the participants container.
-                    Case cCatalogProcesoBoton.eBotonSeccion.SeccionProceso : pContenedorAccionesProcesoLateral.Controls.Add(oncColumnaDer)
-                    Case cCatalogProcesoBoton.eBotonSeccion.SeccionAgenda : pContenedorAccionesRespuestaLateral.Controls.Add(oncColumnaDer)
-                    Case cCatalogProcesoBoton.eBotonSeccion.SeccionDocumento : pContenedorAccionesDocumentoLateral.Controls.Add(oncColumnaDer)
+                    Case cCatalogProcesoBoton.eBotonSeccion.Acciones : pContenedorAccionesProcesoLateral.Controls.Add(oncColumnaDer)
+                    Case cCatalogProcesoBoton.eBotonSeccion.Respuestas : pContenedorAccionesRespuestaLateral.Controls.Add(oncColumnaDer)
+                    Case cCatalogProcesoBoton.eBotonSeccion.Documentos : pContenedorAccionesDocumentoLateral.Controls.Add(oncColumnaDer)
                     Case Else : pContenedorAccionesParticipantesLateral.Controls.Add(oncColumnaDer)
                 End Select
         End Select
@@ -87,9 +87,9 @@ Partial Public Class WFProceso
         '
         oControl.Attributes("onclick") = "dv=document.getElementById('MdlActMdContent').style.display='block';  $('#MdlActMd').modal(); $('.WUControlresponder_class').hide();"
         Select Case TipoRespuesta
-            Case cCatalogProcesoBoton.eBotonPredefinido.rResponder : oControl.Attributes("onclick") &= "$('#WUControlresponder_R').show();"
-            Case cCatalogProcesoBoton.eBotonPredefinido.rResponder_Crear : oControl.Attributes("onclick") &= "$('#WUControlresponder_RCr').show();"
-            Case cCatalogProcesoBoton.eBotonPredefinido.rResponder_Todos : oControl.Attributes("onclick") &= "$('#WUControlresponder_RAll').show();"
+            Case cCatalogProcesoBoton.eBotonPredefinido.Responder : oControl.Attributes("onclick") &= "$('#WUControlresponder_R').show();"
+            Case cCatalogProcesoBoton.eBotonPredefinido.ResponderAlCreador : oControl.Attributes("onclick") &= "$('#WUControlresponder_RCr').show();"
+            Case cCatalogProcesoBoton.eBotonPredefinido.ResponderATodos : oControl.Attributes("onclick") &= "$('#WUControlresponder_RAll').show();"
         End Select
         '
         'Html del control responder
@@ -274,7 +274,7 @@ Partial Public Class WFProceso
         If (Not cCom.EsVisible("AGENDA_PARTICIPANTES")) Then Return pAuxReturnQuitarcontrol(Me.MdlActMdContentPart)
         If Not cCom.EsVisible("AGENDA_PARTICIPANTES_NUEVO") Then Return pAuxReturnQuitarcontrol(Me.MdlActMdContentPart)
         ' Only the add-participant and notify-participant types get this button.
-        If TipoRespuesta <> cCatalogProcesoBoton.eBotonPredefinido.aParticipante And TipoRespuesta <> cCatalogProcesoBoton.eBotonPredefinido.NotificarParticipante Then Return pAuxReturnQuitarcontrol(Me.MdlActMdContentPart)
+        If TipoRespuesta <> cCatalogProcesoBoton.eBotonPredefinido.AniadirParticipante And TipoRespuesta <> cCatalogProcesoBoton.eBotonPredefinido.NotificarParticipante Then Return pAuxReturnQuitarcontrol(Me.MdlActMdContentPart)
         '
         oControl = New HtmlControls.HtmlInputButton
         oControlSpan = New HtmlControls.HtmlGenericControl("span")
@@ -284,13 +284,13 @@ Partial Public Class WFProceso
         Dim NombreSrcIconoHover As String
         Dim SeccionBoton As cCatalogProcesoBoton.eBotonSeccion
         NombreSrcIcono = "nuevoparticipante"
-        ' Example: aParticipante gives "nuevoparticipantePt" and NotificarParticipante gives
+        ' Example: AniadirParticipante gives "nuevoparticipantePt" and NotificarParticipante gives
         ' "nuevoparticipanteNt".
-        If TipoRespuesta = cCatalogProcesoBoton.eBotonPredefinido.aParticipante Then NombreSrcIcono &= "Pt"
+        If TipoRespuesta = cCatalogProcesoBoton.eBotonPredefinido.AniadirParticipante Then NombreSrcIcono &= "Pt"
         If TipoRespuesta = cCatalogProcesoBoton.eBotonPredefinido.NotificarParticipante Then NombreSrcIcono &= "Nt"
-        SeccionBoton = Me(B, cCatalogProcesoBoton.eBotonSeccion.SeccionParticipantes)
+        SeccionBoton = Me(B, cCatalogProcesoBoton.eBotonSeccion.Participantes)
         Select Case SeccionBoton
-            Case cCatalogProcesoBoton.eBotonSeccion.SeccionAcciones 'Uidentifier="br", que indica que es un BOTON DE CABECERA
+            Case cCatalogProcesoBoton.eBotonSeccion.Workflow 'Uidentifier="br", que indica que es un BOTON DE CABECERA
                 NombreSrcImagen = "cabecera_boton_aniadirpart.png"
                 NombreSrcIconoHover = "cabecera_boton_aniadirpart_hover.png"
                 If TipoRespuesta = cCatalogProcesoBoton.eBotonPredefinido.NotificarParticipante Then
@@ -302,9 +302,9 @@ Partial Public Class WFProceso
                 oncColumnaDer = Me.ConstruirBotonBase_Lateral(B, oControlSpan, oControl, NombreSrcIcono)
                 If oncColumnaDer Is Nothing Then Return pAuxReturnQuitarcontrol(Me.MdlActMdContentPart) 'El botón tiene unas condiciones de visibilidad y no cumple las condiciones
                 Select Case SeccionBoton
-                    Case cCatalogProcesoBoton.eBotonSeccion.SeccionProceso : pContenedorAccionesProcesoLateral.Controls.Add(oncColumnaDer)
-                    Case cCatalogProcesoBoton.eBotonSeccion.SeccionAgenda : pContenedorAccionesRespuestaLateral.Controls.Add(oncColumnaDer)
-                    Case cCatalogProcesoBoton.eBotonSeccion.SeccionDocumento : pContenedorAccionesDocumentoLateral.Controls.Add(oncColumnaDer)
+                    Case cCatalogProcesoBoton.eBotonSeccion.Acciones : pContenedorAccionesProcesoLateral.Controls.Add(oncColumnaDer)
+                    Case cCatalogProcesoBoton.eBotonSeccion.Respuestas : pContenedorAccionesRespuestaLateral.Controls.Add(oncColumnaDer)
+                    Case cCatalogProcesoBoton.eBotonSeccion.Documentos : pContenedorAccionesDocumentoLateral.Controls.Add(oncColumnaDer)
                     Case Else : pContenedorAccionesParticipantesLateral.Controls.Add(oncColumnaDer)
                 End Select
         End Select
@@ -362,9 +362,9 @@ Partial Public Class WFProceso
         Dim NombreSrcIconoHover As String
         Dim SeccionBoton As cCatalogProcesoBoton.eBotonSeccion
         NombreSrcIcono = "nuevodocumento"
-        SeccionBoton = Me(B, cCatalogProcesoBoton.eBotonSeccion.SeccionDocumento)
+        SeccionBoton = Me(B, cCatalogProcesoBoton.eBotonSeccion.Documentos)
         Select Case SeccionBoton
-            Case cCatalogProcesoBoton.eBotonSeccion.SeccionAcciones 'Uidentifier="br", que indica que es un BOTON DE CABECERA
+            Case cCatalogProcesoBoton.eBotonSeccion.Workflow 'Uidentifier="br", que indica que es un BOTON DE CABECERA
                 NombreSrcImagen = "cabecera_boton_aniadirdoc.png"
                 NombreSrcIconoHover = "cabecera_boton_aniadirdoc_hover.png"
                 If Not ConstruirBotonBase(B, oControlSpan, oControl, NombreSrcIcono, NombreSrcImagen, NombreSrcIconoHover) Then Return pAuxReturnQuitarcontrol(Me.TDVistaProcArch_controles)
@@ -374,9 +374,9 @@ Partial Public Class WFProceso
                 ' Only the side-panel path gives the container a fixed ID.
                 oncColumnaDer.ID = "encuentrame"
                 Select Case SeccionBoton
-                    Case cCatalogProcesoBoton.eBotonSeccion.SeccionProceso : pContenedorAccionesProcesoLateral.Controls.Add(oncColumnaDer)
-                    Case cCatalogProcesoBoton.eBotonSeccion.SeccionAgenda : pContenedorAccionesRespuestaLateral.Controls.Add(oncColumnaDer)
-                    Case cCatalogProcesoBoton.eBotonSeccion.SeccionParticipantes : pContenedorAccionesParticipantesLateral.Controls.Add(oncColumnaDer)
+                    Case cCatalogProcesoBoton.eBotonSeccion.Acciones : pContenedorAccionesProcesoLateral.Controls.Add(oncColumnaDer)
+                    Case cCatalogProcesoBoton.eBotonSeccion.Respuestas : pContenedorAccionesRespuestaLateral.Controls.Add(oncColumnaDer)
+                    Case cCatalogProcesoBoton.eBotonSeccion.Participantes : pContenedorAccionesParticipantesLateral.Controls.Add(oncColumnaDer)
                     ' Here a section not listed falls through to the documents container, and
                     ' participants has its own case.
                     Case Else : pContenedorAccionesDocumentoLateral.Controls.Add(oncColumnaDer)

@@ -16,8 +16,8 @@ Partial Class WFProceso
         B.Tooltip = cCom.GetWord("¬Añadir próxima")
         ' When the button has no section of its own, it goes to the side panel; the new-window
         ' button defaults to the record header instead.
-        Select Case Me.eBotonSeccion(B, cCatalogProcesoBoton.eBotonSeccion.eLateral)
-            Case cCatalogProcesoBoton.eBotonSeccion.eFicha
+        Select Case Me.Acciones_Donde_XXX_TePongo(B, cCatalogProcesoBoton.eBotonSeccion.Acciones)
+            Case cCatalogProcesoBoton.eBotonSeccion.Workflow
                 If Not Me.ConstruirBotonBase(B, DIVNuevaActividad, ImageButtonAniadirSiguiente, "addsiguiente", "cabecera_boton_addsiguiente.png", "cabecera_boton_addsiguiente_hover.png") Then Exit Sub
             Case Else
 
@@ -136,7 +136,7 @@ Partial Class WFProceso
             SelectTipoActividad.Controls.Clear()
 
             SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬--- Selecciona un tipo de actividad ---"), -1))
-            SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬Actividad"), eCatalogAgenda.Actividades))
+            SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬Actividad"), eCatalogAgenda.Agenda))
             SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬Envio"), eCatalogAgenda.Envio))
             SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬Reunion"), eCatalogAgenda.Reunion))
             SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬Llamada"), eCatalogAgenda.Llamada))
@@ -239,8 +239,8 @@ Partial Class WFProceso
         Dim NuevaVentana As New HtmlControls.HtmlGenericControl("span")
         Dim ImageButtonAbrirEnNuevaVentana As New WebControls.Button
 
-        Select Case Me.eBotonSeccion(B, cCatalogProcesoBoton.eBotonSeccion.eFicha)
-            Case cCatalogProcesoBoton.eBotonSeccion.eFicha
+        Select Case Me.Acciones_Donde_XXX_TePongo(B, cCatalogProcesoBoton.eBotonSeccion.Workflow)
+            Case cCatalogProcesoBoton.eBotonSeccion.Workflow
                 If Not Me.ConstruirBotonBase(B, NuevaVentana, ImageButtonAbrirEnNuevaVentana, "nuevaVentana", "cabecera_boton_nueva_ventana.png", "cabecera_boton_nueva_ventana_hover.png") Then Exit Sub
             Case Else
                 Dim ImageButton As HtmlGenericControl = Me.ConstruirBotonBase_Lateral(B, NuevaVentana, ImageButtonAbrirEnNuevaVentana, "nuevaVentana")

@@ -64,7 +64,7 @@ Partial Class WFProceso
                 Dim B As New cCatalogProcesoBoton(cCom)
                 Dim BB As New System.Web.UI.HtmlControls.HtmlInputButton
                 Dim SPANBTN As New System.Web.UI.HtmlControls.HtmlGenericControl("span")
-                Dim TipoBoton As cCatalogProcesoBoton.eBotonSeccion = Me.TipoBotonSeccion(B)
+                Dim TipoBoton As cCatalogProcesoBoton.eBotonSeccion = Me.Acciones_Donde_XXX_TePongo(B, cCatalogProcesoBoton.eBotonSeccion.Workflow)
                 Dim NuevaPestaña As String = IIf(formcon.DynaFormSoloLectura, "1", "0")
                 ' Forms not yet loaded are loaded by name, before their title is read. A form that
                 ' fails to load gets no button.
@@ -104,7 +104,7 @@ Partial Class WFProceso
 
                 ' The button's section type decides whether it goes into the toolbar list or the
                 ' side container.
-                If TipoBoton = cCatalogProcesoBoton.eBotonSeccion.ZonaDeFormularios_ Then
+                If TipoBoton = cCatalogProcesoBoton.eBotonSeccion.Workflow Then
                     Me.ConstruirBotonBase(B, SPANBTN, BB, viewform, "proceso_formulario_adicional.png", "proceso_formulario_adicional.png")
                 Else
                     Dim DIVCONTENEDOR As HtmlGenericControl = Me.ConstruirBotonBase_Lateral(B, SPANBTN, BB, viewform)
@@ -436,7 +436,7 @@ Partial Class WFProceso
                                 Me.INFO_BIFURCACION_ID.Value = String.Empty
                             End If
                             If Not cUtilCadena.IsNull(strMSGRET) Then
-                                Call cUtilMisc.LogErrorYAlert(Me, strMSGRET, cCom, IIf(MostrarAlertS, _Apunte.cApunteGen.eTiposDeAlert.ERROR, _Apunte.cApunteGen.eTiposDeAlert.ADVERTENCIA), Me.Page, Me.MyBody.ID)
+                                Call cUtilMisc.LogErrorYAlert(Me, strMSGRET, cCom, IIf(MostrarAlertS, _Apunte.cApunteGen.eTiposDeAlert.ERROR, _Apunte.cApunteGen.eTiposDeAlert.WARNING), Me.Page, Me.MyBody.ID)
                             End If
 
                             ' The agenda save was already committed before the advance began, so

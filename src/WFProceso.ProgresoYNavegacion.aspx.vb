@@ -177,9 +177,9 @@ Partial Public Class WFProceso
         If Not cCom.EsVisible("AGENDA_IMPRIMIR") Then Exit Sub
         Dim POPUPVisualización As New System.Web.UI.HtmlControls.HtmlGenericControl("span")
         Dim BotonVisualización As New Web.UI.WebControls.Button
-        Dim BotonSeccion As cCatalogProcesoBoton.eBotonSeccion = Me.Botones(B, cCatalogProcesoBoton.eBotonSeccion.BotonLateral)
+        Dim BotonSeccion As cCatalogProcesoBoton.eBotonSeccion = Me.Acciones_Donde_XXX_TePongo(B, cCatalogProcesoBoton.eBotonSeccion.Acciones)
         Select Case BotonSeccion
-            Case cCatalogProcesoBoton.eBotonSeccion.BotonBarraSecundaria
+            Case cCatalogProcesoBoton.eBotonSeccion.Workflow
                 ' When the base builder returns False or the lateral builder returns Nothing, the
                 ' method exits before the handler is wired.
                 If Not Me.ConstruirBotonBase(B, POPUPVisualización, BotonVisualización, "imprimir", "cabecera_boton_print.png", "cabecera_boton_print_hover.png") Then Exit Sub
@@ -204,11 +204,11 @@ Partial Public Class WFProceso
         Dim Href As String
         Dim POPUPVisualización As New System.Web.UI.HtmlControls.HtmlGenericControl("span")
         Dim BotonVisualización As New Web.UI.HtmlControls.HtmlInputButton
-        Dim BotonSeccion As cCatalogProcesoBoton.eBotonSeccion = Me.Botones(B, cCatalogProcesoBoton.eBotonSeccion.BotonLateral)
+        Dim BotonSeccion As cCatalogProcesoBoton.eBotonSeccion = Me.Acciones_Donde_XXX_TePongo(B, cCatalogProcesoBoton.eBotonSeccion.Acciones)
         ' The tooltip is set before the button is built, so the builders receive it.
         B.Tooltip = cCom.GetWord("¬Anterior", Nothing) & ": " & pAux.pAgenda.Anterior.Descripcion_
         Select Case BotonSeccion
-            Case cCatalogProcesoBoton.eBotonSeccion.BotonBarraSecundaria
+            Case cCatalogProcesoBoton.eBotonSeccion.Workflow
                 If Not Me.ConstruirBotonBase(B, POPUPVisualización, BotonVisualización, "anterior", "cabecera_boton_anterior.png", "cabecera_boton_anterior_hover.png") Then Exit Sub
             Case Else
                 Dim Tmp As System.Web.UI.HtmlControls.HtmlGenericControl = Me.ConstruirBotonBase_Lateral(B, POPUPVisualización, BotonVisualización, "anterior")
@@ -244,13 +244,13 @@ Partial Public Class WFProceso
         If Siguientes Is Nothing OrElse Siguientes.Count <= 0 Then Exit Sub
         Dim POPUPVisualización As New System.Web.UI.HtmlControls.HtmlGenericControl("span")
         Dim BotonVisualización As New Web.UI.HtmlControls.HtmlInputButton
-        Dim BotonSeccion As cCatalogProcesoBoton.eBotonSeccion = Me.Botones(B, cCatalogProcesoBoton.eBotonSeccion.BotonLateral)
+        Dim BotonSeccion As cCatalogProcesoBoton.eBotonSeccion = Me.Acciones_Donde_XXX_TePongo(B, cCatalogProcesoBoton.eBotonSeccion.Acciones)
         ' Title and tooltip switch to the plural when there is more than one entry and show the
         ' count, for example "(3)".
         B.Titulo = cUtilCaracteresEspeciales.INDICADOR_INICIOBLOQUE & IIf(Siguientes.Count > 1, "¬Siguientes", "¬Siguiente") & cUtilCaracteresEspeciales.INDICADOR_FINBLOQUE & " (" & Siguientes.Count & ")"
         B.Tooltip = cUtilCaracteresEspeciales.INDICADOR_INICIOBLOQUE & IIf(Siguientes.Count > 1, "¬Siguientes", "¬Siguiente") & cUtilCaracteresEspeciales.INDICADOR_FINBLOQUE & " (" & Siguientes.Count & ")"
         Select Case BotonSeccion
-            Case cCatalogProcesoBoton.eBotonSeccion.BotonBarraSecundaria
+            Case cCatalogProcesoBoton.eBotonSeccion.Workflow
                 If Not Me.ConstruirBotonBase(B, POPUPVisualización, BotonVisualización, "siguiente", "cabecera_boton_siguiente.png", "cabecera_boton_siguiente_hover.png") Then Exit Sub
             Case Else
                 Dim Tmp As System.Web.UI.HtmlControls.HtmlGenericControl = Me.ConstruirBotonBase_Lateral(B, POPUPVisualización, BotonVisualización, "siguiente")
@@ -286,7 +286,7 @@ Partial Public Class WFProceso
             For Each Item In Siguientes
                 cAuxProceso.Agenda_AddSiguienteS(cCom, Item, CType(Me.TabMenuButtonSiguienteDD, Web.UI.HtmlControls.HtmlControl), pAbiertoEnNuevaVentana, AbrirNuevaVentanaAbrirSiguientes)
             Next
-            If BotonSeccion = cCatalogProcesoBoton.eBotonSeccion.BotonBarraSecundaria Then
+            If BotonSeccion = cCatalogProcesoBoton.eBotonSeccion.Workflow Then
                 POPUPVisualización.Attributes("onclick") = "javascript:MostrarMenu(this,'TabMenuButtonSiguiente',event); return false;"
             Else
                 POPUPVisualización.Attributes("onclick") = "javascript:MostrarMenu(this,'TabMenuButtonSiguiente',event); return false;"

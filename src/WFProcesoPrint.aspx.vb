@@ -1199,14 +1199,14 @@ Partial Public Class WFProcesoPrint
         ' Each step tests the state left by the step before. One call can therefore move a form
         ' from the editor state, through structure loading, to data loading. Reordering these
         ' lines would stop it partway.
-        If aFormulario.EstadoDecarga = cCatalogFormulario.eEstadoDeCargaDelFormulario.EstaczioEditor Then
+        If aFormulario.EstadoDecarga = cCatalogFormulario.eEstadoDeCargaDelFormulario.CabeceraCargada Then
             aFormulario.LoadXNombre(aFormulario.Nombre, Nothing, True, True, aAgenda.IdAgenda, String.Empty, True)
         End If
 
         'Cargo la estructura de campos si no está cargado.
-        If aFormulario.EstadoDecarga = cCatalogFormulario.eEstadoDeCargaDelFormulario.InfoFormulario Then aFormulario.CargarEstructuraFormulario(False, Nothing)
+        If aFormulario.EstadoDecarga = cCatalogFormulario.eEstadoDeCargaDelFormulario.InformacionCargada Then aFormulario.CargarEstructuraFormulario(False, Nothing)
         'Cargo los datos
-        If aFormulario.EstadoDecarga = cCatalogFormulario.eEstadoDeCargaDelFormulario.EstructuraFormulario Then aFormulario.CargarDatosDelformularioXId(aAgenda.IdAgenda, False, False, False)
+        If aFormulario.EstadoDecarga = cCatalogFormulario.eEstadoDeCargaDelFormulario.EstructuraFormularioCargada Then aFormulario.CargarDatosDelformularioXId(aAgenda.IdAgenda, False, False, False)
 
         'CABECERA
         Dim Titulo As String = cCom.GetWord("¬Datos", Nothing)

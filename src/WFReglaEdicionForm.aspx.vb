@@ -336,8 +336,8 @@ Partial Public Class WFReglaEdicionForm
     ''' <remarks></remarks>
     Protected Sub Cargar_ListaDeTiposDeRegla()
         Try
-            ReglaTipo.Items.Add(New System.Web.UI.WebControls.ListItem(MiCom.GetWord("¬Regla de asignación", Nothing), CInt(cRegla.eTipoRegla.Tp_Asignacion_Destino).ToString))
-            ReglaTipo.Items.Add(New System.Web.UI.WebControls.ListItem(MiCom.GetWord("¬Regla de incremento", Nothing), CInt(cRegla.eTipoRegla.Tp_Inicremento).ToString))
+            ReglaTipo.Items.Add(New System.Web.UI.WebControls.ListItem(MiCom.GetWord("¬Regla de asignación", Nothing), CInt(cRegla.eTipoRegla.asignacionDirecta).ToString))
+            ReglaTipo.Items.Add(New System.Web.UI.WebControls.ListItem(MiCom.GetWord("¬Regla de incremento", Nothing), CInt(cRegla.eTipoRegla.asignacionIncremental).ToString))
         Catch ex As Exception
             LogExcepcionYAlert(Me, ex, MiCom, "Cargar_ListaDeTiposDeRegla", Me, "MyBody")
         End Try

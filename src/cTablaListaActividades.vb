@@ -279,8 +279,8 @@
 
     Private Shared Function IconoDelTipo(ByVal Tipo As Integer) As String
         Select Case CType(Tipo, _Apunte.eCatalogAgenda)
-            Case _Apunte.eCatalogAgenda.Actividades : Return "listaactiv_tipo_actividad.gif"
-            Case _Apunte.eCatalogAgenda.Envios : Return "listaactiv_tipo_envio.gif"
+            Case _Apunte.eCatalogAgenda.Agenda : Return "listaactiv_tipo_actividad.gif"
+            Case _Apunte.eCatalogAgenda.Envio : Return "listaactiv_tipo_envio.gif"
             Case _Apunte.eCatalogAgenda.Reunion : Return "listaactiv_tipo_reunion.gif"
             Case _Apunte.eCatalogAgenda.Llamada : Return "listaactiv_tipo_llamada.gif"
             Case _Apunte.eCatalogAgenda.Visita : Return "listaactiv_tipo_visita.gif"

@@ -3,10 +3,7 @@ Public Module cUtilMisc
 
     Public Enum TooltipPosition
         Bottom = 0
-        Botton = 0
-        bottom_ = 0
         top = 1
-        Derecha = 2
         Right = 2
     End Enum
 

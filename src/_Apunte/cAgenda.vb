@@ -3,18 +3,11 @@ Namespace _Apunte
     ''' <summary>The kinds of agenda item. Several names stand for one kind.</summary>
     Public Enum eCatalogAgenda
         Agenda = 1
-        Actividades = 1
         Envio = 2
-        Envios = 2
-        eAgenda_TipoEnvio = 2
         Reunion = 3
-        eAgenda_TipoReunion = 3
         Llamada = 4
-        eAgenda_TipoLlamada = 4
         Proceso = 5
-        eAgenda_TipoProceso = 5
         Visita = 6
-        eAgenda_TipoVisita = 6
         Tarea = 7
         Multiuso = 8
         Persona = 9

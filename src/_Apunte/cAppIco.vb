@@ -27,7 +27,6 @@ Namespace _Apunte
             Alerta = 0
             Information = 1
             WARNING = 2
-            ADVERTENCIA = 2
             [ERROR] = 3
             Question = 4
         End Enum

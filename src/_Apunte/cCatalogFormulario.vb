@@ -27,10 +27,6 @@ Namespace _Apunte
             InformacionCargada = 2
             CargadoSoloUnNodoXML = 3
             EstructuraFormularioCargada = 4
-            EstaczioEditor = CabeceraCargada
-            formulario_cargado_desde_Base_de_Datos = InformacionCargada
-            InfoFormulario = InformacionCargada
-            EstructuraFormulario = EstructuraFormularioCargada
         End Enum
 
         Public EstadoDecarga As eEstadoDeCargaDelFormulario = eEstadoDeCargaDelFormulario.SinCargar

@@ -6,34 +6,21 @@ Namespace _Apunte
     ''' </summary>
     <Serializable()> Public Class cCatalogProcesoBoton
 
-        ''' <summary>Groups (the bar that builds a button) and placements. Names spelled several ways for one place are aliases.</summary>
+        ''' <summary>Groups (the bar that builds a button) and placements.</summary>
         Public Enum eBotonSeccion
             Defecto = 0
             Workflow = 1
-            SinSeccion = 1
-            SeccionAcciones = 1
-            BotonBarraSecundaria = 1
-            InBotonesInferiores = 1
-            eFicha = 1
-            ZonaDeFormularios_ = 1
             Acciones = 2
-            SeccionProceso = 2
-            BotonLateral = 2
-            InBotonesLaterales = 2
-            eLateral = 2
             Acciones_Asumir_Delegar = 3
             Participantes = 4
-            SeccionParticipantes = 4
             Respuestas = 5
-            SeccionAgenda = 5
             Documentos = 6
-            SeccionDocumento = 6
             Seccion = 101
             Control = 102
             eBotones_Botonera_Bifurcaciones = 103
         End Enum
 
-        ''' <summary>The predefined buttons; custom actions have ids from PRIMER_BOTON_PERSONALIZADO on. Aliases share a value.</summary>
+        ''' <summary>The predefined buttons; custom actions have ids from PRIMER_BOTON_PERSONALIZADO on.</summary>
         Public Enum eBotonPredefinido
             aceptar_form = 1
             grabar_form = 2
@@ -42,20 +29,15 @@ Namespace _Apunte
             cancelar_form = 5
             imprimir_form = 6
             Responder = 7
-            rResponder = 7
-            ResponderRetorno = 8
-            rResponder_Crear = 8
-            ResponderDerivar = 9
-            rResponder_Todos = 9
+            ResponderAlCreador = 8
+            ResponderATodos = 9
             anterior = 10
             siguiente = 11
             Add_Siguiente_Paso = 12
             BifAsumir = 13
             BifDelegar = 14
-            Btn_a_adir_delegado = 15
-            add_participante_responder = 16
-            aParticipante = 16
-            add_participante_responder_mail = 17
+            Btn_aniadir_delegado = 15
+            AniadirParticipante = 16
             NotificarParticipante = 17
             marca_posit = 18
             Add_Document_Res = 19

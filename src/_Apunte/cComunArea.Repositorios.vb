@@ -8,7 +8,7 @@ Namespace _Apunte
         Public Function RepositorioXId(ByVal Id As String, ByVal Reservado As Object) As cRepositorio
             Dim Rep As New cRepositorio(Me)
             If Not Rep.LoadXId(Id) Then Return Nothing
-            If Rep.Tipo = cRepositorio.eTipo.ReportType_JRViewer Then
+            If Rep.Tipo = cRepositorio.eTipo.JasperReports Then
                 Dim Informe As New cRepositorioJRView(Me)
                 Informe.LoadXId(Id)
                 Return Informe

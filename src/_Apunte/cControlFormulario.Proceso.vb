@@ -1,10 +1,5 @@
 Namespace _Apunte
 
-    ''' <summary>How far a form is loaded, as cCatalogFormulario.EstadoDecarga counts it: SoloTitulo is its definition read.</summary>
-    Public Enum eEstadoDeCarga
-        SoloTitulo = cCatalogFormulario.eEstadoDeCargaDelFormulario.InformacionCargada
-    End Enum
-
     Partial Public Class cCatalogFormulario
         ''' <summary>A second form shown over this one (a branch's form), and the branch it belongs to.</summary>
         Public FormularioAsociado As cCatalogFormulario

@@ -11,11 +11,8 @@ Namespace _Apunte
         ''' <summary>When a rule runs while a process advances. The process's names and the editor's stand for the same moments.</summary>
         Public Enum eMomentoDeEjecucion
             Antes = 1
-            AlResponder = 1
             Validar = 2
-            DespuesDeValidarFormulario = 2
             Destino = 3
-            AntesDeMandar_eMail_Avance_de_estado = 3
             RolesSiguienteFase = 4
             Despues = 5
         End Enum
@@ -23,9 +20,7 @@ Namespace _Apunte
         ''' <summary>How the result is written: assigned, or added to the value there.</summary>
         Public Enum eTipoRegla
             asignacionDirecta = 1
-            Tp_Asignacion_Destino = 1
             asignacionIncremental = 2
-            Tp_Inicremento = 2
         End Enum
 
         Public ID As String = String.Empty

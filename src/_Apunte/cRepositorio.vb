@@ -9,9 +9,7 @@ Namespace _Apunte
             InterfazEstructurasNet = 3
             ''' <summary>The directory lookup (WFgesus): people searched in the directory and added as employees.</summary>
             Estructura = 4
-            ''' <summary>A report of the report server (a viewer, one report, a folder of reports): the three names the pages use.</summary>
-            ReportType_JRViewer = 5
-            JasperReport = 5
+            ''' <summary>A report of the report server (a viewer, one report, a folder of reports).</summary>
             JasperReports = 5
         End Enum
 
@@ -68,12 +66,6 @@ Namespace _Apunte
 
     ''' <summary>How a repository's form may be used: not at all (Prohibido), its edit level, and whether it offers a refresh button.</summary>
     <Serializable()> Public Class cRepositorioInfoEdicion
-        ''' <summary>The edit levels as the structure pages name them; same values as eEdicion.</summary>
-        Public Enum eFormEdModes
-            Consulta = eEdicion.SoloLectura
-            DirectaAControl = eEdicion.DirectaAControl
-        End Enum
-
         Public Prohibido As Boolean
         Public Edicion As eEdicion = eEdicion.SoloLectura
         Public Refresh As Boolean
