@@ -1,4 +1,4 @@
--- Seed data: the plainest set that lets every job run. Logins match stubs/htpasswd.
+-- Seed data: the plainest set that lets every page run. Logins match stubs/htpasswd.
 INSERT INTO Area (Id, Nombre, IdPadre, Nivel) VALUES (1, 'Dirección', NULL, 0), (2, 'Comercial', 1, 1), (3, 'Técnica', 1, 1);
 INSERT INTO Puesto (Id, Nombre, PanelDeControl) VALUES (1, 'Director', NULL), (2, 'Comercial', NULL), (3, 'Técnico', NULL);
 INSERT INTO Empleado (Id, Nombre, Apellidos, DNI, Login, eMail) VALUES

@@ -1,4 +1,4 @@
-''' <summary>J26: the directory lookup over the running directory (stubs/ldap), and the person it adds.</summary>
+''' <summary>The directory lookup over the running directory (stubs/ldap), and the person it adds.</summary>
 <Collection("site")>
 Public Class DirectorioTests
     Private ReadOnly Site As SiteFixture

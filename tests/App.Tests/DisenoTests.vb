@@ -1,4 +1,4 @@
-''' <summary>J24: the form designer's calls over the form catalogue, and the engine drawing what it makes.</summary>
+''' <summary>The form designer's calls over the form catalogue, and the engine drawing what it makes.</summary>
 <Collection("site")>
 Public Class DisenoTests
     Private ReadOnly Site As SiteFixture

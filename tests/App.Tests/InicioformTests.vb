@@ -1,4 +1,4 @@
-''' <summary>J1 and J2: the start page's panel and a repository's record form (the forms engine).</summary>
+''' <summary>The start page's panel and a repository's record form (the forms engine).</summary>
 <Collection("site")>
 Public Class InicioformTests
     Private ReadOnly Site As SiteFixture
@@ -19,9 +19,9 @@ Public Class InicioformTests
         Return "DIVControlFormulario$Campo_" & nombre
     End Function
 
-#Region "Jobs"
+#Region "Start page and record form"
     <Fact>
-    Public Sub J1_StartPageShowsThePostsPanelWithRecordOneAndAudits()
+    Public Sub StartPageShowsThePostsPanelWithRecordOneAndAudits()
         Dim antes = CLng(Site.DbScalar("SELECT count(*) FROM Auditoria WHERE Objeto = 'Inicio' AND IdContrato = 2"))
         Using http = Site.Client("ana")
             Dim page = Site.GetPage(http, "WFInicioform.aspx")
@@ -37,7 +37,7 @@ Public Class InicioformTests
     End Sub
 
     <Fact>
-    Public Sub J2_GuardarStoresTheChangedFieldOfTheRecord()
+    Public Sub GuardarStoresTheChangedFieldOfTheRecord()
         Const url = "WFInicioform.aspx?id=1&value=2"
         Using http = Site.Client("ana")
             Dim page = Site.GetPage(http, url)

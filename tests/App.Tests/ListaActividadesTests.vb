@@ -42,9 +42,9 @@ Public Class ListaActividadesTests
     End Function
 #End Region
 
-#Region "Jobs"
+#Region "Uso de la lista"
     <Fact>
-    Public Sub J4_ListsTheUsersActivitiesOfADayAndOfAMonth()
+    Public Sub ListsTheUsersActivitiesOfADayAndOfAMonth()
         Using ana = Site.Client("ana"), luis = Site.Client("luis")
             Assert.Equal({1001, 1002, 1003}, Ids(Lista(ana, "WFListaActividades.aspx?DT=20240305&MD=FECH")))
             Assert.Equal({1002, 1015}, Ids(Lista(luis, "WFListaActividades.aspx?DT=20240305&MD=FECH")))
@@ -55,7 +55,7 @@ Public Class ListaActividadesTests
     End Sub
 
     <Fact>
-    Public Sub J5_SortsByAColumnPagesAndFiltersByType()
+    Public Sub SortsByAColumnPagesAndFiltersByType()
         Const Url = "WFListaActividades.aspx?DT=202403"
         Using ana = Site.Client("ana")
             Dim html = Site.PostBack(ana, Url, Lista(ana, Url), Nothing, "ASUNTO").Html
@@ -77,7 +77,7 @@ Public Class ListaActividadesTests
     End Sub
 
     <Fact>
-    Public Sub J6_RowIconsAndBulkActionsChangeTheUsersParticipantRows()
+    Public Sub RowIconsAndBulkActionsChangeTheUsersParticipantRows()
         Const Url = "WFListaActividades.aspx?DT=20240312&MD=FECH"
         Using ana = Site.Client("ana")
             Dim html = Lista(ana, Url)
@@ -101,7 +101,7 @@ Public Class ListaActividadesTests
     End Sub
 
     <Fact>
-    Public Sub J7_PrintListExcelAndDetailedPrintOfTheCheckedRows()
+    Public Sub PrintListExcelAndDetailedPrintOfTheCheckedRows()
         Const Url = "WFListaActividades.aspx?DT=20240306&MD=FECH"
         Using ana = Site.Client("ana")
             Dim html = Lista(ana, Url)

@@ -1,4 +1,4 @@
-''' <summary>J3: the "New" chooser creates an agenda item or opens the empty form.</summary>
+''' <summary>The "New" chooser creates an agenda item or opens the empty form.</summary>
 <Collection("site")>
 Public Class NuevoSeleccionTests
     Private ReadOnly Site As SiteFixture

@@ -1,4 +1,4 @@
-''' <summary>J23: the organisation chart, its tree's expand and filter rules, and an area's form.</summary>
+''' <summary>The organisation chart, its tree's expand and filter rules, and an area's form.</summary>
 <Collection("site")>
 Public Class OrganigramaTests
     Private ReadOnly Site As SiteFixture
@@ -43,7 +43,7 @@ Public Class OrganigramaTests
     End Sub
 End Class
 
-''' <summary>J22: a tree repository: its tree, a node's form and its Guardar, and who may open it.</summary>
+''' <summary>A tree repository: its tree, a node's form and its Guardar, and who may open it.</summary>
 <Collection("site")>
 Public Class EstructuraTests
     Private ReadOnly Site As SiteFixture

@@ -1,4 +1,4 @@
-''' <summary>J8–J10: the activity / process page opens, creates and saves items, and the rules they rest on.</summary>
+''' <summary>The activity / process page opens, creates and saves items, and the rules they rest on.</summary>
 <Collection("site")>
 Public Class ProcesoTests
     Private ReadOnly Site As SiteFixture
@@ -226,7 +226,7 @@ Public Class ProcesoTests
         End Using
         Assert.Equal(1L, CLng(Site.DbScalar("SELECT count(*) FROM Agenda WHERE Asunto = 'Guardado al salir'")))
     End Sub
-#Region "J11-J12: advancing through a branch"
+#Region "Advancing through a branch"
     ''' <summary>ana's new vacation request of the days given; returns its page's URL.</summary>
     Private Function NuevaPeticion(ana As HttpClient, dias As String) As String
         Return Crear(ana, "WFProceso.aspx?Id=0&TA=5&TP=1&navigate=1", New Dictionary(Of String, String) From {{"TAsunto", "Petición de " & dias & " días"}, {"CF_vacaciones_peticion$Campo_dias", dias}})
@@ -371,7 +371,7 @@ Public Class ProcesoTests
         End Using
     End Sub
 #End Region
-#Region "J25, J13, J14: people"
+#Region "People"
     Private Shared Function Selector(html As String) As String
         Return HttpUtility.HtmlDecode(Regex.Match(html, "src=""\./(WFSelectorEmpleados\.aspx[^""]*)""").Groups(1).Value)
     End Function
@@ -479,7 +479,7 @@ Public Class ProcesoTests
         End Using
     End Sub
 #End Region
-#Region "J15-J18: documents, answers, toolbar extras and the signature step"
+#Region "Documents, answers, toolbar extras and the signature step"
     Private Function Subir(http As HttpClient, url As String, html As String, nombre As String, contenido As String) As (Status As Integer, Html As String, Location As String)
         Return Site.PostBack(http, url, html, Nothing, "ButtonAgregarFichero", ("FileUploadArchivoOld", nombre, Encoding.UTF8.GetBytes(contenido)))
     End Function
@@ -606,7 +606,7 @@ Public Class ProcesoTests
         End Using
     End Sub
 #End Region
-#Region "J19: the print view and the token page"
+#Region "The print view and the token page"
     ''' <summary>ana's new activity of the subject given, with a contact person; returns its id.</summary>
     Private Function NuevaActividad(ana As HttpClient, asunto As String) As String
         Dim item = Id(Crear(ana, "WFProceso.aspx?Id=0&TA=1&navigate=1", New Dictionary(Of String, String) From {{"TAsunto", asunto}}))
@@ -698,7 +698,7 @@ Public Class ProcesoTests
         End Using
     End Sub
 #End Region
-#Region "J20-J21: the rules list and the rule editor"
+#Region "The rules list and the rule editor"
     Private Const Editor = "WFReglaEdicionForm.aspx"
 
     ''' <summary>Makes a rule in the editor as admin does: its process and data source, its result field, moment and order, a branch and one condition; returns its id.</summary>
@@ -854,7 +854,7 @@ Public Class ProcesoTests
         End Try
     End Sub
 #End Region
-#Region "J8, J11, J13: a missing item, a new item's selectable role, participants and follow-up"
+#Region "A missing item, a new item's selectable role, participants and follow-up"
     <Fact>
     Public Sub AMissingItemSendsToTheStartPageWithItsOwnMessage()
         Using ana = Site.Client("ana")
@@ -924,7 +924,7 @@ Public Class ProcesoTests
         End Try
     End Sub
 #End Region
-#Region "J16, J17, J19: custom buttons, answers stored on save, the next-activity dialog, unread answers and jQuery UI's images"
+#Region "Custom buttons, answers stored on save, the next-activity dialog, unread answers and jQuery UI's images"
     <Fact>
     Public Sub ACustomButtonsStateShowsInTheHeaderAndTheNextSaveKeepsIt()
         Using ana = Site.Client("ana")

@@ -1,4 +1,4 @@
-''' <summary>J27–J29: the report pages write what their repository's calculation computed for the report server's script.</summary>
+''' <summary>The report pages write what their repository's calculation computed for the report server's script.</summary>
 <Collection("site")>
 Public Class ReportesTests
     Private ReadOnly Site As SiteFixture
