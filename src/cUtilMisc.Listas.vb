@@ -1,4 +1,4 @@
-''' <summary>The string checks the pages call unqualified, as cUtilCadena has them.</summary>
+''' <summary>The string checks of cUtilCadena, to be called unqualified.</summary>
 Partial Public Module cUtilMisc
 
     Public Function IsNull(ByVal Valor As Object) As Boolean

@@ -111,7 +111,6 @@ Partial Public Module cUtilMisc
     End Sub
 
 #Region "Celdas de tabla"
-    ''' <summary>A table cell holding HTML, with a width and a class.</summary>
     ''' <summary>A cell of an HTML table (td or th) with its text, a width and a class.</summary>
     Public Function NewHtmlCell(ByVal Texto As String, ByVal Ancho As String, ByVal Clase As String, ByVal Etiqueta As String) As HtmlTableCell
         Dim C As New HtmlTableCell(Etiqueta) With {.InnerText = Texto}
@@ -120,6 +119,7 @@ Partial Public Module cUtilMisc
         Return C
     End Function
 
+    ''' <summary>A table cell holding HTML, with a width and a class.</summary>
     Public Function NewCell(ByVal Html As String, ByVal Ancho As String, ByVal Clase As String) As TableCell
         Return Celda(New TableCell, Html, Ancho, Clase)
     End Function

@@ -62,7 +62,6 @@ Namespace _Apunte
             End Get
         End Property
 
-        ''' <summary>Draws the form, read-only or editable.</summary>
         ''' <summary>Draws the form, read-only or editable, with the branch's form over it when one was opened.</summary>
         Public Sub ConstruirControl(ByVal aSoloLectura As Boolean, ByVal Reservado As Integer, ByVal Reservado2 As Integer, ByVal HaCambiadoElFormulario As Boolean, ByVal Reservado3 As Boolean)
             SoloLectura = aSoloLectura
