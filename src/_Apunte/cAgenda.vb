@@ -162,7 +162,7 @@ Namespace _Apunte
                         pParticipantes.Add(t, CStr(t.ContratoId))
                     Next
                 ElseIf Not Creador Is Nothing Then
-                    pParticipantes.Add(New cAgendaTrabajo With {.ContratoId = Creador.IDContrato, .IdContratoQuienIncorpora = Creador.IDContrato, .Visto = True}, CStr(Creador.IDContrato))
+                    pParticipantes.Add(New cAgendaTrabajo With {.ContratoId = Creador.IDContrato, .IdContratoQuienIncorpora = Creador.IDContrato, .Visto = True}, Creador.IDContrato)
                 End If
             End If
             Return pParticipantes

@@ -10,7 +10,7 @@ Namespace _Apunte
             Do Until s.EOF
                 Dim E As New cEmpleado(Com)
                 E.Leer(s)
-                L.Add(E, CStr(E.IDContrato))
+                L.Add(E, E.IDContrato)
                 s.MoveNext()
             Loop
             Return L

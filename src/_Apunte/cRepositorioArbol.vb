@@ -203,8 +203,7 @@ Namespace _Apunte
             If pElementos Is Nothing OrElse Recargar Then
                 pElementos = New cRepositorioElementos
                 Dim Todos As New Dictionary(Of String, cRepositorioElemento)
-                Dim Filas As DataRowCollection = MiCom.BaseDatos.Tabla("SELECT * FROM RepositorioElemento WHERE IdRepositorio = @p0 ORDER BY Nivel, Id", Id).Rows
-                For Each Fila As DataRow In Filas
+                For Each Fila As DataRow In MiCom.BaseDatos.Tabla("SELECT * FROM RepositorioElemento WHERE IdRepositorio = @p0 ORDER BY Nivel, Id", Id).Rows
                     Dim E As New cRepositorioElemento With {.Id = CStr(Fila("Id")), .Nombre = Fila("Nombre") & "", .NivelDelRepositorio = CInt(Fila("Nivel")), .Consulta = CStr(Fila("Consulta")),
                                                             .Formulario = Fila("Formulario") & "", .Edicion = CInt(Fila("Edicion")), .Refresh = pInfoEdicion.Refresh, .MiCom = MiCom}
                     Todos(E.Id) = E

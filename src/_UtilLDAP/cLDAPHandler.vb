@@ -41,7 +41,7 @@ Namespace _UtilLDAP
             If String.IsNullOrWhiteSpace(Filtro) Then ErrorDesc = "Indique qué buscar" : Return Resultado
             Dim Conexion As New Novell.Directory.Ldap.LdapConnection
             Try
-                Traza &= "^" & "connect " & pHost & ":" & pPuerto
+                Traza &= "^connect " & pHost & ":" & pPuerto
                 Conexion.Connect(pHost, pPuerto)
                 If pUsuario <> String.Empty Then Traza &= "^bind " & pUsuario : Conexion.Bind(pUsuario, pClave)
                 Dim Atributos As New List(Of String)(Propiedades)
