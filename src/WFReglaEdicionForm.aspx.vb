@@ -25,7 +25,6 @@ Partial Public Class WFReglaEdicionForm
     ''' This is rebuilt by every Cargar_Apliaciones call, keyed by IdElemento.
     ''' </summary>
     Protected pChkAplicaciones As New Collection
-    Private Property T
 
     Protected ReadOnly Property Profile() As System.Web.Profile.DefaultProfile
         Get
@@ -950,7 +949,6 @@ Partial Public Class WFReglaEdicionForm
                 If element.TipoResultado = cReglaCondicion.eTipoReglaResultado.No_Hay Then
                     TmpCell2.Attributes("class") = " PWReglasCondicion_Cell PWReglasCondicion_Cell_Final "
                     MyReglaCondicionControl.Resultado2Controls(MiCom, TmpCell2)
-                    Dim NumSubCondiciones As Integer = 0
 
                 Else
 
@@ -1403,7 +1401,7 @@ Partial Public Class WFReglaEdicionForm
 
     End Sub
     Protected Sub CrearNuevaVersionVacia_Click(sender As Object, e As System.EventArgs)
-        pCrearNuevaVersion(CType(Nothing, cReglaVersion))
+        pCrearNuevaVersion(Nothing)
 
     End Sub
 
@@ -1419,9 +1417,6 @@ Partial Public Class WFReglaEdicionForm
     End Sub
 
 
-    Private Sub WFReglaEdicionForm_SaveStateComplete(sender As Object, e As System.EventArgs) Handles Me.SaveStateComplete
-        Dim aux As String = DivControlVersiones_NombreVersion.Text
-    End Sub
 #End Region
 
 End Class
