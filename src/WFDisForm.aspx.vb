@@ -139,7 +139,6 @@ Partial Class WFDisForm
         ' Exposes the session key that Page_Unload uses to the client.
         HiddenCurrentValueFormXPage.Value = pAux.vSesionName
 
-        Dim TmpBool = True
         Dim strScript As String = "CargarArbol('');"
         Controls.Add(cUtilMisc.fAux_Script(strScript, "ScriptCargarArbol"))
     End Sub
@@ -148,8 +147,6 @@ Partial Class WFDisForm
     ''' the next postback unless the flag asks for the entry to be removed.
     ''' </summary>
     Protected Sub Page_Unload(sender As Object, e As EventArgs) Handles Me.Unload
-        Dim StrPaSessionIOciosa = pAux.vSesionName
-
         If LimpiarSesion_Ya_Se_Ha_cerrado_La_Pagina Then
             Session(pAux.vSesionName) = Nothing
         Else
@@ -171,7 +168,6 @@ Partial Class WFDisForm
         ' instance.
         pAux = pAuxTEMP
         pAux.ReabrirBD_()
-        pAux.vSesionName = pAux.vSesionName
         ' Traducción
         pAux.pb_Com.Traducir = Request.QueryString("traducir")
 
