@@ -91,7 +91,6 @@ Partial Public Class PWJRView
 
     Public Sub CargarVisorDeInformes()
         Dim vCalculo As _Apunte.cCalculo_ParaDefinirUnJRVisor = Nothing
-        Dim vConfig_JasperReports As _Apunte.cConfigReporting_JasperReports = Nothing
         Dim vAtributos As Hashtable = Nothing
 
         Try
@@ -117,19 +116,6 @@ Partial Public Class PWJRView
             If (vReportInfo Is Nothing) Then
                 Exit Sub
             End If
-
-            Dim vS_RutaInforme As String = vReportInfo.RutaInforme
-
-            Dim vS_ReportInfo As String = vReportInfo.ToString
-
-            If vReportInfo.Configuracion IsNot Nothing Then
-                Dim vUrl As String = vReportInfo.Configuracion.URL
-                Dim vDominio As String = vReportInfo.Configuracion.Dominio
-                Dim vUsuario As String = vReportInfo.Configuracion.Usuario
-                Dim vPassword As String = vReportInfo.Configuracion.Password
-            End If
-
-            vConfig_JasperReports = vReportInfo.Configuracion
 
             vAtributos = vReportInfo.strAtributos
 

@@ -243,22 +243,6 @@ Public Class WFJRView2
                 Exit Sub
             End If
 
-            Dim strEndpoint As String = RI.RutaInforme
-
-            strEndpoint = RI.ToString
-
-            If Not RI.Configuracion Is Nothing Then
-
-                strEndpoint = RI.Configuracion.URL
-                strEndpoint = RI.Configuracion.Dominio
-                strEndpoint = RI.Configuracion.Usuario
-                strEndpoint = RI.Configuracion.Password
-
-            End If
-
-
-            Dim miJSConfigReporting As cConfigReporting_JasperReports = RI.Configuracion
-
             Dim Atributos As Collections.Hashtable = RI.strAtributos
 
 
@@ -305,7 +289,6 @@ Public Class WFJRView2
             ' sep starts as "," because each entry follows the fixed PlanContrato entry. The order
             ' follows the Hashtable enumeration, not the order of insertion.
             Dim strParameters As New Text.StringBuilder
-            Dim prefix As String = String.Empty
             Dim oValor As Object
             Dim sep As String = ","
 
@@ -382,25 +365,6 @@ Public Class WFJRView2
     ''' <param name="Ri"></param>
     ''' <remarks></remarks>
     Public Sub CargarInformeXReportInfo(ByVal Ri As cReportInfo)
-
-        Dim strEndpoint As String = Ri.RutaInforme
-
-        strEndpoint = Ri.ToString
-
-        If Not Ri.Configuracion Is Nothing Then
-
-            strEndpoint = Ri.Configuracion.URL
-            strEndpoint = Ri.Configuracion.Dominio
-            strEndpoint = Ri.Configuracion.Usuario
-            strEndpoint = Ri.Configuracion.Password
-
-        End If
-
-
-        Dim miJSConfigReporting As cConfigReporting_JasperReports = Ri.Configuracion
-
-        Dim Atributos As Collections.Hashtable = Ri.strAtributos
-
 
         If cUtilCadena.IsNotNull(Ri.Configuracion.URL) Then
             If Me.Page.Header.FindControl("srcvisualize") Is Nothing Then

@@ -140,23 +140,10 @@ Partial Public Class WFJRWizard
                 Dim mri As cReportInfo = pR.miReportInfo
 
                 strRutaAcceso = String.Empty
-                Dim baseLocalhost As String = String.Empty
 
 
                 If mri Is Nothing Then Exit Sub
 
-                baseLocalhost = mri.RutaInforme
-                baseLocalhost = mri.ToString
-
-                If Not mri.Configuracion Is Nothing Then
-                    baseLocalhost = mri.Configuracion.URL
-                    baseLocalhost = mri.Configuracion.Dominio
-                    baseLocalhost = mri.Configuracion.Usuario
-                    baseLocalhost = mri.Configuracion.Password
-                End If
-
-
-                Dim miCR As cConfigReporting_JasperReports = CType(mri.Configuracion, cConfigReporting_JasperReports)
                 Dim miHT As Hashtable = mri.strAtributos
                 If (cUtilCadena.IsNotNull(mri.Configuracion.URL)) Then
                     ' The FindControl checks keep the loader script and the launcher script from
@@ -197,7 +184,6 @@ Partial Public Class WFJRWizard
                 ' Cargar todos los atributos
                 Dim strParameters As Hashtable = mri.strParameters
                 Dim wizardParams As New StringBuilder
-                Dim strAtBase As String = String.Empty
                 Dim sepAux As String = String.Empty
 
                 If (strParameters.Count > 0) Then
