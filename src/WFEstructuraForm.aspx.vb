@@ -651,8 +651,6 @@ Partial Public Class WFEstructuraForm
 			If rep Is Nothing Then Exit Sub
 			If Me.pAux.Rep.Elementos(False) Is Nothing Then Exit Sub
 
-			Dim nivelzero As Integer = 0
-
 			Dim vConstructor As New cContructorDeArbolParaRepositorio(Me.pAux.pIdRep, Me.pAux.vSesionName, Me.cCom)
 
 
@@ -781,8 +779,6 @@ Partial Public Class WFEstructuraForm
 				If _Comunes.cUtilCadena.IsNull(NomFormCargar) Or Not Me.pAux.pInfoEd.Visible Then
 					SinFormulario()
 				Else
-					Dim formulario As _Apunte.cCatalogFormulario = Nothing
-
 					Me.pAux.Formulario = New _Apunte.cCatalogFormulario(cCom)
 					Dim efXML As _Apunte.cSys_EsquemaXMLBase = Nothing
 					' Development repositories load the form from the development schema when one

@@ -79,8 +79,6 @@ Partial Public Class WFReglasForm
             WFReglasForm_ThReglas.Cells.Add(cUtilMisc.NewHtmlCell(MiCom.GetWord("¬Origen de datos"), String.Empty, " PWTableCellHeader ", "th"))
 
             '=================================================================================
-            Dim lIDProceso As String = String.Empty
-
             pAux.pListaReglas = cReglasMotor.CargarReglas(MiCom)
 
             ' The feature setting chooses between the list grouped by process and phase and the
@@ -106,9 +104,6 @@ Partial Public Class WFReglasForm
         Try
             'Renovar el estado de la tabla de Reglas
             Dim bTonoDePar As Boolean = False
-            Dim lIDProceso As String = String.Empty
-            Dim lIDFase As String = String.Empty
-            Dim lIDBifurcacion As String = String.Empty
             Dim i As Integer = 0
 
             For Each lRg As cRegla In pAux.pListaReglas
@@ -143,7 +138,6 @@ Partial Public Class WFReglasForm
             Dim bTonoDePar As Boolean = False
             Dim lIDProceso As String = String.Empty
             Dim lIDFase As String = String.Empty
-            Dim lIDBifurcacion As String = String.Empty
             Dim i As Integer = 0
 
             For Each lRg_AG As cReglasMotor.cReglaParaAgrupacion In lListaOrdenada
