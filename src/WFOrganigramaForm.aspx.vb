@@ -208,7 +208,7 @@ Partial Public Class WFOrganigramaForm
                     Nodes.Add(vNode)
 
                     ' With NivelLimite 2, areas of Nivel 0 and 1 start expanded and deeper ones
-                    ' collapsed. The check at 501 may still expand the branch that leads to the
+                    ' collapsed. The check below may still expand the branch that leads to the
                     ' user's own area.
                     If .Nivel <= NivelLimite - 1 Then vNode.Expand() Else vNode.Collapse()
 
