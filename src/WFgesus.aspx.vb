@@ -257,8 +257,6 @@ Public Class WFgesus
         ReDim parametros(0 To list.Length - 1)
         ReDim nombres(0 To list.Length - 1)
 
-        Dim p1 As String = String.Empty
-        Dim p2 As String = String.Empty
         For i As Integer = 0 To list.Length - 1
             Dim cadena As String = list(i)
             Dim aux As String() = cadena.Split("="c)
