@@ -179,7 +179,7 @@ Partial Public Class WFEstructuraForm
 
 			Dim selnn As cMemoriaNodoRepositorio = Me.NodoForzadoXParametros
 			If selnn Is Nothing Then
-				selnn = Me.pAux.pFalsoArbol.SelectedtedNode
+				selnn = Me.pAux.pFalsoArbol.SelectedNode
 				leerdefault = selnn Is Nothing
 			End If
 			If selnn Is Nothing Then selnn = Me.pAux.pFalsoArbol.GetDefaultnode()
@@ -446,7 +446,7 @@ Partial Public Class WFEstructuraForm
 		_Apunte.cUtilCaracteresEspeciales.Grupo_Icono_Idioma(cCom, vTitOriginalConCaraterEspecial, vTooltip, iconoEditar)
 
 
-		Dim SelectedNode As cMemoriaNodoRepositorio = Me.pAux.pFalsoArbol.SelectedtedNode
+		Dim SelectedNode As cMemoriaNodoRepositorio = Me.pAux.pFalsoArbol.SelectedNode
 		If SelectedNode IsNot Nothing Then
 			Me.BarraPrincipal.MigasDePan = SelectedNode.NodosParaMigasDePan()
 		End If
@@ -921,7 +921,7 @@ Partial Public Class WFEstructuraForm
 		Try
 			Dim clave As String = HiddenSelected.Value
 
-			Dim oldselectedtnode As cMemoriaNodoRepositorio = Me.pAux.pFalsoArbol.SelectedtedNode
+			Dim oldselectedtnode As cMemoriaNodoRepositorio = Me.pAux.pFalsoArbol.SelectedNode
 
 			Dim selectedrepnodo As cMemoriaNodoRepositorio = Me.pAux.pFalsoArbol.BuscarNodo(clave)
 
@@ -939,7 +939,7 @@ Partial Public Class WFEstructuraForm
 				End If
 				snulo = False
 				Cargarformulario(selectedrepnodo)
-				selectedrepnodo.Selectedted_ = True
+				selectedrepnodo.Selected_ = True
 
 				Me.pAux.pSelNode = selectedrepnodo.MiRepositorioNodo
 

@@ -186,7 +186,7 @@ Partial Public Class WFReglasForm
                     Dim trFase As New HtmlTableRow
                     trFase.Attributes("class") = " PWTableRowAgrupado "
 
-                    Dim strFase As String = MiCom.GetWord(lRg_AG.FaseNB) & IIf(String.IsNullOrEmpty(lRg_AG.BifurcacnioNB), "", ": " & MiCom.GetWord(lRg_AG.BifurcacnioNB))
+                    Dim strFase As String = MiCom.GetWord(lRg_AG.FaseNB) & IIf(String.IsNullOrEmpty(lRg_AG.BifurcacionNB), "", ": " & MiCom.GetWord(lRg_AG.BifurcacionNB))
                     Dim td0 As HtmlTableCell = cUtilMisc.NewHtmlCell(IIf(String.IsNullOrEmpty(strFase), MiCom.GetWord("¬Sin Aplicaciones"), strFase), "", " PWTableCell ", "td")
                     td0.ColSpan = WFReglasForm_ThReglas.Controls.Count
                     td0.Attributes("class") = " PWTableCellAgrupada  PWTableCellAgrupada2"

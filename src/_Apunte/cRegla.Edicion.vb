@@ -432,7 +432,7 @@ Namespace _Apunte
             Public IDFase As String = String.Empty
             Public IDRespuesta As String = String.Empty
             Public FaseNB As String = String.Empty
-            Public BifurcacnioNB As String = String.Empty
+            Public BifurcacionNB As String = String.Empty
             Public IdRegla As String = String.Empty
         End Class
 
@@ -451,7 +451,7 @@ Namespace _Apunte
             Dim Lista As New ArrayList
             For Each Fila As DataRow In Com.BaseDatos.Tabla("SELECT r.ID, r.IdCatalogProceso, f.Id AS IdFase, a.IdRespuesta, f.Nombre AS Fase, b.Texto FROM REGLA r LEFT JOIN REGLA_APLICACION a ON a.IdRegla = r.ID LEFT JOIN CatalogBifurcacion b ON b.Id = a.IdRespuesta LEFT JOIN CatalogFase f ON f.Id = b.CatalogFaseId ORDER BY r.IdCatalogProceso, f.Orden, f.Id, b.Orden, a.IdRespuesta, r.Orden, r.ID").Rows
                 Lista.Add(New cReglaParaAgrupacion With {.IdRegla = CStr(Fila("ID")), .IDProceso = Fila("IdCatalogProceso") & "", .IDFase = Fila("IdFase") & "", .IDRespuesta = Fila("IdRespuesta") & "",
-                                                         .FaseNB = Fila("Fase") & "", .BifurcacnioNB = Fila("Texto") & ""})
+                                                         .FaseNB = Fila("Fase") & "", .BifurcacionNB = Fila("Texto") & ""})
             Next
             Return Lista
         End Function

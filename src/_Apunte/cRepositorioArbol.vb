@@ -90,7 +90,7 @@ Namespace _Apunte
         End Function
 
         ''' <summary>Whether the node is the selected one; selecting it unselects the rest of the tree.</summary>
-        Public Property Selectedted_ As Boolean
+        Public Property Selected_ As Boolean
             Get
                 Return pSeleccionado
             End Get
@@ -104,7 +104,7 @@ Namespace _Apunte
             End Set
         End Property
 
-        Public ReadOnly Property SelectedtedNode As cMemoriaNodoRepositorio
+        Public ReadOnly Property SelectedNode As cMemoriaNodoRepositorio
             Get
                 Return Todos().FirstOrDefault(Function(N) N.pSeleccionado)
             End Get
@@ -173,12 +173,12 @@ Namespace _Apunte
                                    ByVal Forzar As Boolean, ByVal ElementoForzado As String, ByVal ValorForzado As String, ByVal Reservado3 As Boolean)
             If Padre Is Nothing Then Padre = Memoria
             ' A level below NivelExpandir starts closed, but the way to the selected node stays open.
-            pHtml.Append("<ul class='PWArbolRepositorio'" & If(Nivel > NivelExpandir AndAlso Padre.SelectedtedNode Is Nothing, " style='display:none'", String.Empty) & ">")
+            pHtml.Append("<ul class='PWArbolRepositorio'" & If(Nivel > NivelExpandir AndAlso Padre.SelectedNode Is Nothing, " style='display:none'", String.Empty) & ">")
             For Each Nodo As cRespositorioNodo In Datos
                 Nodo.NodoPadre = Padre.MiRepositorioNodo
                 Dim M As cMemoriaNodoRepositorio = Padre.Hijo(Nodo)
                 Dim Abrir As String = If(Elemento.Hijos.Count > 0, "<span class='PWArbolAbrir' onclick=""$(this).siblings('ul').toggle();"">&#9656;</span> ", String.Empty)
-                pHtml.Append("<li>" & Abrir & "<a href='#' class='" & If(M.Selectedted_, "PWArbolSeleccionado", String.Empty) & "' onclick=""RepositorioForm_SeleccionarNodo('" & HttpUtility.JavaScriptStringEncode(M.Clave) & "'); return false;"">" &
+                pHtml.Append("<li>" & Abrir & "<a href='#' class='" & If(M.Selected_, "PWArbolSeleccionado", String.Empty) & "' onclick=""RepositorioForm_SeleccionarNodo('" & HttpUtility.JavaScriptStringEncode(M.Clave) & "'); return false;"">" &
                              HttpUtility.HtmlEncode(pCom.GetWord(Nodo.Texto, Nothing)) & "</a>")
                 Dim Ids As String = M.Get_ListaIDsDeLosNodosPadre(True)
                 For Each Hijo As cRepositorioElemento In Elemento.Hijos
