@@ -287,7 +287,7 @@ Partial Public Class WFProceso
                     Else
                         'El usuario ha seleccionado rol a traves de "seleccion de empleados"
 
-                        RolSeleccionado.AddContrato(DirectCast(pAux.pEmpleado_RolSelecionable, cEmpleadoBase).IDContrato, 1, Nothing)
+                        RolSeleccionado.AddContrato(pAux.pEmpleado_RolSelecionable.IDContrato, 1, Nothing)
 
                     End If
                 End If

@@ -56,7 +56,7 @@ Partial Public Class WFProceso
             ' The script only runs if the replies container is visible on the client. Both values
             ' pass through Str2JavascriptParametro with a single quote, so each arrives as a
             ' quoted JavaScript string argument.
-            Dim ScriptStrRPaux As String = "if ($('#" & DivVistaProcResp_controles.ID & "').is(':Visible')) {" & "AsncRespuestas(" & cUtilCadena.Str2JavascriptParametro(DirectCast(pAux, cAuxPage_).vSesionName, "'") & "," & cUtilCadena.Str2JavascriptParametro(WUCResponderActividad.Respuesta, "'") & ");}"
+            Dim ScriptStrRPaux As String = "if ($('#" & DivVistaProcResp_controles.ID & "').is(':Visible')) {" & "AsncRespuestas(" & cUtilCadena.Str2JavascriptParametro(pAux.vSesionName, "'") & "," & cUtilCadena.Str2JavascriptParametro(WUCResponderActividad.Respuesta, "'") & ");}"
             DivVistaProcResp_respuestas.Controls.Add(cUtilMisc.fAux_Script(ScriptStrRPaux))
         End If
 

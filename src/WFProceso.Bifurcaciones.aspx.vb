@@ -115,8 +115,8 @@ Partial Public Class WFProceso
                 Return False
             Else
                 ' The activity is editable only by a super administrator or by its creator,
-                ' compared by DNI. DirectCast throws if the creator is not a cEmpleadoBase.
-                Return Not (DirectCast(pAux.pAgenda.Creador, _Apunte.cEmpleadoBase).DNI = cCom.MiDNI)
+                ' compared by DNI.
+                Return Not (pAux.pAgenda.Creador.DNI = cCom.MiDNI)
             End If
         End Get
     End Property
@@ -244,7 +244,7 @@ Partial Public Class WFProceso
 
 
                 If Not Fase.Formulario Is Nothing Then
-                    AuxFormularioMostrado = DirectCast(Fase.Formulario, _Apunte.cCatalogFormulario).Nombre
+                    AuxFormularioMostrado = Fase.Formulario.Nombre
                 End If
                 AuxFormularioMostradoXDefecto = AuxFormularioMostrado
 

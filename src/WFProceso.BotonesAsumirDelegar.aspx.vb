@@ -134,7 +134,7 @@ Partial Public Class WFProceso
         B.Msjconfirm = "¬¿Desea asumir el control de la fase?"
         ' The session name is escaped as a JavaScript parameter before it goes into the onclick
         ' script.
-        Dim sAccionJS = "AsumirActividad(" & cUtilCadena.Str2JavascriptParametro(CType(Me.pAux, cAuxPage_).vSesionName) & ");"
+        Dim sAccionJS = "AsumirActividad(" & cUtilCadena.Str2JavascriptParametro(Me.pAux.vSesionName) & ");"
 
         If Bifurcaciones_Left Then
             Dim c As New System.Web.UI.HtmlControls.HtmlGenericControl("span")
@@ -181,7 +181,7 @@ Partial Public Class WFProceso
     Public Sub ConstruirBotonAsumir(ByVal B As cCatalogProcesoBoton)
         If pComprobarSiConstruirBotonDeAsumir(B) = False Then Exit Sub
         B.Msjconfirm = "¬¿Desea asumir el control de la fase?"
-        Dim sAccionJS = "AsumirActividad(" & cUtilCadena.Str2JavascriptParametro(CType(Me.pAux, cAuxPage_).vSesionName) & ");"
+        Dim sAccionJS = "AsumirActividad(" & cUtilCadena.Str2JavascriptParametro(Me.pAux.vSesionName) & ");"
         Dim c As New System.Web.UI.HtmlControls.HtmlGenericControl("span")
         Dim BotonAsumir As New HtmlInputButton
 
@@ -381,7 +381,7 @@ Partial Public Class WFProceso
         ' The two flags are written into the script as JavaScript booleans, as the strings "true"
         ' and "false".
         BotonSalir.Attributes("onclick") =
-            "javascript:WFProceso_close(" & cUtilCadena.Str2JavascriptParametro(CType(Me.pAux, cAuxPage_).vSesionName, "'") & "," & IIf(pAbiertoEnNuevaVentana, "true", "false") & "," & IIf(AbiertoDesdeToken, "true", "false") & ")"
+            "javascript:WFProceso_close(" & cUtilCadena.Str2JavascriptParametro(Me.pAux.vSesionName, "'") & "," & IIf(pAbiertoEnNuevaVentana, "true", "false") & "," & IIf(AbiertoDesdeToken, "true", "false") & ")"
         Dim tx_confirm = cCom.GetWord("¬Si cierra sin grabar los cambios se perderán", Nothing)
 
         ' The click on the wrapper span goes through the unsaved-changes check tied to

@@ -137,7 +137,7 @@ Partial Public Class WFProceso
             Me.MdlActMdContent.InnerHtml = strScript.ToString
             strScript.Clear()
             '
-            Dim vSesionName As String = CType(Me.pAux, cAuxPage_).vSesionName
+            Dim vSesionName As String = Me.pAux.vSesionName
             '
             'cambio los textos de los ids para tener el Jquery mas limpio
             Dim Aux_ScriptFunctionLlamadaRepond As String

@@ -212,7 +212,7 @@ Partial Class WFProceso
 
         ' The accept script receives the page's session name and whether the page is open in a
         ' separate window.
-        DivCanceOK.Attributes("onclick") = "NuevaActividadSiguiente(" & cUtilCadena.Str2JavascriptParametro(CType(Me.pAux, cAuxPage_).vSesionName) & "," & IIf(Me.pAbiertoEnNuevaVentana, "true", "false") & ");"
+        DivCanceOK.Attributes("onclick") = "NuevaActividadSiguiente(" & cUtilCadena.Str2JavascriptParametro(Me.pAux.vSesionName) & "," & IIf(Me.pAbiertoEnNuevaVentana, "true", "false") & ");"
         DivCanceOK.InnerText = cCom.GetWord("¬Aceptar")
 
         Dim DivCancel As New HtmlControls.HtmlGenericControl("span")
@@ -365,10 +365,10 @@ Partial Class WFProceso
 
                 ' A new form definition is created on the first request, or when none is stored.
                 ' Postbacks reuse the stored one.
-                If Not IsPostBack Or CType(pAux, cAuxPage_).Formulario Is Nothing Then
-                    CType(pAux, cAuxPage_).Formulario = New _Apunte.cCatalogFormularioDePalo(cCom)
+                If Not IsPostBack Or pAux.Formulario Is Nothing Then
+                    pAux.Formulario = New _Apunte.cCatalogFormularioDePalo(cCom)
                 End If
-                Return cUtilForm.CrearControlFormulario_(CType(pAux, cAuxPage_).Formulario, Me.HiddenDIV_FormularioOculto, Me, False, "DIVControlFormulario", Me.INFO_Tocado)
+                Return cUtilForm.CrearControlFormulario_(pAux.Formulario, Me.HiddenDIV_FormularioOculto, Me, False, "DIVControlFormulario", Me.INFO_Tocado)
             End If
         End Get
     End Property
@@ -390,7 +390,7 @@ Partial Class WFProceso
     ''' </summary>
     Protected Sub Page_SaveStateComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SaveStateComplete
 
-        Me.HiddenCurrentValueFormXPage.Value = CType(Me.pAux, cAuxPage_).vSesionName
+        Me.HiddenCurrentValueFormXPage.Value = Me.pAux.vSesionName
 
         Dim tmpModoRenderizacion As cCatalogFormulario.eModoRenderizacion = cCatalogFormulario.eModoRenderizacion.Dialogo
         If Me.pControlFormulario Is Nothing Then
@@ -547,7 +547,7 @@ Partial Class WFProceso
         Dim Control As System.Web.UI.Control
         ' Select controls hidden while a modal layer was shown are set back to inline. Only
         ' HtmlSelect and DropDownList are restored, and IDs that are not found are skipped.
-        For Each ControlID As String In CType(Me.pAux, cAuxPage_).pControlesOcultosParaVisualizarCapaModal
+        For Each ControlID As String In Me.pAux.pControlesOcultosParaVisualizarCapaModal
             Control = Me.Page.Form.FindControl(ControlID)
             If Control Is Nothing Then Continue For
             If TypeOf Control Is HtmlSelect Then
@@ -561,7 +561,7 @@ Partial Class WFProceso
 
         ' The list is emptied so that the same controls are not processed again on the next
         ' collapse.
-        CType(Me.pAux, cAuxPage_).pControlesOcultosParaVisualizarCapaModal.Clear()
+        Me.pAux.pControlesOcultosParaVisualizarCapaModal.Clear()
 
     End Sub
 End Class

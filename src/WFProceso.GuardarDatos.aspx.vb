@@ -45,7 +45,7 @@ Partial Class WFProceso
             Dim idpopup As String = String.Empty
             Dim FormPrincipal As String = String.Empty
             If Fase.Formulario IsNot Nothing Then
-                FormPrincipal = DirectCast(Fase.Formulario, cCatalogFormulario).Nombre
+                FormPrincipal = Fase.Formulario.Nombre
 
 
             End If
@@ -320,13 +320,13 @@ Partial Class WFProceso
                         End If
 
 
-                        Call _Apunte.cAuditoria.LogAudit_Proceso_(Me.cCom, Me.Proceso, _Apunte.cAuditoria.eAuditoriaAccion.ERROR_AL_GUARDAR_FORMULARIO, CType(Nothing, cCatalogProcesoRespuesta), CType(Me.pAux, cAuxPage_).Formulario, Nothing, strMSGRET)
+                        Call _Apunte.cAuditoria.LogAudit_Proceso_(Me.cCom, Me.Proceso, _Apunte.cAuditoria.eAuditoriaAccion.ERROR_AL_GUARDAR_FORMULARIO, Nothing, Me.pAux.Formulario, Nothing, strMSGRET)
                         cUtilMisc.LogErrorYAlert(Me, strMSGRET, cCom, cCom.GetWord("¬Guardar Datos"), Me, "MyBody")
 
                         If TMP_Era_Nuevo Then Me.pAux.pAgenda.LimpiarIds()
                         Return False
                     End If
-                    Call _Apunte.cAuditoria.LogAudit_Proceso_(Me.cCom, Me.Proceso, _Apunte.cAuditoria.eAuditoriaAccion.OK_AL_GUARDAR_FORMULARIO, CType(Nothing, cCatalogProcesoRespuesta), CType(Me.pAux, cAuxPage_).Formulario, Nothing, Nothing)
+                    Call _Apunte.cAuditoria.LogAudit_Proceso_(Me.cCom, Me.Proceso, _Apunte.cAuditoria.eAuditoriaAccion.OK_AL_GUARDAR_FORMULARIO, Nothing, Me.pAux.Formulario, Nothing, Nothing)
 
                     ' SaveForm_ succeeded but returned a message while a branch was chosen, which
                     ' means validation failed. The branch is cancelled, exit is suppressed, and
@@ -356,7 +356,7 @@ Partial Class WFProceso
                                 End If
                                 EsTransaccionCerrada = False
                             End If
-                            _Apunte.cAuditoria.LogAudit_Proceso_(Me.cCom, Me.Proceso, _Apunte.cAuditoria.eAuditoriaAccion.ERROR_AL_GUARDAR_FORMULARIO, CType(Nothing, cCatalogProcesoRespuesta), CType(Me.pAux, cAuxPage_).Formulario, Nothing, strMSGRET)
+                            _Apunte.cAuditoria.LogAudit_Proceso_(Me.cCom, Me.Proceso, _Apunte.cAuditoria.eAuditoriaAccion.ERROR_AL_GUARDAR_FORMULARIO, Nothing, Me.pAux.Formulario, Nothing, strMSGRET)
 
                             If TMP_Era_Nuevo Then Me.pAux.pAgenda.LimpiarIds()
                             If Not pAvanzandoFaseDesdeFormularioModal Then
@@ -558,7 +558,7 @@ Partial Class WFProceso
 
                     ' A result that sets Continuar to False stops the results after it. Its
                     ' message and redirect are still used.
-                    If CType(EJR, cEjecutorDeFuncionesResultado).Continuar = False Then Exit For
+                    If EJR.Continuar = False Then Exit For
                 Next
 
                 ' CerrarTransaccionEnResultados commits here, after every result has run. This

@@ -39,7 +39,7 @@ Partial Public Class WFProceso
         End If
         ' The session name and reply are quoted as single-quoted JavaScript literals before being
         ' embedded in the call.
-        ConstruirSeccionBase(B, CONSTabButtonRespuestas, "javascript:Visualizacion_Actividad(this); AsncRespuestas(" + cUtilCadena.Str2JavascriptParametro(CType(pAux, cAuxPage_).vSesionName, "'") + "," + cUtilCadena.Str2JavascriptParametro(Me.WUCResponderActividad.Respuesta, "'") + ")", IIf(cCom.EsVisible("AGENDA_CONTADOR_RESPUESTAS"), pAux.ContadorDeRespuestas, 0), _
+        ConstruirSeccionBase(B, CONSTabButtonRespuestas, "javascript:Visualizacion_Actividad(this); AsncRespuestas(" + cUtilCadena.Str2JavascriptParametro(pAux.vSesionName, "'") + "," + cUtilCadena.Str2JavascriptParametro(Me.WUCResponderActividad.Respuesta, "'") + ")", IIf(cCom.EsVisible("AGENDA_CONTADOR_RESPUESTAS"), pAux.ContadorDeRespuestas, 0), _
             IIf(cCom.EsVisible("AGENDA_CONTADOR_RESPUESTAS"), pAux.ContadorDeRespuestasSinLeer, 0), ControlPadre, POPUPVisualización)
     End Sub
     ''' <summary>
@@ -284,7 +284,7 @@ Partial Public Class WFProceso
             ' With several next entries, each one goes into the TabMenuButtonSiguienteDD dropdown,
             ' and the button only opens that menu.
             For Each Item In Siguientes
-                cAuxProceso.Agenda_AddSiguienteS(cCom, Item, CType(Me.TabMenuButtonSiguienteDD, Web.UI.HtmlControls.HtmlControl), pAbiertoEnNuevaVentana, AbrirNuevaVentanaAbrirSiguientes)
+                cAuxProceso.Agenda_AddSiguienteS(cCom, Item, Me.TabMenuButtonSiguienteDD, pAbiertoEnNuevaVentana, AbrirNuevaVentanaAbrirSiguientes)
             Next
             If BotonSeccion = cCatalogProcesoBoton.eBotonSeccion.BotonBarraSecundaria Then
                 POPUPVisualización.Attributes("onclick") = "javascript:MostrarMenu(this,'TabMenuButtonSiguiente',event); return false;"
