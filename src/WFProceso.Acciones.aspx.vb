@@ -104,7 +104,7 @@ Partial Public Class WFProceso
 
             ' If the id cannot be loaded, no action runs and True is still returned. Only an
             ' exception returns False, with its text in Mensaje.
-            If Bifurcacion.Load(IdBifurcacionSeleccionada) = True Then
+            If Bifurcacion.Load(IdBifurcacionSeleccionada) Then
                 'Ejecutamos la accion de la bifurcacion seleccionada por el usuario
 
                 Me.Proceso.EjecutarAccion(Bifurcacion, ResultadosAccion, Mensaje)
@@ -443,7 +443,7 @@ Partial Public Class WFProceso
     Public Function ValidarFormulario(ByRef Mensaje As String) As Boolean
         Try
 
-            If (pControlFormulario Is Nothing = False) Then
+            If pControlFormulario IsNot Nothing Then
                 pControlFormulario.ValidarFormulario(Mensaje, False, False)
             End If
 
@@ -607,7 +607,7 @@ Partial Public Class WFProceso
 
         ' Only this activity's "WFProceso" entry is removed, not the whole session, because other
         ' windows may still be using theirs.
-        If (pParamIdAgenda Is Nothing) = False And pParamIdAgenda <> "" Then
+        If pParamIdAgenda IsNot Nothing And pParamIdAgenda <> "" Then
             'Se ha tomado como variable de seleccion parametro de la URL
 
             'No grabaremos nada en las variables de sesS. Como no podemos limpiar la session tendremos que anotar la llamada y meterla
@@ -637,8 +637,8 @@ Partial Public Class WFProceso
             Dim GuardarDatosExito As Boolean = Me.GuardarDatos(True, True, GuardarDatosConErrores, IndicadorRedirect)
             'El boton aceptar siempre fuerza el guardar
 
-            If GuardarDatosExito = True And GuardarDatosConErrores = False Then
-                If pAbiertoEnNuevaVentana = True Then
+            If GuardarDatosExito And Not GuardarDatosConErrores Then
+                If pAbiertoEnNuevaVentana Then
                     Me.PAux_SalirYCerrarLaPagina()
                 Else
                     ' If GuardarDatos already redirected, a second redirect is skipped.
@@ -714,12 +714,12 @@ Partial Public Class WFProceso
                 Dim IndicadorRedirect As Boolean = False
                 Dim GuardarDatosExito As Boolean = Me.GuardarDatos(True, True, GuardarDatosConErrores, IndicadorRedirect)
 
-                If GuardarDatosExito = True And GuardarDatosConErrores = False Then
+                If GuardarDatosExito And Not GuardarDatosConErrores Then
                     ' The exit flag is cleared only on a clean save, so a failed save keeps the
                     ' exit pending for the next click.
                     pAux.AuxGuardarYSalir = False
 
-                    If pAbiertoEnNuevaVentana = True Then
+                    If pAbiertoEnNuevaVentana Then
                         Me.PAux_SalirYCerrarLaPagina()
                     Else
                         If IndicadorRedirect = False Then
@@ -787,7 +787,7 @@ Partial Public Class WFProceso
 
         ' Other participants are marked as not having seen the activity, and the update date is
         ' refreshed, only when the answer was added.
-        If pAux.pAgenda.AddRespuesta(WUCResponderActividad.Respuesta) = True Then
+        If pAux.pAgenda.AddRespuesta(WUCResponderActividad.Respuesta) Then
             Me.pAux.pAgenda.CambiarANoVistoRestoDeParticipantes(True, False)
 
             pAuxActualizar_FechaDeActualizacion()

@@ -109,7 +109,7 @@ Partial Public Class WFProceso
         If p_Hay_Controles_Visibles_En_La_Barra_De_Bifurcaciones = False Then enabledbydefault = False
         ' The pin can show as fixed only if the user preference asks for it and the top bar
         ' already holds a visible control.
-        If enabledbydefault = True Then
+        If enabledbydefault Then
             PWProceso_chincheta.Attributes("class") = " PWBifurcaciones_Chincheta fijo "
             PWProceso_chincheta.Style("background-image") = "url(" & cAppIco.UrlIcoXNombre("cabecera_chincheta_fijo.png", cCom) & ")"
         Else

@@ -72,7 +72,7 @@ Partial Public Class WFProceso
         End Select
         '
         'Contenedor AJAX
-        If (Not cCom.Habilitado("CONFIG_AGENDA_GUARDAR_RESPUESTAS_AL_INCORPORAR") = True) Or (Me.EsNuevo = True) Then
+        If Not cCom.Habilitado("CONFIG_AGENDA_GUARDAR_RESPUESTAS_AL_INCORPORAR") Or Me.EsNuevo Then
             ' The hidden field is created on first need and reused. The FindControl check keeps it
             ' from being added twice when several reply buttons are built in one request.
             If Me.WUCResponderajx Is Nothing Then
@@ -150,7 +150,7 @@ Partial Public Class WFProceso
             ' synchronous, the tinymce.remove that follows runs only after the reply has been
             ' handled. The early return in the hidden-field branch skips that removal.
             Aux_ScriptFunctionLlamadaRepond = "  " & vbCrLf & _
-                IIf(HTML = True, " if(tinymce) { if(tinyMCE.get('WUCResponder_respuesta')) { $('#WUCResponder_respuesta').val(tinyMCE.get('WUCResponder_respuesta').getContent());}}" _
+                IIf(HTML, " if(tinymce) { if(tinyMCE.get('WUCResponder_respuesta')) { $('#WUCResponder_respuesta').val(tinyMCE.get('WUCResponder_respuesta').getContent());}}" _
                 , String.Empty) & vbCrLf & _
                 " if($('#WUCResponderajx').length>0){$('#MdlActMd').modal('hide'); AsncRespuestas(" & cUtilCadena.Str2JavascriptParametro(vSesionName, "'") & ",$('#WUCResponder_respuesta').val(),[SUSTITUIRXT],[SUSTITUIRXC]); return;} " & vbCrLf & _
                 " $.ajax({type:'POST',url:cUtilUrlPathName+'/ws/ajxtool.asmx/agendaRespuestaResponder',contentType:'application/json; charset=utf-8',dataType:'json'," & _
@@ -162,7 +162,7 @@ Partial Public Class WFProceso
                 " } , " & vbCrLf & _
                 " error:function(xhr){TrataError('AJ007',xhr);}," & vbCrLf & _
                 " timeout:10000,async:false});" & vbCrLf & _
-                IIf(HTML = True, "if(tinymce) { tinymce.remove('#WUCResponder_respuesta');} ", String.Empty) & vbCrLf
+                IIf(HTML, "if(tinymce) { tinymce.remove('#WUCResponder_respuesta');} ", String.Empty) & vbCrLf
 
             ' On load the textarea is refilled from the hidden field, so text kept there is shown
             ' again after a postback.
@@ -174,7 +174,7 @@ Partial Public Class WFProceso
             strScript.AppendLine("$('#WUControlresponder_R').click(function(){" & Aux_ScriptFunctionLlamadaRepond.Replace("[SUSTITUIRXT]", "true").Replace("[SUSTITUIRXC]", "true") & "}); ")
             '
             strScript.AppendLine("$('#WUControlresponder_cln').click(function(){ " & _
-                                                                    IIf(HTML = True, " if(tinymce) { if(tinyMCE.get('WUCResponder_respuesta')) { tinyMCE.get('WUCResponder_respuesta').setContent(''); }}", String.Empty) & vbCrLf & _
+                                                                    IIf(HTML, " if(tinymce) { if(tinyMCE.get('WUCResponder_respuesta')) { tinyMCE.get('WUCResponder_respuesta').setContent(''); }}", String.Empty) & vbCrLf & _
                                                                         " $('#WUCResponder_respuesta').val('');" & vbCrLf & _
                                                                         " if($('#WUCResponderajx').length>0){$('#WUCResponderajx').val('');}" & vbCrLf & _
                                                                         " }); ")

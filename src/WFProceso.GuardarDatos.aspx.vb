@@ -347,7 +347,7 @@ Partial Class WFProceso
                         'y los campos obligatorios resaltados en la nenu fase del proceso.
 
 
-                        If Me.cCom.Habilitado("CONFIG_FORM_MARCARERRORES") And RefrescarPaginaDespuesDeGuardar = True Then
+                        If Me.cCom.Habilitado("CONFIG_FORM_MARCARERRORES") And RefrescarPaginaDespuesDeGuardar Then
                             If ConTransacciones Then
                                 If ValidacionCorrecta Then
                                     cBD.CommitTransaction()
@@ -446,7 +446,7 @@ Partial Class WFProceso
                                 pAux.pAgenda.Delete("")
                                 pAux.pAgenda.LimpiarIds()
                             End If
-                            If PuedeSeleccionarBifurcacion = True Then
+                            If PuedeSeleccionarBifurcacion Then
                                 'Refrescar la pagina para forzar los datos.
                                 Call Me.Refrescar(strMSGRET)
                             End If
@@ -455,7 +455,7 @@ Partial Class WFProceso
 
                             ' The branch asks to leave the page after advancing, without
                             ' refreshing the page that opened it.
-                            If Me.pAuxBifSel.SalirEnAvanceFase = True Then
+                            If Me.pAuxBifSel.SalirEnAvanceFase Then
                                 SalirDespuesDeGrabar = True
                                 RefrescarTrasSalir = False
                             End If
@@ -484,8 +484,8 @@ Partial Class WFProceso
                     ' The roles collection is keyed by contract id as a string. A match means the
                     ' current user also handles the phase now in effect.
                     Dim col As Collection = Me.Proceso.CatalogFase.GetRolesDeLaFase
-                    If col Is Nothing = False Then
-                        If col.Contains(CStr(cCom.MiContratoId)) = True Then
+                    If col IsNot Nothing Then
+                        If col.Contains(CStr(cCom.MiContratoId)) Then
                             EsProcesoTrasAvanzar = True
                         End If
                     End If
@@ -494,7 +494,7 @@ Partial Class WFProceso
                     End If
 
 
-                    If pAuxBifSel Is Nothing = False Then
+                    If pAuxBifSel IsNot Nothing Then
                         If cUtilCadena.IsNull(pAuxBifSel.MsjOK) = False Then
                             ' The branch's own success message replaces the generic one.
                             sMsj = cCom.GetWord(pAuxBifSel.MsjOK)
@@ -605,7 +605,7 @@ Partial Class WFProceso
 
             ' In a new window, leaving is done by the body onload script. The refresh flag
             ' survives only when the user is a recipient of the new phase.
-            If pAbiertoEnNuevaVentana = True Then
+            If pAbiertoEnNuevaVentana Then
                 If RefrescarTrasSalir Then
                     RefrescarTrasSalir = IIf(EsProcesoTrasAvanzar, True, False)
                 End If
