@@ -110,7 +110,7 @@ Partial Public Class WFProceso
             CargarComboCreador()
 
             If EsProceso Then
-                Dim p As cProceso = pAux.pAgenda.NuevoProceso(TipoProceso)
+                pAux.pAgenda.NuevoProceso(TipoProceso)
                 CargarProcesoNuevo()
             Else
                 Agenda2Web()

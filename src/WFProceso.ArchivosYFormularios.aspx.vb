@@ -185,7 +185,6 @@ Partial Public Class WFProceso
         End Try
     End Sub
     Protected Sub Borrame_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim pfikis As Integer = 0
     End Sub
     Protected Sub RadioButtonAvanzarDesdeFormularioDeFase_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Acts only when the open modal belongs to a branch. The modal closes only if saving

@@ -91,7 +91,6 @@ Partial Public Class WFProceso
                 ' compare against it.
                 Dim xRecargarFormulario As Boolean = pAux.Formulario.Nombre.Trim.ToLower <> pAux.UltimoFormuladoMostrado.Trim.ToLower
 
-                Dim xTextoDefecto As String = ""
 
                 pAux.UltimoFormuladoMostrado = pAux.Formulario.Nombre.Trim.ToLower
 
@@ -233,14 +232,12 @@ Partial Public Class WFProceso
 
                 Dim AuxFomulariosModoConsulta As Collection
 
-                Dim AuxIsDynaFView As Boolean
 
                 Dim xAuxFormIsReadOnly As Boolean
 
                 AuxFormularioMostrado = String.Empty
                 AuxFormularioMostradoXDefecto = String.Empty
 
-                AuxIsDynaFView = Fase.EsFormularioDinamico
 
 
                 If Not Fase.Formulario Is Nothing Then

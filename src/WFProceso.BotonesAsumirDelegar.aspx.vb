@@ -13,15 +13,13 @@ Partial Public Class WFProceso
         Get
             ' The setting is read again on every call, and the properties below call this several
             ' times for each button.
-            Dim c As cSysConfiguracionWeb.PosicionBifurcaciones.ePosicionBifurcaciones = cSysConfiguracionWeb.PosicionBifurcaciones.Str2ePosicionBifurcaciones(cCom.Get_ConfigValue2("CONFIG_PROCESO_BIFIRCACIONES_POSICION"))
-            Return c
+            Return cSysConfiguracionWeb.PosicionBifurcaciones.Str2ePosicionBifurcaciones(cCom.Get_ConfigValue2("CONFIG_PROCESO_BIFIRCACIONES_POSICION"))
         End Get
     End Property
 
     Public ReadOnly Property PosicionAcciones As cSysConfiguracionWeb.PosicionAcciones.PosicionAcciones
         Get
-            Dim c As cSysConfiguracionWeb.PosicionAcciones.PosicionAcciones = cSysConfiguracionWeb.PosicionAcciones.Str2ePosicionAcciones(cCom.Get_ConfigValue2("CONFIG_PROCESO_ACCIONES_POSICION"))
-            Return c
+            Return cSysConfiguracionWeb.PosicionAcciones.Str2ePosicionAcciones(cCom.Get_ConfigValue2("CONFIG_PROCESO_ACCIONES_POSICION"))
         End Get
     End Property
 

@@ -206,7 +206,6 @@ Partial Public Class WFProceso
                 vCatalogProcesoBotones = Agenda.ProcesoBotones
             End If
 
-            Dim kk As Integer = 0
             ' The result is kept on pAux, keyed by button section. Sections are built before
             ' controls, and only the sections present are built.
             pAux.SListBotones = vCatalogProcesoBotones.Get_SeccionesDeBotones()
@@ -302,7 +301,6 @@ Partial Public Class WFProceso
             If SeccionAcciones Is Nothing Then Exit Sub
 
             Dim vCabControl As HtmlControls.HtmlGenericControl
-            Dim vHayBotonAdicional As Boolean = False
 
             vCabControl = Nothing
 
@@ -376,7 +374,6 @@ Partial Public Class WFProceso
 
             ' Exceptions here are logged and alerted. Buttons added before the failure stay on the
             ' page.
-            Dim vDad As Integer = 0
             cUtilMisc.LogExcepcionYAlert(Me, ex, cCom, "CargarBotonesDinamicos2014_Acciones_EnBifurcaciones", Me, Me.MyBody.ID)
 
         End Try

@@ -383,9 +383,7 @@ Partial Public Class WFProceso
                 End Select
         End Select
         '
-        Dim Aux_Literal As String
         '
-        Aux_Literal = String.Empty
         ' The button only forwards the click to a file input. IE9 or lower uses the FileUpload
         ' control, and newer browsers use the HTML input.
         If cUtilMisc.EsExplorer9_O__Menor(Me) Then

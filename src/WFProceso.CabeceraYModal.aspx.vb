@@ -378,8 +378,6 @@ Partial Class WFProceso
         Dim pos As Integer = URLRelativa.ToLower.IndexOf("wfproceso.aspx")
         If pos > 0 Then
             URLRelativa = "./" & URLRelativa.Substring(pos)
-        Else
-            URLRelativa = URLRelativa
         End If
         Return (URLRelativa)
     End Function
@@ -414,7 +412,6 @@ Partial Class WFProceso
 
             Stack = New cStringStack(Me.Hidden_IndicativoModal.Value)
             While Stack.Peek.Value <> ""
-                Dim NombreControl As String = Stack.Peek.Value
                 Control = Me.Form.FindControl(Stack.Peek.Value)
                 ' This is a second search, used when Form.FindControl does not find the name.
                 If Control Is Nothing Then Control = cUtilMisc.MyFindControl(Me.Form, Stack.Peek.Value)

@@ -182,7 +182,6 @@ Partial Class WFProceso
                 ' every load for the click to be raised.
                 AddHandler Me.ButtonResultadoAniadirParticipante.Click, AddressOf ButtonResultadoAniadirParticipante_Click
 
-                Dim Pidx As String = "PROCESO_" & Me.pAux.pAgenda.IdAgenda & "_INTERCAMBIO"
             End If
 
             ' The list is shown even when adding participants is not allowed.
@@ -365,7 +364,6 @@ Partial Class WFProceso
                 ' trimmed and lower-cased on both sides, so a change only in case or spaces does
                 ' not count.
                 Dim pAuxDeftHaCambiadoElFormulario As Boolean = Me.pAux.Formulario.Nombre.Trim.ToLower <> pAux.UltimoFormuladoMostrado.Trim.ToLower
-                Dim s As String = String.Empty
                 pAux.UltimoFormuladoMostrado = Me.pAux.Formulario.Nombre.Trim.ToLower
                 pAuxCargarFormulario(Me.pAux.Formulario, pAuxDeftReadOnly, pAuxDeftHaCambiadoElFormulario, False)
             Else
@@ -414,10 +412,8 @@ Partial Class WFProceso
         DivDetalle_Formulario.Controls.Add(pControlFormulario)
 
         pControlFormulario.ConstruirControl(FAuxReadOnly, 0, 0, HaCambiadoElFormulario, False)
-        Dim FAuxmpx As Integer = pControlFormulario.Altoform_
-        Dim tx As String = String.Empty
         ' The container is 30 px taller than the form, e.g. Altoform_ 400 gives "430px".
-        DivDetalle_Formulario.Style("height") = tx & (pControlFormulario.Altoform_ + 30) & "px"
+        DivDetalle_Formulario.Style("height") = (pControlFormulario.Altoform_ + 30) & "px"
 
         AniadirInformacion_ProcesoYFase(EsNuevoProceso)
 

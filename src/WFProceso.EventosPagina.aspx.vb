@@ -171,7 +171,6 @@ Partial Public Class WFProceso
         Try
 
             '   Iniciar la pag.:    La Agenda
-            Dim vHi As Date = Date.Now
 
             ' Cleared on every request so that only the message and resize script added in this
             ' response run on load.
@@ -464,8 +463,6 @@ Partial Public Class WFProceso
         cUtilMisc.SalirDeLaPagina(pAux.pb_Com, Me.Session)
 
         '//Eliminar objetos y liberar memoria
-        Dim iGCCollect As Int32
-        iGCCollect = System.GC.MaxGeneration
         ' This is the same object just stored in the session. RecuperarDatosTrasPostback reopens
         ' its database on the next postback.
         pAux.dispose()

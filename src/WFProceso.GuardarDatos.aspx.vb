@@ -42,7 +42,6 @@ Partial Class WFProceso
             If InfoForms Is Nothing Then Return True
             If InfoForms.Count = 0 Then Return True
 
-            Dim idpopup As String = String.Empty
             Dim FormPrincipal As String = String.Empty
             If Fase.Formulario IsNot Nothing Then
                 FormPrincipal = Fase.Formulario.Nombre
@@ -52,20 +51,17 @@ Partial Class WFProceso
             Dim ol As System.Web.UI.HtmlControls.HtmlGenericControl
             ol = New System.Web.UI.HtmlControls.HtmlGenericControl("ul")
             DivToolBar.Controls.Add(ol)
-            Dim botonesagregados As Int32 = 0
             For Each formcon As cInfoFormularioDinamico In InfoForms
 
 
                 Dim F As cCatalogFormulario = formcon.Formulario
                 If F Is Nothing Then Continue For
-                botonesagregados += 1
 
 
                 Dim B As New cCatalogProcesoBoton(cCom)
                 Dim BB As New System.Web.UI.HtmlControls.HtmlInputButton
                 Dim SPANBTN As New System.Web.UI.HtmlControls.HtmlGenericControl("span")
                 Dim TipoBoton As cCatalogProcesoBoton.eBotonSeccion = Me.TipoBotonSeccion(B)
-                Dim NuevaPestaña As String = IIf(formcon.DynaFormSoloLectura, "1", "0")
                 ' Forms not yet loaded are loaded by name, before their title is read. A form that
                 ' fails to load gets no button.
                 If F.EstadoDecarga <= 0 Then
@@ -379,7 +375,6 @@ Partial Class WFProceso
                 End If
 
                 Dim dbgMsgAvance As String = "Avanzando Fase [Agenda=" & pAux.pAgenda.IdAgenda & "][Fase Actual=" & Me.Proceso.CatalogFase.Texto & "(" & Me.Proceso.CatalogFase.ID & ")][ Bifurcacion:" & BIFRET & "]-->"
-                Dim FaseActual As String = Me.Proceso.CatalogFase.ID
                 If HayBifurcacionSeleccionada Then
                     Me.pAuxBifSel = New _Apunte.cCatalogProcesoRespuesta(Me.Proceso.CatalogProceso)
                     If Me.pAuxBifSel.Load(BIFRET) Then
