@@ -16,14 +16,14 @@ Partial Public Class WFProceso
     ''' la barra de la cabecera. La función ConstruirBotonBase() es la parte del componente 
     ''' Boton que no cambia segun se meta en uno u otro sitio.
     ''' </summary>
-    ''' <param name="NobreIcono">Icono por defecto</param>
+    ''' <param name="NombreIcono">Icono por defecto</param>
     ''' <param name="NombreIconoHover">Icono por defecto Hover</param>
     ''' <returns>Si se construyo o no</returns>
     Protected Function ConstruirBotonBase(ByVal B As cCatalogProcesoBoton,
                                           ByRef aBotonVisible As Global.System.Web.UI.HtmlControls.HtmlGenericControl,
                                           ByRef aBotonHd As Global.System.Web.UI.Control,
                                           ByVal IdParaBoton As String,
-                                          ByVal NobreIcono As String,
+                                          ByVal NombreIcono As String,
                                           ByVal NombreIconoHover As String) As Boolean
 
         Dim ElIcono As String, ElIconoHover As String, ElTextoTooltip_Bis_Descripcion As String
@@ -66,13 +66,13 @@ Partial Public Class WFProceso
         ElPos = IIf(pAbiertoEnNuevaVentana, cUtilMisc.TooltipPosition.Right, cUtilMisc.TooltipPosition.Botton)
 
         If cUtilCadena.IsNull(ElIcono) Then
-            If Not cUtilCadena.IsNull(NobreIcono) Then
+            If Not cUtilCadena.IsNull(NombreIcono) Then
                 ' The icon from the title takes precedence. The default icon name is used only
                 ' when the title yields none. The rule is appended, so earlier buttons' rules stay
                 ' in DynamicStyles.
                 DynamicStyles.InnerHtml = DynamicStyles.InnerHtml _
           & "#BarraPrincipal_" & aBotonVisible.ID _
-          & " { background:url('" & cAppIco.UrlIcoXNombre(NobreIcono, Me.cCom) & "') no-repeat scroll center center; } "
+          & " { background:url('" & cAppIco.UrlIcoXNombre(NombreIcono, Me.cCom) & "') no-repeat scroll center center; } "
             End If
         Else
             DynamicStyles.InnerHtml = DynamicStyles.InnerHtml _

@@ -483,7 +483,7 @@ Partial Public Class WFProceso
                          ByRef aBotonVisible As HtmlControls.HtmlGenericControl, _
                          ByRef aBotonHidden As Button, _
                          ByVal IdParaBoton As String, _
-                         Optional ByVal NobreIcono As String = "", _
+                         Optional ByVal NombreIcono As String = "", _
                          Optional ByVal NombreIconoHover As String = "") As Boolean
 
         ' Returns True only on the SinSeccion path when the button is built. The side-panel path
@@ -493,7 +493,7 @@ Partial Public Class WFProceso
 
         Select Case vSeccion
             Case cCatalogProcesoBoton.eBotonSeccion.SinSeccion
-                If ConstruirBotonBase(B, aBotonVisible, aBotonHidden, IdParaBoton, NobreIcono, NombreIconoHover) Then
+                If ConstruirBotonBase(B, aBotonVisible, aBotonHidden, IdParaBoton, NombreIcono, NombreIconoHover) Then
                     ' The registration key is the hidden button's ID as it stands after
                     ' construction. An ID already present keeps its first entry.
                     If Not pDynamicTabButtons.Contains(aBotonHidden.ID) Then
