@@ -150,10 +150,10 @@ Partial Class WFProceso
         Dim strMSGRET As String = String.Empty
         Dim sMsj As String = String.Empty
         Dim ModoTransaccionCerrada As Boolean = False
-        Dim MetioLaBifurcacionAlUsuarioActual As Boolean = False
+        Dim IndCambioDeFase As Boolean = False
         Dim EsProcesoTrasAvanzar As Boolean = False
         Dim RefrescarTrasSalir As Boolean = True
-        Dim PuedeSeleccionarBifurcacion As Boolean = True
+        Dim InvalidarFaseActual As Boolean = True
         Dim ArrResultados As cCalculoAccionResultados = Nothing
 
 
@@ -182,13 +182,13 @@ Partial Class WFProceso
             End If
 
 
-            Dim BifurcacionObgliatoriaDePasoDeFaseParaGuardarCambios As Boolean
+            Dim BifurcacionObligatoriaDePasoDeFaseParaGuardarCambios As Boolean
             If Me.EsProceso Then
-                BifurcacionObgliatoriaDePasoDeFaseParaGuardarCambios = Me.Proceso.CatalogFase.AvanceDeFaseObligatorio_
+                BifurcacionObligatoriaDePasoDeFaseParaGuardarCambios = Me.Proceso.CatalogFase.AvanceDeFaseObligatorio_
                 Dim LabelSeleccionada As String = Me.BifurcacionSeleccionada
                 Dim SeHaSeleccionadoUnaOpcionDeBifurcacion As Boolean = Not cUtilCadena.IsNull(LabelSeleccionada)
                 ' Phases that require an advance refuse a plain save; a branch must be chosen.
-                If BifurcacionObgliatoriaDePasoDeFaseParaGuardarCambios And Not SeHaSeleccionadoUnaOpcionDeBifurcacion Then
+                If BifurcacionObligatoriaDePasoDeFaseParaGuardarCambios And Not SeHaSeleccionadoUnaOpcionDeBifurcacion Then
 
                     cUtilMisc.sMensajeAlert(cCom.GetWord("¬Error. Para guardar los cambios debe avanzar a la siguiente fase"), String.Empty, _Apunte.cApunteGen.eTiposDeAlert.ERROR, Me.Page, Me.MyBody.ID)
 
@@ -398,12 +398,11 @@ Partial Class WFProceso
                         Dim MostrarAlertS As Boolean
 
 
-                        'Utilizado para el guardado de datos automaticos
-                        Dim EsGrabacionConFFvacio As Boolean
+                        Dim EsRolSeleccionablePendienteSeleccion As Boolean
                         ' This starts False, so the page is refreshed on failure only when the
                         ' flag is True after GuardarCambiosDeEstado.
-                        PuedeSeleccionarBifurcacion = False
-                        If Not GuardarCambiosDeEstado(strMSGRET, MetioLaBifurcacionAlUsuarioActual, ArrResultados, Me.pAuxBifSel, False, False, MostrarAlertS, PuedeSeleccionarBifurcacion, ControlPrincipal, EsGrabacionConFFvacio) Then
+                        InvalidarFaseActual = False
+                        If Not GuardarCambiosDeEstado(strMSGRET, IndCambioDeFase, ArrResultados, Me.pAuxBifSel, False, False, MostrarAlertS, InvalidarFaseActual, ControlPrincipal, EsRolSeleccionablePendienteSeleccion) Then
                             ' Errors from closing the transaction are swallowed so that the alert
                             ' and the cleanup below still run.
                             Try
@@ -425,9 +424,9 @@ Partial Class WFProceso
                             End Try
 
                             ' The branch selection is kept when an alert is shown, when documents
-                            ' are being signed, when advancing from a modal form, or on an
-                            ' empty-form autosave, so the same branch can be retried.
-                            If MostrarAlertS = False And pAux.FirmandoDocumentos = False And Me.pAvanzandoFaseDesdeFormularioModal = False And EsGrabacionConFFvacio = False Then
+                            ' are being signed, when advancing from a modal form, or while a
+                            ' selectable role waits for its pick, so the same branch can be retried.
+                            If MostrarAlertS = False And pAux.FirmandoDocumentos = False And Me.pAvanzandoFaseDesdeFormularioModal = False And EsRolSeleccionablePendienteSeleccion = False Then
                                 Me.INFO_BIFURCACION_ID.Value = String.Empty
                             End If
                             If Not cUtilCadena.IsNull(strMSGRET) Then
@@ -441,7 +440,7 @@ Partial Class WFProceso
                                 pAux.pAgenda.Delete("")
                                 pAux.pAgenda.LimpiarIds()
                             End If
-                            If PuedeSeleccionarBifurcacion Then
+                            If InvalidarFaseActual Then
                                 'Refrescar la pagina para forzar los datos.
                                 Call Me.Refrescar(strMSGRET)
                             End If
@@ -471,7 +470,7 @@ Partial Class WFProceso
                     End If
                 End If
 
-                If MetioLaBifurcacionAlUsuarioActual Then
+                If IndCambioDeFase Then
 
                     Me.INFO_BIFURCACION_NOMBREFORM.Value = String.Empty
                     Me.INFO_BIFURCACION_READONLY.Value = String.Empty

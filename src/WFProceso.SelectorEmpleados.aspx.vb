@@ -71,14 +71,12 @@ Partial Public Class WFProceso
             cCom.CrearCredencial(pURLRel, "")
 
             Dim pTarget As String
-            ' This local shadows the pAux field. Within this method pAux is the config string, not
-            ' the page helper.
-            Dim pAux As String
-            pAux = cCom.Get_ConfigValue2String("CONFIG_ABRIR_PROCESO_EN_NUEVA_VENTANA", String.Empty).ToLower.Trim
+            Dim AbrirNuevaVentana As String
+            AbrirNuevaVentana = cCom.Get_ConfigValue2String("CONFIG_ABRIR_PROCESO_EN_NUEVA_VENTANA", String.Empty).ToLower.Trim
             ' A config value of "_tab" gives an empty feature string, so the browser opens a tab.
             ' Any other value opens a 1000x800 popup. The window name "Proceso_" plus the agenda
             ' id makes a second open of the same agenda reuse that window.
-            pTarget = IIf(pAux = "_tab", String.Empty, "toolbar=0,menubar=0,resizable=1,scrollbars=1,fullscreen=0,location=0,directories=0,status=1,width=1000,height=800")
+            pTarget = IIf(AbrirNuevaVentana = "_tab", String.Empty, "toolbar=0,menubar=0,resizable=1,scrollbars=1,fullscreen=0,location=0,directories=0,status=1,width=1000,height=800")
             ' The script is kept in the session under "UltimoMensaje", since this page is left
             ' right after. Unlike the delegate and assume messages, this key has no agenda suffix.
             Session("UltimoMensaje") = " window.open(" & cUtilCadena.Str2JavascriptParametro(pURLRel, "'") & ",'Proceso_" & _
