@@ -258,7 +258,7 @@ Partial Public Class WFProceso
 
                 xAuxFormIsReadOnly = Fase.FormularioXParaLaFaseEnSoloLectura
                 If cUtilCadena.IsNotNull(INFO_BIFURCACION_READONLY.Value) Then
-                    xAuxFormIsReadOnly = IIf(INFO_BIFURCACION_READONLY.Value = "0", False, "true")
+                    xAuxFormIsReadOnly = IIf(INFO_BIFURCACION_READONLY.Value = "0", False, True)
                 End If
 
 
