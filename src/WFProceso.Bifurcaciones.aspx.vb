@@ -91,7 +91,6 @@ Partial Public Class WFProceso
                 ' compare against it.
                 Dim xRecargarFormulario As Boolean = pAux.Formulario.Nombre.Trim.ToLower <> pAux.UltimoFormuladoMostrado.Trim.ToLower
 
-                Dim xTextoDefecto As String = ""
 
                 pAux.UltimoFormuladoMostrado = pAux.Formulario.Nombre.Trim.ToLower
 
@@ -115,8 +114,8 @@ Partial Public Class WFProceso
                 Return False
             Else
                 ' The activity is editable only by a super administrator or by its creator,
-                ' compared by DNI. DirectCast throws if the creator is not a cEmpleadoBase.
-                Return Not (DirectCast(pAux.pAgenda.Creador, _Apunte.cEmpleadoBase).DNI = cCom.MiDNI)
+                ' compared by DNI.
+                Return Not (pAux.pAgenda.Creador.DNI = cCom.MiDNI)
             End If
         End Get
     End Property
@@ -233,18 +232,16 @@ Partial Public Class WFProceso
 
                 Dim AuxFomulariosModoConsulta As Collection
 
-                Dim AuxIsDynaFView As Boolean
 
                 Dim xAuxFormIsReadOnly As Boolean
 
                 AuxFormularioMostrado = String.Empty
                 AuxFormularioMostradoXDefecto = String.Empty
 
-                AuxIsDynaFView = Fase.EsFormularioDinamico
 
 
                 If Not Fase.Formulario Is Nothing Then
-                    AuxFormularioMostrado = DirectCast(Fase.Formulario, _Apunte.cCatalogFormulario).Nombre
+                    AuxFormularioMostrado = Fase.Formulario.Nombre
                 End If
                 AuxFormularioMostradoXDefecto = AuxFormularioMostrado
 
@@ -261,7 +258,7 @@ Partial Public Class WFProceso
 
                 xAuxFormIsReadOnly = Fase.FormularioXParaLaFaseEnSoloLectura
                 If cUtilCadena.IsNotNull(INFO_BIFURCACION_READONLY.Value) Then
-                    xAuxFormIsReadOnly = IIf(INFO_BIFURCACION_READONLY.Value = "0", False, "true")
+                    xAuxFormIsReadOnly = IIf(INFO_BIFURCACION_READONLY.Value = "0", False, True)
                 End If
 
 

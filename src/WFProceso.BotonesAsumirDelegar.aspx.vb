@@ -13,15 +13,13 @@ Partial Public Class WFProceso
         Get
             ' The setting is read again on every call, and the properties below call this several
             ' times for each button.
-            Dim c As cSysConfiguracionWeb.PosicionBifurcaciones.ePosicionBifurcaciones = cSysConfiguracionWeb.PosicionBifurcaciones.Str2ePosicionBifurcaciones(cCom.Get_ConfigValue2("CONFIG_PROCESO_BIFIRCACIONES_POSICION"))
-            Return c
+            Return cSysConfiguracionWeb.PosicionBifurcaciones.Str2ePosicionBifurcaciones(cCom.Get_ConfigValue2("CONFIG_PROCESO_BIFIRCACIONES_POSICION"))
         End Get
     End Property
 
     Public ReadOnly Property PosicionAcciones As cSysConfiguracionWeb.PosicionAcciones.PosicionAcciones
         Get
-            Dim c As cSysConfiguracionWeb.PosicionAcciones.PosicionAcciones = cSysConfiguracionWeb.PosicionAcciones.Str2ePosicionAcciones(cCom.Get_ConfigValue2("CONFIG_PROCESO_ACCIONES_POSICION"))
-            Return c
+            Return cSysConfiguracionWeb.PosicionAcciones.Str2ePosicionAcciones(cCom.Get_ConfigValue2("CONFIG_PROCESO_ACCIONES_POSICION"))
         End Get
     End Property
 
@@ -87,7 +85,7 @@ Partial Public Class WFProceso
         If p_Hay_Controles_Visibles_En_La_Barra_De_Bifurcaciones = False Then enabledbydefault = False
         ' The pin can show as fixed only if the user preference asks for it and the top bar
         ' already holds a visible control.
-        If enabledbydefault = True Then
+        If enabledbydefault Then
             PWProceso_chincheta.Attributes("class") = " PWBifurcaciones_Chincheta fijo "
             PWProceso_chincheta.Style("background-image") = "url(" & cAppIco.UrlIcoXNombre("cabecera_chincheta_fijo.png", cCom) & ")"
         Else
@@ -112,7 +110,7 @@ Partial Public Class WFProceso
         B.Msjconfirm = "¬¿Desea asumir el control de la fase?"
         ' The session name is escaped as a JavaScript parameter before it goes into the onclick
         ' script.
-        Dim sAccionJS = "AsumirActividad(" & cUtilCadena.Str2JavascriptParametro(CType(Me.pAux, cAuxPage_).vSesionName) & ");"
+        Dim sAccionJS = "AsumirActividad(" & cUtilCadena.Str2JavascriptParametro(Me.pAux.vSesionName) & ");"
 
         If Bifurcaciones_Left Then
             Dim c As New System.Web.UI.HtmlControls.HtmlGenericControl("span")
@@ -159,7 +157,7 @@ Partial Public Class WFProceso
     Public Sub ConstruirBotonAsumir(ByVal B As cCatalogProcesoBoton)
         If pComprobarSiConstruirBotonDeAsumir(B) = False Then Exit Sub
         B.Msjconfirm = "¬¿Desea asumir el control de la fase?"
-        Dim sAccionJS = "AsumirActividad(" & cUtilCadena.Str2JavascriptParametro(CType(Me.pAux, cAuxPage_).vSesionName) & ");"
+        Dim sAccionJS = "AsumirActividad(" & cUtilCadena.Str2JavascriptParametro(Me.pAux.vSesionName) & ");"
         Dim c As New System.Web.UI.HtmlControls.HtmlGenericControl("span")
         Dim BotonAsumir As New HtmlInputButton
 
@@ -359,7 +357,7 @@ Partial Public Class WFProceso
         ' The two flags are written into the script as JavaScript booleans, as the strings "true"
         ' and "false".
         BotonSalir.Attributes("onclick") =
-            "javascript:WFProceso_close(" & cUtilCadena.Str2JavascriptParametro(CType(Me.pAux, cAuxPage_).vSesionName, "'") & "," & IIf(pAbiertoEnNuevaVentana, "true", "false") & "," & IIf(AbiertoDesdeToken, "true", "false") & ")"
+            "javascript:WFProceso_close(" & cUtilCadena.Str2JavascriptParametro(Me.pAux.vSesionName, "'") & "," & IIf(pAbiertoEnNuevaVentana, "true", "false") & "," & IIf(AbiertoDesdeToken, "true", "false") & ")"
         Dim tx_confirm = cCom.GetWord("¬Si cierra sin grabar los cambios se perderán", Nothing)
 
         ' The click on the wrapper span goes through the unsaved-changes check tied to

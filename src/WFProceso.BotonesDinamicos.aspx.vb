@@ -206,7 +206,6 @@ Partial Public Class WFProceso
                 vCatalogProcesoBotones = Agenda.ProcesoBotones
             End If
 
-            Dim kk As Integer = 0
             ' The result is kept on pAux, keyed by button section. Sections are built before
             ' controls, and only the sections present are built.
             pAux.SListBotones = vCatalogProcesoBotones.Get_SeccionesDeBotones()
@@ -302,7 +301,6 @@ Partial Public Class WFProceso
             If SeccionAcciones Is Nothing Then Exit Sub
 
             Dim vCabControl As HtmlControls.HtmlGenericControl
-            Dim vHayBotonAdicional As Boolean = False
 
             vCabControl = Nothing
 
@@ -376,7 +374,6 @@ Partial Public Class WFProceso
 
             ' Exceptions here are logged and alerted. Buttons added before the failure stay on the
             ' page.
-            Dim vDad As Integer = 0
             cUtilMisc.LogExcepcionYAlert(Me, ex, cCom, "CargarBotonesDinamicos2014_Acciones_EnBifurcaciones", Me, Me.MyBody.ID)
 
         End Try
@@ -486,7 +483,7 @@ Partial Public Class WFProceso
                          ByRef aBotonVisible As HtmlControls.HtmlGenericControl, _
                          ByRef aBotonHidden As Button, _
                          ByVal IdParaBoton As String, _
-                         Optional ByVal NobreIcono As String = "", _
+                         Optional ByVal NombreIcono As String = "", _
                          Optional ByVal NombreIconoHover As String = "") As Boolean
 
         ' Returns True only on the Workflow path when the button is built. The side-panel path
@@ -496,7 +493,7 @@ Partial Public Class WFProceso
 
         Select Case vSeccion
             Case cCatalogProcesoBoton.eBotonSeccion.Workflow
-                If ConstruirBotonBase(B, aBotonVisible, aBotonHidden, IdParaBoton, NobreIcono, NombreIconoHover) Then
+                If ConstruirBotonBase(B, aBotonVisible, aBotonHidden, IdParaBoton, NombreIcono, NombreIconoHover) Then
                     ' The registration key is the hidden button's ID as it stands after
                     ' construction. An ID already present keeps its first entry.
                     If Not pDynamicTabButtons.Contains(aBotonHidden.ID) Then

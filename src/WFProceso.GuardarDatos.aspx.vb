@@ -42,30 +42,26 @@ Partial Class WFProceso
             If InfoForms Is Nothing Then Return True
             If InfoForms.Count = 0 Then Return True
 
-            Dim idpopup As String = String.Empty
             Dim FormPrincipal As String = String.Empty
             If Fase.Formulario IsNot Nothing Then
-                FormPrincipal = DirectCast(Fase.Formulario, cCatalogFormulario).Nombre
+                FormPrincipal = Fase.Formulario.Nombre
 
 
             End If
             Dim ol As System.Web.UI.HtmlControls.HtmlGenericControl
             ol = New System.Web.UI.HtmlControls.HtmlGenericControl("ul")
             DivToolBar.Controls.Add(ol)
-            Dim botonesagregados As Int32 = 0
             For Each formcon As cInfoFormularioDinamico In InfoForms
 
 
                 Dim F As cCatalogFormulario = formcon.Formulario
                 If F Is Nothing Then Continue For
-                botonesagregados += 1
 
 
                 Dim B As New cCatalogProcesoBoton(cCom)
                 Dim BB As New System.Web.UI.HtmlControls.HtmlInputButton
                 Dim SPANBTN As New System.Web.UI.HtmlControls.HtmlGenericControl("span")
                 Dim TipoBoton As cCatalogProcesoBoton.eBotonSeccion = Me.Acciones_Donde_XXX_TePongo(B, cCatalogProcesoBoton.eBotonSeccion.Workflow)
-                Dim NuevaPestaña As String = IIf(formcon.DynaFormSoloLectura, "1", "0")
                 ' Forms not yet loaded are loaded by name, before their title is read. A form that
                 ' fails to load gets no button.
                 If F.EstadoDecarga <= 0 Then
@@ -154,10 +150,10 @@ Partial Class WFProceso
         Dim strMSGRET As String = String.Empty
         Dim sMsj As String = String.Empty
         Dim ModoTransaccionCerrada As Boolean = False
-        Dim MetioLaBifurcacionAlUsuarioActual As Boolean = False
+        Dim IndCambioDeFase As Boolean = False
         Dim EsProcesoTrasAvanzar As Boolean = False
         Dim RefrescarTrasSalir As Boolean = True
-        Dim PuedeSeleccionarBifurcacion As Boolean = True
+        Dim InvalidarFaseActual As Boolean = True
         Dim ArrResultados As cCalculoAccionResultados = Nothing
 
 
@@ -186,13 +182,13 @@ Partial Class WFProceso
             End If
 
 
-            Dim BifurcacionObgliatoriaDePasoDeFaseParaGuardarCambios As Boolean
+            Dim BifurcacionObligatoriaDePasoDeFaseParaGuardarCambios As Boolean
             If Me.EsProceso Then
-                BifurcacionObgliatoriaDePasoDeFaseParaGuardarCambios = Me.Proceso.CatalogFase.AvanceDeFaseObligatorio_
+                BifurcacionObligatoriaDePasoDeFaseParaGuardarCambios = Me.Proceso.CatalogFase.AvanceDeFaseObligatorio_
                 Dim LabelSeleccionada As String = Me.BifurcacionSeleccionada
                 Dim SeHaSeleccionadoUnaOpcionDeBifurcacion As Boolean = Not cUtilCadena.IsNull(LabelSeleccionada)
                 ' Phases that require an advance refuse a plain save; a branch must be chosen.
-                If BifurcacionObgliatoriaDePasoDeFaseParaGuardarCambios And Not SeHaSeleccionadoUnaOpcionDeBifurcacion Then
+                If BifurcacionObligatoriaDePasoDeFaseParaGuardarCambios And Not SeHaSeleccionadoUnaOpcionDeBifurcacion Then
 
                     cUtilMisc.sMensajeAlert(cCom.GetWord("¬Error. Para guardar los cambios debe avanzar a la siguiente fase"), String.Empty, _Apunte.cApunteGen.eTiposDeAlert.ERROR, Me.Page, Me.MyBody.ID)
 
@@ -320,13 +316,13 @@ Partial Class WFProceso
                         End If
 
 
-                        Call _Apunte.cAuditoria.LogAudit_Proceso_(Me.cCom, Me.Proceso, _Apunte.cAuditoria.eAuditoriaAccion.ERROR_AL_GUARDAR_FORMULARIO, CType(Nothing, cCatalogProcesoRespuesta), CType(Me.pAux, cAuxPage_).Formulario, Nothing, strMSGRET)
+                        Call _Apunte.cAuditoria.LogAudit_Proceso_(Me.cCom, Me.Proceso, _Apunte.cAuditoria.eAuditoriaAccion.ERROR_AL_GUARDAR_FORMULARIO, Nothing, Me.pAux.Formulario, Nothing, strMSGRET)
                         cUtilMisc.LogErrorYAlert(Me, strMSGRET, cCom, cCom.GetWord("¬Guardar Datos"), Me, "MyBody")
 
                         If TMP_Era_Nuevo Then Me.pAux.pAgenda.LimpiarIds()
                         Return False
                     End If
-                    Call _Apunte.cAuditoria.LogAudit_Proceso_(Me.cCom, Me.Proceso, _Apunte.cAuditoria.eAuditoriaAccion.OK_AL_GUARDAR_FORMULARIO, CType(Nothing, cCatalogProcesoRespuesta), CType(Me.pAux, cAuxPage_).Formulario, Nothing, Nothing)
+                    Call _Apunte.cAuditoria.LogAudit_Proceso_(Me.cCom, Me.Proceso, _Apunte.cAuditoria.eAuditoriaAccion.OK_AL_GUARDAR_FORMULARIO, Nothing, Me.pAux.Formulario, Nothing, Nothing)
 
                     ' SaveForm_ succeeded but returned a message while a branch was chosen, which
                     ' means validation failed. The branch is cancelled, exit is suppressed, and
@@ -347,7 +343,7 @@ Partial Class WFProceso
                         'y los campos obligatorios resaltados en la nenu fase del proceso.
 
 
-                        If Me.cCom.Habilitado("CONFIG_FORM_MARCARERRORES") And RefrescarPaginaDespuesDeGuardar = True Then
+                        If Me.cCom.Habilitado("CONFIG_FORM_MARCARERRORES") And RefrescarPaginaDespuesDeGuardar Then
                             If ConTransacciones Then
                                 If ValidacionCorrecta Then
                                     cBD.CommitTransaction()
@@ -356,7 +352,7 @@ Partial Class WFProceso
                                 End If
                                 EsTransaccionCerrada = False
                             End If
-                            _Apunte.cAuditoria.LogAudit_Proceso_(Me.cCom, Me.Proceso, _Apunte.cAuditoria.eAuditoriaAccion.ERROR_AL_GUARDAR_FORMULARIO, CType(Nothing, cCatalogProcesoRespuesta), CType(Me.pAux, cAuxPage_).Formulario, Nothing, strMSGRET)
+                            _Apunte.cAuditoria.LogAudit_Proceso_(Me.cCom, Me.Proceso, _Apunte.cAuditoria.eAuditoriaAccion.ERROR_AL_GUARDAR_FORMULARIO, Nothing, Me.pAux.Formulario, Nothing, strMSGRET)
 
                             If TMP_Era_Nuevo Then Me.pAux.pAgenda.LimpiarIds()
                             If Not pAvanzandoFaseDesdeFormularioModal Then
@@ -379,7 +375,6 @@ Partial Class WFProceso
                 End If
 
                 Dim dbgMsgAvance As String = "Avanzando Fase [Agenda=" & pAux.pAgenda.IdAgenda & "][Fase Actual=" & Me.Proceso.CatalogFase.Texto & "(" & Me.Proceso.CatalogFase.ID & ")][ Bifurcacion:" & BIFRET & "]-->"
-                Dim FaseActual As String = Me.Proceso.CatalogFase.ID
                 If HayBifurcacionSeleccionada Then
                     Me.pAuxBifSel = New _Apunte.cCatalogProcesoRespuesta(Me.Proceso.CatalogProceso)
                     If Me.pAuxBifSel.Load(BIFRET) Then
@@ -403,12 +398,11 @@ Partial Class WFProceso
                         Dim MostrarAlertS As Boolean
 
 
-                        'Utilizado para el guardado de datos automaticos
-                        Dim EsGrabacionConFFvacio As Boolean
+                        Dim EsRolSeleccionablePendienteSeleccion As Boolean
                         ' This starts False, so the page is refreshed on failure only when the
                         ' flag is True after GuardarCambiosDeEstado.
-                        PuedeSeleccionarBifurcacion = False
-                        If Not GuardarCambiosDeEstado(strMSGRET, MetioLaBifurcacionAlUsuarioActual, ArrResultados, Me.pAuxBifSel, False, False, MostrarAlertS, PuedeSeleccionarBifurcacion, ControlPrincipal, EsGrabacionConFFvacio) Then
+                        InvalidarFaseActual = False
+                        If Not GuardarCambiosDeEstado(strMSGRET, IndCambioDeFase, ArrResultados, Me.pAuxBifSel, False, False, MostrarAlertS, InvalidarFaseActual, ControlPrincipal, EsRolSeleccionablePendienteSeleccion) Then
                             ' Errors from closing the transaction are swallowed so that the alert
                             ' and the cleanup below still run.
                             Try
@@ -430,9 +424,9 @@ Partial Class WFProceso
                             End Try
 
                             ' The branch selection is kept when an alert is shown, when documents
-                            ' are being signed, when advancing from a modal form, or on an
-                            ' empty-form autosave, so the same branch can be retried.
-                            If MostrarAlertS = False And pAux.FirmandoDocumentos = False And Me.pAvanzandoFaseDesdeFormularioModal = False And EsGrabacionConFFvacio = False Then
+                            ' are being signed, when advancing from a modal form, or while a
+                            ' selectable role waits for its pick, so the same branch can be retried.
+                            If MostrarAlertS = False And pAux.FirmandoDocumentos = False And Me.pAvanzandoFaseDesdeFormularioModal = False And EsRolSeleccionablePendienteSeleccion = False Then
                                 Me.INFO_BIFURCACION_ID.Value = String.Empty
                             End If
                             If Not cUtilCadena.IsNull(strMSGRET) Then
@@ -446,7 +440,7 @@ Partial Class WFProceso
                                 pAux.pAgenda.Delete("")
                                 pAux.pAgenda.LimpiarIds()
                             End If
-                            If PuedeSeleccionarBifurcacion = True Then
+                            If InvalidarFaseActual Then
                                 'Refrescar la pagina para forzar los datos.
                                 Call Me.Refrescar(strMSGRET)
                             End If
@@ -455,7 +449,7 @@ Partial Class WFProceso
 
                             ' The branch asks to leave the page after advancing, without
                             ' refreshing the page that opened it.
-                            If Me.pAuxBifSel.SalirEnAvanceFase = True Then
+                            If Me.pAuxBifSel.SalirEnAvanceFase Then
                                 SalirDespuesDeGrabar = True
                                 RefrescarTrasSalir = False
                             End If
@@ -476,7 +470,7 @@ Partial Class WFProceso
                     End If
                 End If
 
-                If MetioLaBifurcacionAlUsuarioActual Then
+                If IndCambioDeFase Then
 
                     Me.INFO_BIFURCACION_NOMBREFORM.Value = String.Empty
                     Me.INFO_BIFURCACION_READONLY.Value = String.Empty
@@ -484,8 +478,8 @@ Partial Class WFProceso
                     ' The roles collection is keyed by contract id as a string. A match means the
                     ' current user also handles the phase now in effect.
                     Dim col As Collection = Me.Proceso.CatalogFase.GetRolesDeLaFase
-                    If col Is Nothing = False Then
-                        If col.Contains(CStr(cCom.MiContratoId)) = True Then
+                    If col IsNot Nothing Then
+                        If col.Contains(CStr(cCom.MiContratoId)) Then
                             EsProcesoTrasAvanzar = True
                         End If
                     End If
@@ -494,7 +488,7 @@ Partial Class WFProceso
                     End If
 
 
-                    If pAuxBifSel Is Nothing = False Then
+                    If pAuxBifSel IsNot Nothing Then
                         If cUtilCadena.IsNull(pAuxBifSel.MsjOK) = False Then
                             ' The branch's own success message replaces the generic one.
                             sMsj = cCom.GetWord(pAuxBifSel.MsjOK)
@@ -558,7 +552,7 @@ Partial Class WFProceso
 
                     ' A result that sets Continuar to False stops the results after it. Its
                     ' message and redirect are still used.
-                    If CType(EJR, cEjecutorDeFuncionesResultado).Continuar = False Then Exit For
+                    If EJR.Continuar = False Then Exit For
                 Next
 
                 ' CerrarTransaccionEnResultados commits here, after every result has run. This
@@ -605,7 +599,7 @@ Partial Class WFProceso
 
             ' In a new window, leaving is done by the body onload script. The refresh flag
             ' survives only when the user is a recipient of the new phase.
-            If pAbiertoEnNuevaVentana = True Then
+            If pAbiertoEnNuevaVentana Then
                 If RefrescarTrasSalir Then
                     RefrescarTrasSalir = IIf(EsProcesoTrasAvanzar, True, False)
                 End If
