@@ -383,12 +383,12 @@ Partial Public Class WFProceso
 
         ' The selection is audited before validation, so rejected attempts are also
         ' recorded.
-        Call cAuditoria.LogAudit_Proceso_(Aux.pb_Com, Aux.pAgenda.Proceso, cAuditoria.eAuditoriaAccion.Selaacionaunaopcion, Nothing, Aux.Formulario, ElBotonSeccion.IdTipo, Nothing)
+        Call cAuditoria.LogAudit_Proceso_(Aux.pb_Com, Aux.pAgenda.Proceso, cAuditoria.eAuditoriaAccion.Seleccionaunaopcion, Nothing, Aux.Formulario, ElBotonSeccion.IdTipo, Nothing)
 
         ' On a failed validation a second audit entry records the reason, the error is
         ' shown, and nothing runs.
         If Not ElBotonSeccion.ValidarAccion(Aux.pAgenda, ElFormulario, ElError) Then
-            Call cAuditoria.LogAudit_Proceso_(Aux.pb_Com, Aux.pAgenda.Proceso, cAuditoria.eAuditoriaAccion.Selaacionaunaopcion, Nothing, ElFormulario, ElBotonSeccion.IdTipo, "Accion rechazada:" & ElError)
+            Call cAuditoria.LogAudit_Proceso_(Aux.pb_Com, Aux.pAgenda.Proceso, cAuditoria.eAuditoriaAccion.Seleccionaunaopcion, Nothing, ElFormulario, ElBotonSeccion.IdTipo, "Accion rechazada:" & ElError)
             Return ElError
         End If
 

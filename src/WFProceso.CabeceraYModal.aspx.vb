@@ -146,11 +146,11 @@ Partial Class WFProceso
             Dim ListaProcesos As Collection = cProceso.ListaProcesos(Me.cCom)
 
 
-            ' The "Proceso" option (value 5) and the process list are offered only when at least
+            ' The "Proceso" option and the process list are offered only when at least
             ' one process exists.
             If ListaProcesos.Count > 0 Then
                 SelectTipoProceso.Controls.Clear()
-                SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬Proceso"), 5))
+                SelectTipoActividad.Items.Add(New WebControls.ListItem(cCom.GetWord("¬Proceso"), eCatalogAgenda.Proceso))
                 SelectTipoProceso.Items.Add(New WebControls.ListItem(cCom.GetWord("¬--- Selecciona un tipo de proceso ---"), -1))
                 For Each Cuado As cProceso.cProcesoNano In ListaProcesos
                     SelectTipoProceso.Items.Add(New WebControls.ListItem(cCom.GetWord(Cuado.Nombre), Cuado.Id))

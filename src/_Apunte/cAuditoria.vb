@@ -10,7 +10,7 @@ Namespace _Apunte
             OK_AL_GUARDAR_FORMULARIO = 5
             ERROR_AL_GUARDAR_FORMULARIO = 6
             ProcesoEliminado = 7
-            Selaacionaunaopcion = 8
+            Seleccionaunaopcion = 8
         End Enum
 
         Private Sub Escribir(ByVal Com As cComunArea, ByVal Accion As eAuditoriaAccion, ByVal Objeto As String, ByVal IdObjeto As String, ByVal Descripcion As String, ByVal Nivel As Object)
