@@ -269,9 +269,9 @@ Partial Public Class WFProcesoPrint
         If aAgenda.ParticipanteActual Is Nothing Then
             'Comprobar el valor del config CONFIG_AGENDA_INCORPORAR_A_AGENDA
 
-            Dim ConfiurracionAlAbrirProceso As String = cCom.Get_ConfigValue2("CONFIG_AGENDA_INCORPORAR_A_AGENDA").ToLower.Trim
+            Dim ConfiguracionAlAbrirProceso As String = cCom.Get_ConfigValue2("CONFIG_AGENDA_INCORPORAR_A_AGENDA").ToLower.Trim
 
-            Select Case ConfiurracionAlAbrirProceso
+            Select Case ConfiguracionAlAbrirProceso
                 Case "never"
                     Call cUtilMisc.MensajeRedirect("¬El recurso al que intenta acceder no se encuentra o está deshabilitado", Response, Session, "ComprobarAcceso", True, 0, False)
                 Case "ask", "always"
