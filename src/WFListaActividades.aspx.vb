@@ -345,7 +345,7 @@ Partial Class WFListaActividades
 
             ' Must run first, because cCom reads pAux.pb_Com and every later step uses it.
             ' RecuperarDatos may then replace pb_Com with the copy kept in session.
-            pAux.pb_Com = PrepararPagina_(CType(Me, Page), PreferenciasDeUsuario, False, "./JsLibs/Paginas/JSListaActividades.js", True, ModoExcel, False, 0, True)
+            pAux.pb_Com = PrepararPagina_(Me, PreferenciasDeUsuario, False, "./JsLibs/Paginas/JSListaActividades.js", True, ModoExcel, False, 0, True)
 
 
             MyBody.Attributes("onload") = "javascript:RedimensionaPaginaPadre();"

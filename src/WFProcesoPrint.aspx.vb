@@ -1419,7 +1419,7 @@ Partial Public Class WFProcesoPrint
 
             ' The page size is the smaller of the config value (50 when not set) and the field's
             ' own TamanioDePagina.
-            Dim numFormFields As Integer = cCom.Get_ConfigValue2LongValue("CONFIG_CAMPOFORMULARIO_PAGINACION", CInt("50"))
+            Dim numFormFields As Integer = cCom.Get_ConfigValue2LongValue("CONFIG_CAMPOFORMULARIO_PAGINACION", 50)
             ' A smaller page size on the field wins over the config value.
             If C.TamanioDePagina < numFormFields Then numFormFields = C.TamanioDePagina
 

@@ -28,7 +28,7 @@ Public Class ajxproceso
                     Dim Participantes As Collection = Aux.pAgenda.Participantes(False)
                     For Each E As cEmpleado In cEmpleado.EmpleadosXTextoBusqueda(Aux.pb_Com, CStr(Datos("query")), True, String.Empty, -1, "full")
                         Lista.Add(New Dictionary(Of String, Object) From {{"value", E.IDContrato}, {"label", E.NombreCompleto & If(cUtilCadena.IsNull(E.NbPuesto), String.Empty, " (" & E.NbPuesto & ")")},
-                                  {"active", E.Activo}, {"exist", Participantes.Contains(CStr(E.IDContrato))}})
+                                  {"active", E.Activo}, {"exist", Participantes.Contains(E.IDContrato)}})
                     Next
                     Resultado = Json.Serialize(Lista)
                 Case "WFProceso_autocompletePartUiSelected"
