@@ -134,7 +134,6 @@ Public Class WFInicioform
     End Sub
 
     Protected Sub Page_Unload(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Unload
-        Dim vKeyName As String = pAux.vSesionName
         If LimpiarSesion_Ya_Se_Ha_cerrado_La_Pagina Then
             Session("WFInicioform" & IdRep) = Nothing
         Else

@@ -387,7 +387,6 @@ Partial Public Class WFProcesoPrint
     ''' height instead of the CSS class.
     ''' </summary>
     Private Function AuxAddNewFullTcellSep(ByRef T As HtmlTable, Optional ByVal cssClass As String = " PWSeparadorPrimerVistazo ") As HtmlTableCell
-        Dim TCel As HtmlTableCell
         Dim Row As HtmlTableRow = New HtmlTableRow
         Dim cel As HtmlTableCell = New HtmlTableCell
         Row.Cells.Add(cel)
@@ -402,8 +401,7 @@ Partial Public Class WFProcesoPrint
             Row.Attributes("class") = cssClass
         End If
 
-        TCel = cel
-        Return TCel
+        Return cel
     End Function
 
     ''' <summary>
@@ -1375,7 +1373,6 @@ Partial Public Class WFProcesoPrint
         Dim CsmDatos As cDatoProcesoFormulario = C.MiDatoProcesoFormulario
 
         Dim index As Integer = 0
-        Dim TituloDelArchivo As Boolean = False
 
         If Not CsmRowsCursor Is Nothing Then
             'Recorrer el cursor de los campos que se tienen q mostrar
@@ -1386,8 +1383,6 @@ Partial Public Class WFProcesoPrint
             'HEAD
             Dim rowHead As WebControls.TableHeaderRow = New WebControls.TableHeaderRow
             rowHead.Attributes("class") = IIf(Modo = cAuxProceso.eModoPresentacionProceso.Impresion, " PWTableHeader print ", " PWTableHeader primerVistazo ")
-
-            Dim numRowFormularioMostrado As Integer
 
             ' Column 0 (the id) and every subform column are skipped here and again in the row
             ' loop below. Both loops must skip the same columns, or the cells shift under the
@@ -1524,10 +1519,6 @@ Partial Public Class WFProcesoPrint
             RecursiveClear(CType(C, HtmlControls.HtmlControl))
         ElseIf TypeOf C Is WebControls.WebControl Then
             RecursiveClear(CType(C, WebControls.WebControl))
-        ElseIf TypeOf C Is LiteralControl Then
-            Dim KK As String = CType(C, LiteralControl).Text
-        Else
-            Dim KK As String = ""
         End If
     End Sub
 
