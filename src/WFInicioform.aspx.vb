@@ -92,7 +92,7 @@ Public Class WFInicioform
             ' An empty id is always accepted and leads to the start form. Any other id must
             ' resolve to a repository of the accepted types, or the form is cleared and the user
             ' is redirected to this page without parameters.
-            If Es_Una_Estructura_Valida(IdRep, pRep) = False Then
+            If Not Es_Una_Estructura_Valida(IdRep, pRep) Then
                 form1.Controls.Clear()
                 Dim Msg As String = pAux.pb_Com.GetWord("¬Error. Repositorio no válido", Nothing)
                 MensajeRedirect(Msg, Response, Session, "WFInicioform.aspx", True, 0, False)
@@ -170,8 +170,7 @@ Public Class WFInicioform
         ' request. A restored one needs its database access reopened and its session name reset.
         Dim auxSesion As cWFInicioformAux_ = CType(Session("WFInicioform" & IdRep), cWFInicioformAux_)
 
-        If auxSesion Is Nothing Then
-        Else
+        If auxSesion IsNot Nothing Then
             Me.pAux = auxSesion
             Me.pAux.ReabrirBD_()
             Me.pAux.vSesionName = "WFInicioform" & IdRep
@@ -199,7 +198,7 @@ Public Class WFInicioform
 
         ' Hidden repositories do not add the session's repository tabs. Their own tab is added
         ' below instead.
-        If pRep Is Nothing OrElse pRep.InfoAcceso.Oculto = False Then
+        If pRep Is Nothing OrElse Not pRep.InfoAcceso.Oculto Then
             BarraPrincipal.Aniadir_repositorios_desde_Variables_De_Sesion_(Session, IdRep)
         End If
 
@@ -237,7 +236,7 @@ Public Class WFInicioform
 
 #Region "Gestión de colección de repositorios"
 
-            If (pRep.InfoAcceso.Oculto = True) Then
+            If pRep.InfoAcceso.Oculto Then
 
                 ' The identifier is the repository id and the record value joined by a pipe. For
                 ' example, Id "12" and value "7" give "12|7". It is both the tab id and the
@@ -263,7 +262,7 @@ Public Class WFInicioform
 
                 Dim ColeccionRepositorios As Collection = CType(Session("COLECCION_DE_REPOSITORIOS_ABIERTOS"), Collection)
 
-                If ColeccionRepositorios Is Nothing = False Then
+                If ColeccionRepositorios IsNot Nothing Then
                     ' Borrar las pestañas antiguas.
                     For Each strDatoEliminarPrimeraClave In ColeccionRepositorios
                         PartesDeClave = strDatoEliminarPrimeraClave.Split("|".ToCharArray)
@@ -276,7 +275,7 @@ Public Class WFInicioform
                         End If
                         ' The repository page's key also ends in the p1..p10 values of its URL.
                         If PartesDeClave.Length > 3 Then IdRegistroRepositorioclaveEliminarReport &= ParametrosDeRepositorio(PartesDeClave(3))
-                        If cUtilCadena.IsNull(IdRepositorioclaveEliminarReport) = False And Not IdRepositorioclaveEliminarReport = IdRep Then
+                        If Not cUtilCadena.IsNull(IdRepositorioclaveEliminarReport) And Not IdRepositorioclaveEliminarReport = IdRep Then
                             ' For each old entry whose repository differs from the current one,
                             ' this drops that form's session state. Entry "5|3|..." removes key
                             ' "WFEstructuraForm5E3". An entry with no pipe gives an empty record
@@ -334,7 +333,7 @@ Public Class WFInicioform
                 ' When no form control was built, a placeholder form is created in the hidden div
                 ' so header launchers still have a form to attach to. It is recreated on the first
                 ' request, or when none was restored from session.
-                If Me.IsPostBack = False Or pAux.Formulario Is Nothing Then pAux.Formulario = New cCatalogFormularioDePalo(cCom)
+                If Not Me.IsPostBack Or pAux.Formulario Is Nothing Then pAux.Formulario = New cCatalogFormularioDePalo(cCom)
                 cf = CrearControlFormulario_(pAux.Formulario, HiddenDIV_FormularioOculto, Me, False, "DIVControlFormulario", INFO_Tocado, False, False, False, False, Nothing, Nothing)
             End If
             Return cf
@@ -406,10 +405,10 @@ Public Class WFInicioform
             Dim NBFormulario As String = pRep.Get_NBFormulario
             ' Development repositories load their structure from the development XML schema when
             ' one is available. Otherwise the normal definition is used.
-            If Me.pRep.Desarrollo = True AndAlso cCom.MiEsquemaXMLDev IsNot Nothing Then
+            If Me.pRep.Desarrollo AndAlso cCom.MiEsquemaXMLDev IsNot Nothing Then
                 Try
                     pAux.Formulario = New cCatalogFormulario(cCom)
-                    If pAux.Formulario.LoadXNombre(NBFormulario, cCom.MiEsquemaXMLDev, True, False, String.Empty, String.Empty, True) = False Then
+                    If Not pAux.Formulario.LoadXNombre(NBFormulario, cCom.MiEsquemaXMLDev, True, False, String.Empty, String.Empty, True) Then
                         LogErrorYAlert(Me, String.Concat(cCom.GetWord("¬Error al cargar la estructura del formulario", Nothing), " ", NBFormulario, ".xml"), cCom, "WFInicioform.CargarFormularioDesdeFichero", Page, "MyBody")
                         Me.pAux.Formulario = Nothing
                         NoHayformulario()
@@ -422,7 +421,7 @@ Public Class WFInicioform
                     Exit Sub
                 End Try
             Else
-                If Me.pAux.Formulario.LoadXNombre(NBFormulario, Nothing, True, False, String.Empty, String.Empty, True) = False Then
+                If Not Me.pAux.Formulario.LoadXNombre(NBFormulario, Nothing, True, False, String.Empty, String.Empty, True) Then
                     pAux.Formulario = Nothing
                     NoHayformulario()
                     Exit Sub
@@ -458,7 +457,7 @@ Public Class WFInicioform
     Protected Sub CargarFormularioInicioXDefecto()
         pAux.Formulario = New cCatalogFormulario(cCom)
         LogAudit_Inicio_(cCom, eAuditoriaAccion.Consulta, 2)
-        If Me.pAux.Formulario.LoadXNombre(FormularioPrincipal, Nothing, True, False, String.Empty, String.Empty, True) = False Then
+        If Not Me.pAux.Formulario.LoadXNombre(FormularioPrincipal, Nothing, True, False, String.Empty, String.Empty, True) Then
             pAux.Formulario = Nothing
             NoHayformulario()
             Exit Sub
@@ -514,7 +513,7 @@ Public Class WFInicioform
 
     Private Function FormularioPrincipal() As String
         ' With development active and no user, the form name is empty instead of the default.
-        If cCom.DesarrolloActivo And cCom.ConUsuario = False Then Return String.Empty
+        If cCom.DesarrolloActivo And Not cCom.ConUsuario Then Return String.Empty
 
         Dim ftipo As String = DEFAULT_FORMULARIOPRINCIPAL
         ' A job position with a non-empty control panel overrides DEFAULT_FORMULARIOPRINCIPAL.

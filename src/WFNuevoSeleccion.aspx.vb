@@ -117,14 +117,14 @@ Public Class WFNuevoSeleccion
         ' When the type is enabled, nothing is saved here: Id=0 lets the form create the record.
         ' With TipoProceso "12" the URL ends in "Id=0&TA=<type number>&TP=12".
         If cCom.CatalogAgenda.HabilitadoXtipo(aTipo) Then
-            Url &= "0&TA=" & CInt(aTipo).ToString & IIf(_Comunes.cUtilCadena.IsNull(TipoProceso) = True, String.Empty, "&TP=" & TipoProceso)
+            Url &= "0&TA=" & CInt(aTipo).ToString & IIf(_Comunes.cUtilCadena.IsNull(TipoProceso), String.Empty, "&TP=" & TipoProceso)
         Else
             Dim NewAgenda As New _Apunte.cAgenda(cCom)
             NewAgenda.Tipo = aTipo
             NewAgenda.Creador = cCom.MiEmpleadoObject
             ' The creator is added as a participant only if their contract id is not already in
             ' the list, so it is never added twice.
-            If NewAgenda.Participantes(False).Contains(CStr(cCom.MiContratoId)) = False Then
+            If Not NewAgenda.Participantes(False).Contains(CStr(cCom.MiContratoId)) Then
                 NewAgenda.Participantes(False).Add(NewAgenda.Creador, CStr(cCom.MiContratoId), Nothing, Nothing)
             End If
             If _Comunes.cUtilCadena.IsNotNull(TipoProceso) Then NewAgenda.NuevoProceso(TipoProceso)

@@ -941,7 +941,7 @@ Partial Public Class WFProcesoPrint
             Call AuxAddNewFullTcell(TGen, "WFProcesoPrintParticipantes", False, (aAgenda.Participantes(False).Count > 0), cCom.GetWord("¬Participantes", Nothing) & IIf(aAgenda.Participantes(False).Count > 0, " (" & aAgenda.Participantes(False).Count.ToString & ")", String.Empty))
 
             ' The participants list starts expanded only in print mode.
-            Dim CCabecera As HtmlTable = AuxAddInnerTable(TGen, IIf(Me.Modo = cAuxProceso.eModoPresentacionProceso.Impresion, " PWFondoImpresion ", " PWFondoPrimerVistazo "), "WFProcesoPrintParticipantesContent", IIf(Me.Modo = cAuxProceso.eModoPresentacionProceso.Impresion, True, False))
+            Dim CCabecera As HtmlTable = AuxAddInnerTable(TGen, IIf(Me.Modo = cAuxProceso.eModoPresentacionProceso.Impresion, " PWFondoImpresion ", " PWFondoPrimerVistazo "), "WFProcesoPrintParticipantesContent", Impresion)
 
             Dim row As New HtmlTableRow
             CCabecera.Rows.Add(row)
@@ -969,7 +969,7 @@ Partial Public Class WFProcesoPrint
 
             ' The title is the process name and the current phase, e.g. "Proceso / Fase".
             Dim Titulo As String = cCom.GetWord(aAgenda.Proceso.CatalogProceso.Nombre, Nothing) & " / " & cCom.GetWord(aAgenda.Proceso.CatalogFase(False).Texto, Nothing)
-            Dim OpenFases As Boolean = IIf(Impresion, True, False)
+            Dim OpenFases As Boolean = Impresion
 
             Call AuxAddNewFullTcellSep(TGen)
 
@@ -999,7 +999,7 @@ Partial Public Class WFProcesoPrint
             If Not VerArchivos Then Exit Sub
 
             Dim TieneArch As Boolean = Me.aAgenda.Archivos(False).Count > 0
-            Dim Modo_ As Boolean = IIf(Impresion, True, False)
+            Dim Modo_ As Boolean = Impresion
 
             'Si hay elementos expandido por defecto.
             Call AuxAddNewFullTcellSep(TGen)
@@ -1062,7 +1062,7 @@ Partial Public Class WFProcesoPrint
             ContRespuestas = Prev.GenerarPreviewWebMensajes(aAgenda.IdAgenda, Me.Fecha_AnteriorAcceso, String.Empty, ContNuevas)
 
             ' Replies start expanded in print mode, or when at least one is unread.
-            Dim OpenRespuestas As Boolean = IIf(Impresion, True, IIf(ContNuevas > 0, True, False))
+            Dim OpenRespuestas As Boolean = Impresion Or ContNuevas > 0
 
             Dim Titulo As String = cCom.GetWord("¬Respuestas", Nothing) & IIf(ContRespuestas > 0, " (" & ContRespuestas.ToString & ")", String.Empty)
             ' For example, 4 replies with 1 unread give "Respuestas (4) / Sin leer (1)".
