@@ -1079,10 +1079,6 @@ Partial Class WFSelectorEmpleados
 
 
     ''' <summary>
-    ''' Evento de selección (Almacena el empleado y cierra la ventana modal actual)
-    ''' </summary>
-    ''' <remarks></remarks>
-    ''' <summary>
     ''' What goes back to the calling page: the contract picked, as text; a new notified person
     ''' as "contract|mode", as the process page reads it.
     ''' </summary>
@@ -1090,6 +1086,10 @@ Partial Class WFSelectorEmpleados
         Return Me.pAux.pEmpleadoSeleccionado.IDContrato & If(pModo = cAuxProceso.eModoDeUsarElSelectorDeEmpleados.Nuevo_Notificado, "|" & CInt(eModoAgenda.ModoParticipanteNotificado), String.Empty)
     End Function
 
+    ''' <summary>
+    ''' Evento de selección (Almacena el empleado y cierra la ventana modal actual)
+    ''' </summary>
+    ''' <remarks></remarks>
     Protected Sub Aux_AceptarEmpleado()
         Try
             'Si no hay empleado seleccionado no se hace nada
