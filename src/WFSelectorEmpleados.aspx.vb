@@ -437,7 +437,7 @@ Partial Class WFSelectorEmpleados
             LinkBtn.Text = cCom.GetWord("¬Favoritos", Nothing)
 
             LinkBtn.OnClientClick = "javascript:PantallaEnEspera('');"
-            AddHandler LinkBtn.Click, AddressOf ImageButtonFavoritos_Aux
+            AddHandler LinkBtn.Click, AddressOf ImageButtonFavoritos_Click
 
             myli.Controls.Add(LinkBtn)
 
@@ -879,10 +879,6 @@ Partial Class WFSelectorEmpleados
         Catch ex As Exception
         LogExcepcionYAlert(Me, ex, cCom, "ButtonAceptarEmpleado_Click", Me, Mybody.ID)
         End Try
-    End Sub
-
-    Protected Sub ImageButtonFavoritos_Aux(ByVal sender As Object, ByVal e As EventArgs)
-        ImageButtonFavoritos_Click(sender, Nothing)
     End Sub
 
     Protected Sub ImageButtonBuscar_Click(ByVal sender As Object, ByVal e As EventArgs)
