@@ -1284,7 +1284,7 @@ Partial Public Class WFProcesoPrint
                     ' In print mode, or when the field is empty, a file field shows as text.
                     ' Otherwise a download button is added next to it.
                     If Impresion Or aCampos.IsNull Then
-                        AuxNewCell(Tr, HttpUtility.HtmlEncode(aCampos.ToString).Replace(Chr(13) & Chr(10), "<br/>"), True)
+                        AuxNewCell(Tr, HttpUtility.HtmlEncode(aCampos.ToString).Replace(vbCrLf, "<br/>"), True)
                     Else
                         Dim tdc As HtmlTableCell = AuxNewCell(Tr, String.Empty, False)
                         Dim ltr As Literal = New Literal
@@ -1304,7 +1304,7 @@ Partial Public Class WFProcesoPrint
                         tdc.Controls.Add(BAbrir)
                     End If
                 Else
-                    AuxNewCell(Tr, HttpUtility.HtmlEncode(aCampos.ToString).Replace(Chr(13) & Chr(10), "<br/>"), True)
+                    AuxNewCell(Tr, HttpUtility.HtmlEncode(aCampos.ToString).Replace(vbCrLf, "<br/>"), True)
                 End If
 
             Catch ex As Exception
