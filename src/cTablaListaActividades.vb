@@ -95,7 +95,7 @@
         End Get
     End Property
 
-    ''' <summary>Runs the query (or takes the rows given); True when there are rows to draw.</summary>
+    ''' <summary>Runs the query (or takes the rows given); always answers True.</summary>
     Public Function ActualizarDatos(ByVal Datos As cSelect_) As Boolean
         pSel = If(Datos, New cSelect_(pCom.BaseDatos, SqlCompleta))
         Return True
