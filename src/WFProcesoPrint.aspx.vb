@@ -269,9 +269,9 @@ Partial Public Class WFProcesoPrint
         If aAgenda.ParticipanteActual Is Nothing Then
             'Comprobar el valor del config CONFIG_AGENDA_INCORPORAR_A_AGENDA
 
-            Dim ConfiurracionAlAbrirProceso As String = cCom.Get_ConfigValue2("CONFIG_AGENDA_INCORPORAR_A_AGENDA").ToLower.Trim
+            Dim ConfiguracionAlAbrirProceso As String = cCom.Get_ConfigValue2("CONFIG_AGENDA_INCORPORAR_A_AGENDA").ToLower.Trim
 
-            Select Case ConfiurracionAlAbrirProceso
+            Select Case ConfiguracionAlAbrirProceso
                 Case "never"
                     Call cUtilMisc.MensajeRedirect("¬El recurso al que intenta acceder no se encuentra o está deshabilitado", Response, Session, "ComprobarAcceso", True, 0, False)
                 Case "ask", "always"
@@ -387,7 +387,6 @@ Partial Public Class WFProcesoPrint
     ''' height instead of the CSS class.
     ''' </summary>
     Private Function AuxAddNewFullTcellSep(ByRef T As HtmlTable, Optional ByVal cssClass As String = " PWSeparadorPrimerVistazo ") As HtmlTableCell
-        Dim TCel As HtmlTableCell
         Dim Row As HtmlTableRow = New HtmlTableRow
         Dim cel As HtmlTableCell = New HtmlTableCell
         Row.Cells.Add(cel)
@@ -402,8 +401,7 @@ Partial Public Class WFProcesoPrint
             Row.Attributes("class") = cssClass
         End If
 
-        TCel = cel
-        Return TCel
+        Return cel
     End Function
 
     ''' <summary>
@@ -943,7 +941,7 @@ Partial Public Class WFProcesoPrint
             Call AuxAddNewFullTcell(TGen, "WFProcesoPrintParticipantes", False, (aAgenda.Participantes(False).Count > 0), cCom.GetWord("¬Participantes", Nothing) & IIf(aAgenda.Participantes(False).Count > 0, " (" & aAgenda.Participantes(False).Count.ToString & ")", String.Empty))
 
             ' The participants list starts expanded only in print mode.
-            Dim CCabecera As HtmlTable = AuxAddInnerTable(TGen, IIf(Me.Modo = cAuxProceso.eModoPresentacionProceso.Impresion, " PWFondoImpresion ", " PWFondoPrimerVistazo "), "WFProcesoPrintParticipantesContent", IIf(Me.Modo = cAuxProceso.eModoPresentacionProceso.Impresion, True, False))
+            Dim CCabecera As HtmlTable = AuxAddInnerTable(TGen, IIf(Me.Modo = cAuxProceso.eModoPresentacionProceso.Impresion, " PWFondoImpresion ", " PWFondoPrimerVistazo "), "WFProcesoPrintParticipantesContent", Impresion)
 
             Dim row As New HtmlTableRow
             CCabecera.Rows.Add(row)
@@ -971,7 +969,7 @@ Partial Public Class WFProcesoPrint
 
             ' The title is the process name and the current phase, e.g. "Proceso / Fase".
             Dim Titulo As String = cCom.GetWord(aAgenda.Proceso.CatalogProceso.Nombre, Nothing) & " / " & cCom.GetWord(aAgenda.Proceso.CatalogFase(False).Texto, Nothing)
-            Dim OpenFases As Boolean = IIf(Impresion, True, False)
+            Dim OpenFases As Boolean = Impresion
 
             Call AuxAddNewFullTcellSep(TGen)
 
@@ -1001,7 +999,7 @@ Partial Public Class WFProcesoPrint
             If Not VerArchivos Then Exit Sub
 
             Dim TieneArch As Boolean = Me.aAgenda.Archivos(False).Count > 0
-            Dim Modo_ As Boolean = IIf(Impresion, True, False)
+            Dim Modo_ As Boolean = Impresion
 
             'Si hay elementos expandido por defecto.
             Call AuxAddNewFullTcellSep(TGen)
@@ -1064,7 +1062,7 @@ Partial Public Class WFProcesoPrint
             ContRespuestas = Prev.GenerarPreviewWebMensajes(aAgenda.IdAgenda, Me.Fecha_AnteriorAcceso, String.Empty, ContNuevas)
 
             ' Replies start expanded in print mode, or when at least one is unread.
-            Dim OpenRespuestas As Boolean = IIf(Impresion, True, IIf(ContNuevas > 0, True, False))
+            Dim OpenRespuestas As Boolean = Impresion Or ContNuevas > 0
 
             Dim Titulo As String = cCom.GetWord("¬Respuestas", Nothing) & IIf(ContRespuestas > 0, " (" & ContRespuestas.ToString & ")", String.Empty)
             ' For example, 4 replies with 1 unread give "Respuestas (4) / Sin leer (1)".
@@ -1286,7 +1284,7 @@ Partial Public Class WFProcesoPrint
                     ' In print mode, or when the field is empty, a file field shows as text.
                     ' Otherwise a download button is added next to it.
                     If Impresion Or aCampos.IsNull Then
-                        AuxNewCell(Tr, HttpUtility.HtmlEncode(aCampos.ToString).Replace(Chr(13) & Chr(10), "<br/>"), True)
+                        AuxNewCell(Tr, HttpUtility.HtmlEncode(aCampos.ToString).Replace(vbCrLf, "<br/>"), True)
                     Else
                         Dim tdc As HtmlTableCell = AuxNewCell(Tr, String.Empty, False)
                         Dim ltr As Literal = New Literal
@@ -1306,7 +1304,7 @@ Partial Public Class WFProcesoPrint
                         tdc.Controls.Add(BAbrir)
                     End If
                 Else
-                    AuxNewCell(Tr, HttpUtility.HtmlEncode(aCampos.ToString).Replace(Chr(13) & Chr(10), "<br/>"), True)
+                    AuxNewCell(Tr, HttpUtility.HtmlEncode(aCampos.ToString).Replace(vbCrLf, "<br/>"), True)
                 End If
 
             Catch ex As Exception
@@ -1375,7 +1373,6 @@ Partial Public Class WFProcesoPrint
         Dim CsmDatos As cDatoProcesoFormulario = C.MiDatoProcesoFormulario
 
         Dim index As Integer = 0
-        Dim TituloDelArchivo As Boolean = False
 
         If Not CsmRowsCursor Is Nothing Then
             'Recorrer el cursor de los campos que se tienen q mostrar
@@ -1386,8 +1383,6 @@ Partial Public Class WFProcesoPrint
             'HEAD
             Dim rowHead As WebControls.TableHeaderRow = New WebControls.TableHeaderRow
             rowHead.Attributes("class") = IIf(Modo = cAuxProceso.eModoPresentacionProceso.Impresion, " PWTableHeader print ", " PWTableHeader primerVistazo ")
-
-            Dim numRowFormularioMostrado As Integer
 
             ' Column 0 (the id) and every subform column are skipped here and again in the row
             ' loop below. Both loops must skip the same columns, or the cells shift under the
@@ -1419,7 +1414,7 @@ Partial Public Class WFProcesoPrint
 
             ' The page size is the smaller of the config value (50 when not set) and the field's
             ' own TamanioDePagina.
-            Dim numFormFields As Integer = cCom.Get_ConfigValue2LongValue("CONFIG_CAMPOFORMULARIO_PAGINACION", CInt("50"))
+            Dim numFormFields As Integer = cCom.Get_ConfigValue2LongValue("CONFIG_CAMPOFORMULARIO_PAGINACION", 50)
             ' A smaller page size on the field wins over the config value.
             If C.TamanioDePagina < numFormFields Then numFormFields = C.TamanioDePagina
 
@@ -1524,10 +1519,6 @@ Partial Public Class WFProcesoPrint
             RecursiveClear(CType(C, HtmlControls.HtmlControl))
         ElseIf TypeOf C Is WebControls.WebControl Then
             RecursiveClear(CType(C, WebControls.WebControl))
-        ElseIf TypeOf C Is LiteralControl Then
-            Dim KK As String = CType(C, LiteralControl).Text
-        Else
-            Dim KK As String = ""
         End If
     End Sub
 

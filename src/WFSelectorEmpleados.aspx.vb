@@ -437,7 +437,7 @@ Partial Class WFSelectorEmpleados
             LinkBtn.Text = cCom.GetWord("¬Favoritos", Nothing)
 
             LinkBtn.OnClientClick = "javascript:PantallaEnEspera('');"
-            AddHandler LinkBtn.Click, AddressOf ImageButtonFavoritos_Aux
+            AddHandler LinkBtn.Click, AddressOf ImageButtonFavoritos_Click
 
             myli.Controls.Add(LinkBtn)
 
@@ -881,10 +881,6 @@ Partial Class WFSelectorEmpleados
         End Try
     End Sub
 
-    Protected Sub ImageButtonFavoritos_Aux(ByVal sender As Object, ByVal e As EventArgs)
-        ImageButtonFavoritos_Click(sender, Nothing)
-    End Sub
-
     Protected Sub ImageButtonBuscar_Click(ByVal sender As Object, ByVal e As EventArgs)
         Me.HiddenElementoVisible.Value = "1"
     End Sub
@@ -1079,10 +1075,6 @@ Partial Class WFSelectorEmpleados
 
 
     ''' <summary>
-    ''' Evento de selección (Almacena el empleado y cierra la ventana modal actual)
-    ''' </summary>
-    ''' <remarks></remarks>
-    ''' <summary>
     ''' What goes back to the calling page: the contract picked, as text; a new notified person
     ''' as "contract|mode", as the process page reads it.
     ''' </summary>
@@ -1090,6 +1082,10 @@ Partial Class WFSelectorEmpleados
         Return Me.pAux.pEmpleadoSeleccionado.IDContrato & If(pModo = cAuxProceso.eModoDeUsarElSelectorDeEmpleados.Nuevo_Notificado, "|" & CInt(eModoAgenda.ModoParticipanteNotificado), String.Empty)
     End Function
 
+    ''' <summary>
+    ''' Evento de selección (Almacena el empleado y cierra la ventana modal actual)
+    ''' </summary>
+    ''' <remarks></remarks>
     Protected Sub Aux_AceptarEmpleado()
         Try
             'Si no hay empleado seleccionado no se hace nada
