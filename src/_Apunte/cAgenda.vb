@@ -1,6 +1,6 @@
 Namespace _Apunte
 
-    ''' <summary>The kinds of agenda item. Several names stand for one kind.</summary>
+    ''' <summary>The kinds of agenda item.</summary>
     Public Enum eCatalogAgenda
         Agenda = 1
         Envio = 2

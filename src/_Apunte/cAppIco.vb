@@ -22,7 +22,7 @@ Namespace _Apunte
     End Class
 
     Public Class cApunteGen
-        ''' <summary>The kinds of message box. Several names stand for one kind.</summary>
+        ''' <summary>The kinds of message box.</summary>
         Public Enum eTiposDeAlert
             Alerta = 0
             Information = 1

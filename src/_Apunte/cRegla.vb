@@ -8,7 +8,7 @@ Namespace _Apunte
     ''' ObjetoDictamenNB.
     ''' </summary>
     <Serializable()> Partial Public Class cRegla
-        ''' <summary>When a rule runs while a process advances. The process's names and the editor's stand for the same moments.</summary>
+        ''' <summary>When a rule runs while a process advances.</summary>
         Public Enum eMomentoDeEjecucion
             Antes = 1
             Validar = 2
